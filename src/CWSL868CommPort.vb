@@ -3115,7 +3115,7 @@ Public Class CWSL868CommPort
 
     End Function
 
-    Private Function WSL868_GetDeviceStatus(ByVal ExpectedWaitModemStatus As CXBEECommPort.t_API_ModemStatus, ByVal TimeoutMillisec As Integer, Optional ByVal DisableTimeout As Boolean = False) As Boolean
+    Private Function WSL868_GetDeviceStatus(ByVal ExpectedWaitModemStatus As t_API_ModemStatus, ByVal TimeoutMillisec As Integer, Optional ByVal DisableTimeout As Boolean = False) As Boolean
         'while the message is not arrived, wait for it
         If DisableTimeout Then
             stCurrentPacket.TimeoutIsExpired = False

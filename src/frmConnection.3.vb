@@ -322,7 +322,7 @@ Partial Public Class frmConnection
     ''' The list view is fully rebuilt on every call. Columns are cleared too, so repeated
     ''' discoveries do not stack duplicate columns.
     ''' </summary>
-    Private Sub XBEE_AddNodesToListView(ByVal listofnode() As CXBEECommPort.st_Node)
+    Private Sub XBEE_AddNodesToListView(ByVal listofnode() As CWSL868CommPort.st_Node)
         Dim i As Integer
         Dim HEX_NODE_LABEL As String
         Try
@@ -649,7 +649,7 @@ Partial Public Class frmConnection
     End Sub
 
     Private Sub buttReadCoordEnable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttReadCoordEnable.Click
-        Dim rvalue As CXBEECommPort.t_CoordinatorEnable
+        Dim rvalue As CWSL868CommPort.t_CoordinatorEnable
 
         Try
 
@@ -657,9 +657,9 @@ Partial Public Class frmConnection
 
                 ' A value other than the two roles clears both radio buttons, so no role appears
                 ' selected.
-                If (rvalue = CXBEECommPort.t_CoordinatorEnable.Set_Coordinator) Then
+                If (rvalue = CWSL868CommPort.t_CoordinatorEnable.Set_Coordinator) Then
                     rbCoordEnable.Checked = True
-                ElseIf (rvalue = CXBEECommPort.t_CoordinatorEnable.Set_EndDevice) Then
+                ElseIf (rvalue = CWSL868CommPort.t_CoordinatorEnable.Set_EndDevice) Then
                     rbCoordDisable.Checked = True
                 Else
                     rbCoordEnable.Checked = False
@@ -681,11 +681,11 @@ Partial Public Class frmConnection
             ' Any state other than rbCoordEnable checked, including neither button checked, writes
             ' the end-device role.
             If (rbCoordEnable.Checked) Then
-                If (Not m_CInterface.XBEEInterface.XBEE_Set_CoordinatorEnabledStatus(CXBEECommPort.t_CoordinatorEnable.Set_Coordinator, 1000)) Then
+                If (Not m_CInterface.XBEEInterface.XBEE_Set_CoordinatorEnabledStatus(CWSL868CommPort.t_CoordinatorEnable.Set_Coordinator, 1000)) Then
                     MessageBox.Show("Error during XBEE_Set_CoordinatorEnabledStatus  Request", "XBEE Comunication")
                 End If
             Else
-                If (Not m_CInterface.XBEEInterface.XBEE_Set_CoordinatorEnabledStatus(CXBEECommPort.t_CoordinatorEnable.Set_EndDevice, 1000)) Then
+                If (Not m_CInterface.XBEEInterface.XBEE_Set_CoordinatorEnabledStatus(CWSL868CommPort.t_CoordinatorEnable.Set_EndDevice, 1000)) Then
                     MessageBox.Show("Error during XBEE_Set_CoordinatorEnabledStatus  Request", "XBEE Comunication")
                 End If
             End If
