@@ -12,6 +12,7 @@ Public Class CDevice
     Public Enum brand As Integer
         TORLATRA = 0
         PELREVAN = 1
+        SAVE_ENERGY = 2
     End Enum
     ''' <summary>
     ''' These are shared fields, not constants. Changing one changes both the output of

@@ -13,7 +13,7 @@ Public Class CFunctions
             ReDim tcPacket(9 + u8DataLen + 1)
 
             tcPacket(0) = u8ID
-            ObriNix.SEUTILS.CUtils.ConvertUint16ToBytes(u16SeqCntr, tcPacket(2), tcPacket(1))
+            SEUTILS.CUtils.ConvertUint16ToBytes(u16SeqCntr, tcPacket(2), tcPacket(1))
             If (boCalcLen = True) Then
                 ' More than 245 data bytes cannot fit in a Byte, so this throws OverflowException
                 ' and the function returns False.
@@ -23,8 +23,8 @@ Public Class CFunctions
                 tcPacket(3) = u8PacketLen
             End If
 
-            ObriNix.SEUTILS.CUtils.ConvertUint16ToBytes(SrcNodeId, tcPacket(5), tcPacket(4))
-            ObriNix.SEUTILS.CUtils.ConvertUint16ToBytes(DestNodeId, tcPacket(7), tcPacket(6))
+            SEUTILS.CUtils.ConvertUint16ToBytes(SrcNodeId, tcPacket(5), tcPacket(4))
+            SEUTILS.CUtils.ConvertUint16ToBytes(DestNodeId, tcPacket(7), tcPacket(6))
             tcPacket(8) = TCtypeSubType
             If (u8DataLen > 0) Then
                 For i = 0 To databuff.GetUpperBound(0)

@@ -1,6 +1,10 @@
 Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
 
 
+Public Sub New(ByVal payload() As Byte, ByVal AESKeyMBUS As String)
+        MyBase.New(payload, AESKeyMBUS)
+    End Sub
+
 #Region " Member variables "
     Private m_NID As UInt16
     Private m_PAN As Byte

@@ -588,7 +588,7 @@ Partial Public Class CInterfaces
     ''' <summary>
     ''' Always logs as a plain message, with no TMTC flag and no payload.
     ''' </summary>
-    Private Sub ConsoleMessage(ByVal message As String, ByVal boMsgBox As Boolean, ByRef lbl As Label)
+    Private Sub ConsoleMessage(ByVal message As String, ByVal boMsgBox As Boolean, Optional ByRef lbl As Label = Nothing)
         ConsoleMessage_Function = New ConsoleMessage_Delegate(AddressOf ConsoleMessage_Implementation)
         ConsoleMessage_Function.Invoke(message, boMsgBox, lbl)
     End Sub

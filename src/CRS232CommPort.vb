@@ -471,6 +471,39 @@ Partial Public Class CRS232CommPort
         End Try
 
     End Sub
+    ''' <summary>
+    ''' Receive side of CInterfaces.HDLCSendPacket1, one byte at a time: 7E starts a frame, 7D
+    ''' makes the next byte its XOR with 20, and 7F ends it. raw then holds address, control,
+    ''' information and CRC, and ushortCRC16Calc is the CRC16 (init FFFF) of all but the CRC.
+    ''' </summary>
+    Private Sub HDLCReceive(ByVal b As Byte)
+        If b = HDLC.HDLC_START_FLAG Then
+            shdlcPacket = New HDLC(0)
+            ushortIdxBuffer = 0
+            boolRXStartFrame = True
+            boolCEO = False
+        ElseIf Not boolRXStartFrame Then
+            Exit Sub
+        ElseIf b = HDLC.HDLC_STOP_FLAG Then
+            boolRXStartFrame = False
+            ' Address, control and CRC take six bytes; anything shorter is no frame.
+            If ushortIdxBuffer < 6 Then Exit Sub
+            shdlcPacket.ushortLenInfo = CUShort(ushortIdxBuffer - 6)
+            Dim uintCRC As UInt32 = uintCRC16Init
+            ushortCRC16 = CRC16.crc16(shdlcPacket.raw, CUInt(ushortIdxBuffer - 2), uintCRC)
+            shdlcPacket.ushortCRC16Calc = ushortCRC16
+            ProcessHDLCPacket(shdlcPacket)
+        ElseIf b = HDLC.HDLC_CEO Then
+            boolCEO = True
+        Else
+            If boolCEO Then b = b Xor CByte(&H20)
+            boolCEO = False
+            ReDim Preserve shdlcPacket.raw(ushortIdxBuffer)
+            shdlcPacket.raw(ushortIdxBuffer) = b
+            ushortIdxBuffer += 1
+        End If
+    End Sub
+
     Private Function ProcessHDLCPacket(ByVal shdlcPacket As HDLC) As Boolean
         Try
             RaiseEvent onRS232IFEventHDLC(shdlcPacket)

@@ -1,4 +1,4 @@
-Imports CInterfaces
+Imports ObriNix.CInterfaces
 Imports SEUTILS
 Imports System.Windows.Forms
 
@@ -46,6 +46,7 @@ Public Class CTMTC
         ''' </summary>
         TM_MBUS_COMPLETE = &H44
         TM_MBUS_COMPLETE_2 = &H46
+        TM_LOST_ACTIONS = &H10
 
     End Enum
 
@@ -609,7 +610,7 @@ Public Class CTMTC
             ' returns False.
             tmPacket(9) = CByte(Year(CurrentDateTime) - 2000)
             tmPacket(10) = CByte(Month(CurrentDateTime))
-            tmPacket(11) = CByte(Day(CurrentDateTime))
+            tmPacket(11) = CByte(DateAndTime.Day(CurrentDateTime))
             tmPacket(12) = CByte(Hour(CurrentDateTime))
             tmPacket(13) = CByte(Minute(CurrentDateTime))
             tmPacket(14) = CByte(Second(CurrentDateTime))
@@ -737,6 +738,16 @@ Public Class CTMTC
     ''' <history>
     ''' 25/02/2019 Creata x gestione Telemetrie in Out à Coda con ordine Fifo
     ''' </history>
+    ''' <summary>
+    ''' The TC type/subtype name, or its hex value (e.g. an HDLC control word) when it has none.
+    ''' </summary>
+    Public Shared Function ConvertTypeSubTypeToString(ByVal u16TypeSubtype As UInt16) As String
+        If u16TypeSubtype <= Byte.MaxValue AndAlso [Enum].IsDefined(GetType(t_TMTC_TC_TypeSubType), CByte(u16TypeSubtype)) Then
+            Return CType(CByte(u16TypeSubtype), t_TMTC_TC_TypeSubType).ToString
+        End If
+        Return "0x" & u16TypeSubtype.ToString("X4")
+    End Function
+
     Public Shared Function GetTM_SrcTCInfo(ByVal tmtcPacket As Byte(),
                                            ByRef u16SrcSeqCntr As UShort,
                                            ByRef TypeSubtype As Byte) As Boolean
