@@ -291,6 +291,7 @@ Public Class CBITxxRMCommPort
                 .ReadTimeout = ReadTimeoutMS
             End With
             serialPort.Open()
+            MonoSerial.WatchDataReceived(serialPort)
             TraceLog(CLogManager.e_MESSAGE_LEVEL.NOTICE, CLogManager.e_MESSAGE_TYPE.USER, serialPort.PortName & " connected.")
             Return True
         Catch ex As Exception

@@ -244,6 +244,7 @@ Public Class CGSMCommPort
 			End With
 
 			serialPort.Open()
+			MonoSerial.WatchDataReceived(serialPort)
 			TraceLog(e_MESSAGE_LEVEL.Normal, e_MESSAGE_TYPE.UserAlert, serialPort.PortName + " connected.")
 			Return True
 		Catch ex As Exception

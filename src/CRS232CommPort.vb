@@ -263,6 +263,7 @@ Partial Public Class CRS232CommPort
             End With
 
             serialPort.Open()
+            MonoSerial.WatchDataReceived(serialPort)
             TraceLog(e_MESSAGE_LEVEL.USER, e_MESSAGE_TYPE.USER, serialPort.PortName + " connected.")
 
             Return True

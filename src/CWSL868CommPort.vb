@@ -786,6 +786,7 @@ Public Class CWSL868CommPort
             ' Catch and returns False without a message.
             Try
                 serialPort.Open()
+                MonoSerial.WatchDataReceived(serialPort)
             Catch UA As UnauthorizedAccessException
                 m_CTraceLog.TraceException(UA, boShowMessage)
                 Return False

@@ -1,0 +1,43 @@
+Imports System.IO.Ports
+Imports System.Reflection
+Imports System.Threading
+
+''' <summary>
+''' Mono on Linux never raises SerialPort.DataReceived, the only way the drivers receive. Under Mono
+''' a background thread polls the open port and raises the real event through Mono's internal
+''' OnDataReceived whenever new bytes are waiting, so the drivers' handlers run unchanged.
+''' </summary>
+Public Module MonoSerial
+
+    Public Sub WatchDataReceived(ByVal port As SerialPort)
+        If Type.GetType("Mono.Runtime") Is Nothing Then Exit Sub
+        Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Dim raise = GetType(SerialPort).GetMethod("OnDataReceived", flags, Nothing, New Type() {GetType(SerialDataReceivedEventArgs)}, Nothing)
+        Dim args = Activator.CreateInstance(GetType(SerialDataReceivedEventArgs), flags, Nothing, New Object() {SerialData.Chars}, Nothing)
+        Dim watcher As New Thread(
+            Sub()
+                ' Bytes a handler leaves for later are raised again only when more arrive.
+                Dim iLeft As Integer = 0
+                Try
+                    While port.IsOpen
+                        Dim iPending = port.BytesToRead
+                        If iPending > 0 And iPending <> iLeft Then
+                            Try
+                                raise.Invoke(port, New Object() {args})
+                            Catch ex As TargetInvocationException
+                                ' A handler's own fault; the next bytes are raised as usual.
+                            End Try
+                            iLeft = port.BytesToRead
+                        Else
+                            If iPending = 0 Then iLeft = 0
+                            Thread.Sleep(5)
+                        End If
+                    End While
+                Catch ex As Exception
+                    ' The port was closed while it was polled.
+                End Try
+            End Sub) With {.IsBackground = True}
+        watcher.Start()
+    End Sub
+
+End Module
