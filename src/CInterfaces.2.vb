@@ -417,6 +417,10 @@ Partial Public Class CInterfaces
                 Else
                     m_CurrentConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.WSL868_FAILED
                 End If
+            Case CInterfaces.t_INTERFACE_PORT.XBEE
+                m_CurrentConnectionStatus = If(XBEEInterface.ClosePort(), CInterfaces.t_CINTERFACE_CONNECTION_STATUS.CONNECTION_CLOSED, CInterfaces.t_CINTERFACE_CONNECTION_STATUS.XBEE_CLOSE_FAILED)
+            Case CInterfaces.t_INTERFACE_PORT.BITxxRM
+                m_CurrentConnectionStatus = If(BITxxRMInterface.ClosePort(), CInterfaces.t_CINTERFACE_CONNECTION_STATUS.CONNECTION_CLOSED, CInterfaces.t_CINTERFACE_CONNECTION_STATUS.BITxxRM_CLOSE_FAILED)
             Case Else
                 Return False
         End Select
@@ -524,6 +528,12 @@ Partial Public Class CInterfaces
             Case CInterfaces.t_INTERFACE_PORT.WSL868
 
                 boOpenConnectionResult = WSL868ConnectionOpen()
+
+            Case CInterfaces.t_INTERFACE_PORT.XBEE
+                boOpenConnectionResult = XbeeConnectionOpen()
+
+            Case CInterfaces.t_INTERFACE_PORT.BITxxRM
+                boOpenConnectionResult = BITxxRMConnectionOpen()
 
             Case CInterfaces.t_INTERFACE_PORT.UNKNOWN
                 Windows.Forms.MessageBox.Show("Invalid Interface")

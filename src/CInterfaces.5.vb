@@ -519,13 +519,15 @@ Partial Public Class CInterfaces
     End Function
 
     ''' <summary>
-    ''' GSM only. RS232 and WSL868 return False without a message, and RcvATResponse is left as
-    ''' passed in.
+    ''' GSM and BITxxRM. RS232 and WSL868 return False without a message, and RcvATResponse is left
+    ''' as passed in.
     ''' </summary>
     Public Function SendATcmdWaitResponse(ByVal ATstring As String, ByRef RcvATResponse As String, ByVal Timeout As Integer, ByVal boCheckResponse As Boolean, ByVal strCheckAtResp As String) As Boolean
         Select Case CurrentInterface
             Case t_INTERFACE_PORT.GSM
                 Return GSMInterface.SendATcmdWaitResponse(ATstring, RcvATResponse, Timeout, boCheckResponse, strCheckAtResp)
+            Case t_INTERFACE_PORT.BITxxRM
+                Return BITxxRMInterface.SendATcmdWaitResponse(ATstring, RcvATResponse, Timeout, boCheckResponse, strCheckAtResp)
             Case t_INTERFACE_PORT.RS232
                 Return False
             Case t_INTERFACE_PORT.WSL868

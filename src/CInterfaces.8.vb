@@ -4,14 +4,17 @@ Imports SEUTILS.DateAndTime
 Partial Public Class CInterfaces
 
     ''' <summary>
-    ''' These explicit byte values skip 1 and 4. Renumbering them changes the byte each port is
-    ''' represented by.
+    ''' Renumbering these explicit byte values changes the byte each port is represented by.
+    ''' NONE_USB is the plain serial port, no USB dongle: the RS232 type.
     ''' </summary>
     Public Enum t_INTERFACE_PORT As Byte
         UNKNOWN = 0
+        XBEE = 1
         GSM = 2
         RS232 = 3
+        BITxxRM = 4
         WSL868 = 5
+        NONE_USB = RS232
     End Enum
 
     ''' <summary>

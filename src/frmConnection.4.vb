@@ -914,8 +914,7 @@ Partial Public Class frmConnection
 
         Cursor.Current = Cursors.WaitCursor
 
-        ' Only RS232, GSM and WSL868 set an interface and a mode here. Any other selection is
-        ' recorded as UNKNOWN.
+        ' With no interface radio checked the selection is recorded as UNKNOWN.
         If rdbInterfaceRS232.Checked Then
             m_CInterface.CurrentInterface = CInterfaces.t_INTERFACE_PORT.RS232
             m_CInterface.CurrentMode = CInterfaces.t_INTERFACE_MODE.MODE_TX
@@ -924,6 +923,12 @@ Partial Public Class frmConnection
             m_CInterface.CurrentMode = CInterfaces.t_INTERFACE_MODE.MODE_TX
         ElseIf rdbInterfaceWSL868.Checked Then
             m_CInterface.CurrentInterface = CInterfaces.t_INTERFACE_PORT.WSL868
+            m_CInterface.CurrentMode = CInterfaces.t_INTERFACE_MODE.MODE_TX
+        ElseIf rdbInterfaceXBEE.Checked Then
+            m_CInterface.CurrentInterface = CInterfaces.t_INTERFACE_PORT.XBEE
+            m_CInterface.CurrentMode = If(rdbXBEE_AddressMode16BIT.Checked, CInterfaces.t_INTERFACE_MODE.XBEE_TX16, CInterfaces.t_INTERFACE_MODE.XBEE_TX64)
+        ElseIf rdbInterfaceBITxxRM.Checked Then
+            m_CInterface.CurrentInterface = CInterfaces.t_INTERFACE_PORT.BITxxRM
             m_CInterface.CurrentMode = CInterfaces.t_INTERFACE_MODE.MODE_TX
         Else
             m_CInterface.CurrentInterface = CInterfaces.t_INTERFACE_PORT.UNKNOWN
