@@ -161,11 +161,12 @@ Public Class CXBEECommPort
                 .DataBits = DEFAULT_DATABIT
                 .StopBits = StopBits
                 .Handshake = Handshake
-                .ReceivedBytesThreshold = 1
                 .WriteTimeout = 1500
                 .ReadTimeout = 1000
             End With
             serialPort.Open()
+            ' Whatever the cable held from before is not an answer to this session.
+            serialPort.DiscardInBuffer()
             MonoSerial.WatchDataReceived(serialPort)
             TraceLog(SEUTILS.CLogManager.e_MESSAGE_LEVEL.INFO, SEUTILS.CLogManager.e_MESSAGE_TYPE.USER_MESSAGE, serialPort.PortName & " connected.")
             Return True
