@@ -420,6 +420,7 @@ Public Class frmConfigureWorTelecommand
         chkClearFailure.Checked = m_boClearFailure
         chkResetBatteryChargeLevel.Checked = m_boResetBatteryCharge
         chkSetFailureMask.Checked = m_boInvalidFailureMask
+        chkSetFailureMaskOnDisplay.Checked = m_boInvalidFailureMaskOnDisplay
         txtFailureMaskValue.Text = "0x" & m_u16InvalidFailureMaskValue.ToString("X4")
         txtResponsePowerLevel.Text = m_u8ResponsePL.ToString
 
@@ -442,6 +443,61 @@ Public Class frmConfigureWorTelecommand
         txtUpdateRTCC_ForceTimeStampSECS.Text = m_daUpdateRTCC_ForceTimestamp.Second.ToString
 
     End Sub
+
+    ''' <summary>
+    ''' The reverse of Load: every control is parsed back into its property. The first bad value
+    ''' gives a message and False, so the dialog stays open.
+    ''' </summary>
+    Private Function UpdateValues() As Boolean
+        ' The Integer properties are parsed through locals of the converters' types.
+        Dim u16PreambleDuration, u16DelayBetweenDevices As UInt16
+        Dim u8PowerLevel As Byte
+
+        If Not ConvertString2Uint16(txtWSL868_WakeupTime.Text, u16PreambleDuration) Then Return InvalidValue("Wakeup Time")
+        If Not ConvertStringToByteValue(txtWSL868_PowerAmplitude.Text, u8PowerLevel) Then Return InvalidValue("Power Level")
+        If Not ConvertString2NodeId(txtWOR_DestAddr.Text, m_u16TcDestAddr) Then Return InvalidValue("Destination Address")
+        If Not ConvertString2NodeId(txtWSL868NID.Text, m_RadioBaseID) Then Return InvalidValue("Base NodeID")
+        If Not ConvertString2Uint16(txtWOR_DelayBetweenDevices.Text, u16DelayBetweenDevices) Then Return InvalidValue("Delay Between Devices")
+        If Not ConvertString2NodeId(txtWOR_StartOffset.Text, m_TcDeviceAddressStartOffset) Then Return InvalidValue("Start Offset")
+        If Not ConvertString2NodeId(txtWOR_EndOffset.Text, m_TcDeviceAddressEndOffset) Then Return InvalidValue("End Offset")
+        If Not ConvertStringToByteValue(txtCH.Text, m_RadioChannel) Then Return InvalidValue("Channel")
+        If Not ConvertStringToByteValue(txtPanID.Text, m_RadioNetworkAddress) Then Return InvalidValue("PanID")
+        If Not ConvertString2NodeId(txtWakeupNID.Text, m_WakeupOnNID) Then Return InvalidValue("Wakeup NodeID")
+        If Not ConvertString2Uint16(txtFailureMaskValue.Text, m_u16InvalidFailureMaskValue) Then Return InvalidValue("Failure Mask")
+        If Not ConvertStringToByteValue(txtResponsePowerLevel.Text, m_u8ResponsePL) Then Return InvalidValue("Response Power Level")
+        If Not ConvertStringToByteValue(txtNewCH.Text, m_NewRadioCH) Then Return InvalidValue("New Channel")
+        If Not ConvertStringToByteValue(txtNewNA.Text, m_NewRadioNA) Then Return InvalidValue("New PanID")
+        ' The date parts are decimal, as Load shows them.
+        If Not DateTime.TryParseExact(String.Join(" ", txtUpdateRTCC_ForceTimeStampYEAR.Text, txtUpdateRTCC_ForceTimeStampMONTH.Text, txtUpdateRTCC_ForceTimeStampDAY.Text, _
+                                                  txtUpdateRTCC_ForceTimeStampHOURS.Text, txtUpdateRTCC_ForceTimeStampMINS.Text, txtUpdateRTCC_ForceTimeStampSECS.Text), _
+                                      "yyyy M d H m s", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, m_daUpdateRTCC_ForceTimestamp) Then Return InvalidValue("Date")
+
+        m_PreambleDuration = u16PreambleDuration
+        m_RadioPowerLevel = u8PowerLevel
+        m_TcDelayBetweenDevices = u16DelayBetweenDevices
+        m_BuildingPassword = txtBuilingPassword.Text
+        If rdbWORuseNodeID.Checked Then m_WakeupMode = CDevice868.e_TC_WAKEUP_FROM_WOR_TYPE.USE_NODEID
+        If rdbWORuseSerial.Checked Then m_WakeupMode = CDevice868.e_TC_WAKEUP_FROM_WOR_TYPE.USE_SERIAL
+        If rdbWORuseBroadCast.Checked Then m_WakeupMode = CDevice868.e_TC_WAKEUP_FROM_WOR_TYPE.USE_SYNCH_DELAY
+        m_WakeupOnSN = txtWakeupSerialNumber.Text
+        m_boActivateTamperProtection = chkActivateAntiTampering.Checked
+        m_boWriteBuildingPassword = chkWriteBuildingPassword.Checked
+        m_boClearFailure = chkClearFailure.Checked
+        m_boResetBatteryCharge = chkResetBatteryChargeLevel.Checked
+        m_boInvalidFailureMask = chkSetFailureMask.Checked
+        m_boInvalidFailureMaskOnDisplay = chkSetFailureMaskOnDisplay.Checked
+        m_NewRadioPassword = txtNewPASSOWORD.Text
+        m_boUpdateRadioConfig = chkUpdateRadioConfiguration.Checked
+        m_boUpdateRTCC = chkUpdateRTCC.Checked
+        m_boUpdateRTCC_SyncHistoryCalendar = chkUpdateRTCCSyncCalendar.Checked
+        m_boUpdateRTCC_ForceUpdateDate = chkUpdateRTCC_ForceTimeStamp.Checked
+        Return True
+    End Function
+
+    Private Function InvalidValue(ByVal name As String) As Boolean
+        MessageBox.Show("Invalid " & name & " Value", m_strModuleInfo)
+        Return False
+    End Function
 
     ''' <summary>
     ''' The interface passed here is used without a Nothing check by the four transceiver buttons,

@@ -178,6 +178,38 @@ Partial Public Class frmConnection
 
 
     End Sub
+
+    ''' <summary>
+    ''' The folder that holds the session logs, made if missing. It has no trailing backslash,
+    ''' since Load appends "\log_...".
+    ''' </summary>
+    Private Function GetArchiveDirectory() As String
+        Dim strDir As String = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "ObriNix", "Archive")
+        System.IO.Directory.CreateDirectory(strDir)
+        Return strDir
+    End Function
+
+    ''' <summary>
+    ''' Shows a message in up to three places. The label is updated only if one is given, the trace
+    ''' log is written only if the interface and its logger both exist, and a message box appears
+    ''' only when boMsgBox is True.
+    ''' </summary>
+    Private Sub ConsoleMessage(ByVal message As String, ByVal boMsgBox As Boolean, ByRef lbl As Label, Optional ByVal boIsTMTCPacket As Boolean = False, Optional ByVal au8Payload() As Byte = Nothing)
+        If Not IsNothing(lbl) Then
+            lbl.Visible = True
+            lbl.Text = message
+            lbl.Refresh()
+        End If
+
+        If Not IsNothing(m_CInterface) AndAlso Not IsNothing(m_CInterface.TraceLogger) Then
+            m_CInterface.TraceLogger.TraceLogMessage(Now(), m_CInterface.CommPortName & " " & m_CInterface.CurrentInterface.ToString, message, Drawing.Color.Black, False, Drawing.Color.White, 0, boIsTMTCPacket, au8Payload)
+        End If
+
+        If boMsgBox Then
+            MessageBox.Show(message, m_strModuleInfo)
+        End If
+
+    End Sub
     Private Sub onGenericRXString(ByVal message As String)
         ' Each message is appended on its own line. The box is never cleared here, so its text
         ' grows for the whole session.
@@ -195,7 +227,7 @@ Partial Public Class frmConnection
 
     End Sub
 
-    Private Sub rdbXBEE_AddressMode16BIT_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdbXBEE_AddressMode16BIT.Click
+    Private Sub rdbXBEE_AddressMode16BIT_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdbXBEE_AddressMode16BIT.Click, rdbXBEE_AddressMode16BIT.CheckedChanged
 
         If (rdbXBEE_AddressMode16BIT.Checked) Then
             m_CInterface.CurrentMode = CInterfaces.t_INTERFACE_MODE.XBEE_TX16

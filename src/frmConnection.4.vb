@@ -792,6 +792,115 @@ Partial Public Class frmConnection
 
     End Sub
 
+    ''' <summary>
+    ''' True when a WSL868 dongle is open; otherwise a message, and False.
+    ''' </summary>
+    Private Function WSL868IsOpen() As Boolean
+        If (m_CInterface.IsConnetted And m_CInterface.CurrentInterface = CInterfaces.t_INTERFACE_PORT.WSL868) Then Return True
+        MessageBox.Show("Selected an unsupported interface", m_strModuleInfo)
+        Return False
+    End Function
+
+    Private Sub Button47_Click(ByVal sender As System.Object, _
+                           ByVal e As System.EventArgs) Handles Button47.Click
+
+        Dim lst(10) As UInt16
+        Dim txtCounters() As TextBox = {txtCounter01, txtCounter02, txtCounter03, txtCounter04, txtCounter05, _
+                                        txtCounter06, txtCounter07, txtCounter08, txtCounter09, txtCounter10}
+
+        If Not WSL868IsOpen() Then Exit Sub
+
+        If Not (m_CInterface.WSL868Interface.WSL868_GetKeyCounters(lst)) Then
+            MessageBox.Show("Errors during Reading of WSL868 Key Counters")
+            Exit Sub
+        End If
+
+        ' The list is as long as the reply. Counter KEY_INSTALLATION_COUNTER (0) goes into
+        ' txtCounter01; boxes past the end of the list are blanked.
+        For i As Integer = 0 To txtCounters.Length - 1
+            If (CInterfaces.KEY_INSTALLATION_COUNTER + i < lst.Length) Then
+                txtCounters(i).Text = lst(CInterfaces.KEY_INSTALLATION_COUNTER + i).ToString
+            Else
+                txtCounters(i).Text = ""
+            End If
+        Next
+
+    End Sub
+
+    Private Sub buttWriteCounters_Click(ByVal sender As System.Object, _
+                           ByVal e As System.EventArgs) Handles buttWriteCounters.Click
+
+        Dim nCntrIdx As Byte
+
+        If Not CUtils.ConvertStringToByteValue(Me.txtWriteCntrIdx.Text, nCntrIdx) Then
+            MessageBox.Show("Invalid Counter Index")
+            Exit Sub
+        End If
+
+        If Not WSL868IsOpen() Then Exit Sub
+
+        ' The dongle cannot write a counter value: KC with an index increments that counter.
+        If (m_CInterface.WSL868_IncrementCounter(nCntrIdx, True) <> CInterfaces.e_INTERFACE_RESPONSE.SUCCESS) Then
+            MessageBox.Show("Errors during Writing of WSL868 Key Counters")
+            Exit Sub
+        End If
+
+        Call Button47_Click(sender, e)
+
+    End Sub
+
+    Private Sub buttGenerate_Click(ByVal sender As System.Object, _
+                           ByVal e As System.EventArgs) Handles buttGenerate.Click
+
+        ' The text written is the login followed by the password, as typed. The dongle gets one
+        ' byte per character and takes at most 61.
+        Me.txtSuperUserLoginOut.Text = Me.txtSuperUserLogin1.Text & Me.txtSuperUserPassword1.Text
+        Me.lblNumOfByteLogin.Text = Me.txtSuperUserLoginOut.Text.Length.ToString
+
+    End Sub
+
+    Private Sub buttWriteSuperUserPassword_Click(ByVal sender As System.Object, _
+                           ByVal e As System.EventArgs) Handles buttWriteSuperUserPassword.Click
+
+        If (Me.txtSuperUserLoginOut.Text.Length = 0) Or (Me.txtSuperUserLoginOut.Text.Length > 61) Then
+            MessageBox.Show("Invalid Lenght of Super User Password (1 to 61 bytes)", "Write Super User Password")
+            Exit Sub
+        End If
+
+        If Not WSL868IsOpen() Then Exit Sub
+
+        If Not (m_CInterface.WSL868Interface.WSL868_SetSuperUserPassword(Me.txtSuperUserLoginOut.Text)) Then
+            MessageBox.Show("Errors during Writing of WSL868 Info")
+            Exit Sub
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Button43 checks the text written by buttWriteSuperUserPassword; buttCheckSuperUserPassword
+    ''' checks the password box. The answer goes to lblStatus.
+    ''' </summary>
+    Private Sub buttCheckSuperUserPassword_Click(ByVal sender As System.Object, _
+                           ByVal e As System.EventArgs) Handles buttCheckSuperUserPassword.Click, Button43.Click
+
+        Dim boRadioEnabled As Boolean
+        Dim strPassword As String = If(sender Is Button43, Me.txtSuperUserLoginOut.Text, Me.txtSuperUserPassword1.Text)
+
+        If Not WSL868IsOpen() Then Exit Sub
+
+        If Not (m_CInterface.WSL868Interface.WSL868_CheckSuperUserPassword(strPassword, boRadioEnabled)) Then
+            MessageBox.Show("Errors during Reading of WSL868 Info")
+            Exit Sub
+        End If
+
+        If boRadioEnabled Then
+            ConsoleMessage("Super User Password OK: radio enabled", False, lblStatus)
+        Else
+            ConsoleMessage("Super User Password not accepted: radio disabled", False, lblStatus)
+        End If
+
+    End Sub
+
 #End Region
 
 #Region "Interface RBT event"
@@ -993,6 +1102,27 @@ Partial Public Class frmConnection
         RefreshPannel(m_CInterface)
 
         Cursor.Current = Cursors.Default
+
+    End Sub
+
+    Private Sub tsbuttCloseConnection_Click(ByVal sender As System.Object, _
+                                            ByVal e As System.EventArgs) Handles tsbuttCloseConnection.Click
+
+        ' CloseConnection returns True even when the close fails; RefreshPannel shows the
+        ' resulting ConnectionStatus.
+        If (m_CInterface.IsConnetted) Then
+            Call m_CInterface.CloseConnection()
+        End If
+        lblCommandMode.Text = ""
+        lblFwVersion.Text = ""
+        RefreshPannel(m_CInterface)
+
+    End Sub
+
+    Private Sub tsbuttRefreshConnections_Click(ByVal sender As System.Object, _
+                                               ByVal e As System.EventArgs) Handles tsbuttRefreshConnections.Click
+
+        CInterfaces.RefreshConnectionsPannel(m_boForceInterface, m_ForcedInterface, CInterfaces.t_INTERFACE_PORT.NONE_USB, m_ComList, cboInterfaceList, "", False, False)
 
     End Sub
 
