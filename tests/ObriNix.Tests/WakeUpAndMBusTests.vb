@@ -1,0 +1,61 @@
+Imports System.Security.Cryptography
+Imports ObriNix
+
+Public Class WakeUpAndMBusTests
+
+    ' MAD water meter, CI 7A short telegram (status 20h), plain: unit 13h (litres), value 1000 L.
+    Private Shared ReadOnly MadHeader() As Byte = {&H20, &H44, &HC5, &H14, &H78, &H56, &H34, &H12, &H1, &H7, &H7A, &H2A, &H20, &H0, &H0}
+    Private Shared ReadOnly MadData() As Byte = {&H2F, &H2F, 0, 0, 0, 0, 0, 0, &H4, &H13, &HE8, &H3, 0, 0, 0, 0, 0, 0}
+
+    <Fact>
+    Public Sub MadTelegram_PlainIsDecodedToItsVolume()
+        Dim packet As New CMBusPacket(MadHeader.Concat(MadData).ToArray(), "")
+        Dim values As New SortedList(Of Date, Double)
+        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.OK, packet.ReadMeasures(values))
+        Assert.Equal(1.0, values(Today))
+    End Sub
+
+    <Fact>
+    Public Sub HcaTelegram_PlainIsDecodedToItsReadings()
+        Dim block(63) As Byte
+        For i = 0 To 63 : block(i) = &HFF : Next
+        Dim fields As Byte()() = {New Byte() {&H2F, &H2F, &H2, &H6E, &HF4, &H1, 0, 0, &HF, &H33, 0, 0, &H90, &H1, 3},   ' today 500, 15.03.2024 400
+                                  New Byte() {&H60, &HE8, &HA7, &H80, &HE0, &H1}}                                      ' 20.03.2024 10:30, day before 480
+        fields(0).CopyTo(block, 0) : fields(1).CopyTo(block, 15)
+        block(58) = 0 : block(59) = 0 : block(60) = 87
+        Dim header() As Byte = {&H4E, &H44, &HB2, &H40, &H11, &H22, &H33, &H44, &H1, &H8, &H7A, &H10, &H0, &H0, &H0}
+        Dim hca As New CHcaOmsWMbus(header.Concat(block).ToArray(), "")
+        Dim values As New SortedList(Of Date, CHcaOmsWMbus.CHCAMeasures)
+        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.OK, hca.ReadMeasures(values))
+        Assert.Equal(3, values.Count)
+        Assert.Equal(500US, values(Today).UR)
+        Assert.Equal(400US, values(New Date(2024, 3, 15)).UR)
+        Assert.Equal(480US, values(New Date(2024, 3, 19, 10, 30, 0)).UR)
+        Assert.Equal(CByte(87), values.Last.Value.Battery)
+    End Sub
+
+    <Fact>
+    Public Sub MadTelegram_EncryptedIsDecodedWithTheRightKey_AndRefusedWithAWrongOne()
+        Dim key() As Byte = Enumerable.Range(1, 16).Select(Function(i) CByte(i * 7)).ToArray()
+        Dim header() As Byte = MadHeader.Clone()
+        header(0) = 46 : header(13) = &H20 : header(14) = &H5        ' 2 blocks of 16, AES-128 mode 5
+        Dim plain(31) As Byte
+        For i = 0 To 31 : plain(i) = &H2F : Next
+        MadData.CopyTo(plain, 0)
+        Dim iv() As Byte = header.Skip(2).Take(8).Concat(Enumerable.Repeat(header(11), 8)).ToArray()
+        Dim encrypted() As Byte
+        Using aes As Aes = Aes.Create()
+            aes.Padding = PaddingMode.None
+            encrypted = aes.CreateEncryptor(key, iv).TransformFinalBlock(plain, 0, 32)
+        End Using
+        Dim telegram() As Byte = header.Concat(encrypted).ToArray()
+        Dim values As New SortedList(Of Date, Double)
+
+        Dim packet As New CMBusPacket(telegram, BitConverter.ToString(key).Replace("-", ""))
+        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.OK, packet.ReadMeasures(values))
+        Assert.Equal(1.0, values(Today))
+        packet = New CMBusPacket(telegram, "000102030405060708090A0B0C0D0E0F")
+        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.INVALID_KEY, packet.ReadMeasures(values))
+    End Sub
+
+End Class
