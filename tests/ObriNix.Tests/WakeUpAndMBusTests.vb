@@ -8,14 +8,6 @@ Public Class WakeUpAndMBusTests
     Private Shared ReadOnly MadData() As Byte = {&H2F, &H2F, 0, 0, 0, 0, 0, 0, &H4, &H13, &HE8, &H3, 0, 0, 0, 0, 0, 0}
 
     <Fact>
-    Public Sub MadTelegram_PlainIsDecodedToItsVolume()
-        Dim packet As New CMBusPacket(MadHeader.Concat(MadData).ToArray(), "")
-        Dim values As New SortedList(Of Date, Double)
-        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.OK, packet.ReadMeasures(values))
-        Assert.Equal(1.0, values(Today))
-    End Sub
-
-    <Fact>
     Public Sub HcaTelegram_PlainIsDecodedToItsReadings()
         Dim block(63) As Byte
         For i = 0 To 63 : block(i) = &HFF : Next
@@ -56,6 +48,72 @@ Public Class WakeUpAndMBusTests
         Assert.Equal(1.0, values(Today))
         packet = New CMBusPacket(telegram, "000102030405060708090A0B0C0D0E0F")
         Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.INVALID_KEY, packet.ReadMeasures(values))
+    End Sub
+
+End Class
+
+''' <summary>
+''' Wake-up telecommands through the WSL868 stand-in on /dev/ttyUSB0 (DeviceFixture), answered by the
+''' radio device RD000001, node 1005h, that sleeps behind it (stubs/devices/Wsl868RadioDevice.vb).
+''' </summary>
+<Collection("Devices")>
+Public Class WakeUpTests
+
+    Private Shared Function OpenDongle(Optional port As String = "/dev/ttyUSB0") As CInterfaces
+        Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
+        Dim boxes As New List(Of String)
+        Assert.True(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.WSL868, port, 9600, IO.Ports.Handshake.None, boxes), String.Join("|", boxes))
+        Assert.True(ci.WSL868Interface.WSL868_SetWakeupFromWor(300, 4000))    ' a short WOR preamble keeps the test quick
+        Return ci
+    End Function
+
+    <Fact>
+    Public Sub MadTelegram_ReceivedInMBusMode_IsDecodedToItsVolume()
+        ' /dev/ttyUSB4: the stand-in in M-Bus mode sends the MAD telegram of WakeUpAndMBusTests.
+        Dim ci = OpenDongle("/dev/ttyUSB4")
+        Dim telegram() As Byte = Nothing
+        AddHandler ci.onRxDataPacket, Sub(ch, rx, msg) telegram = rx.stPackage.RFdata
+        CMBusPacket.Set_GLOBAL_MBUS_READINGS_VARIABLE = True
+        Try
+            Dim t = Stopwatch.StartNew()
+            Do While telegram Is Nothing AndAlso t.ElapsedMilliseconds < 5000
+                Application.DoEvents()
+                Threading.Thread.Sleep(10)
+            Loop
+            Dim values As New SortedList(Of Date, Double)
+            Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.OK, New CMBusPacket(telegram, "").ReadMeasures(values))
+            Assert.Equal(1.0, values(Today))
+        Finally
+            CMBusPacket.Set_GLOBAL_MBUS_READINGS_VARIABLE = False
+            ci.CloseConnection()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WakeUpViaBroadcast_IsAnsweredByTheDeviceInTheAddressRange()
+        Dim ci = OpenDongle()
+        Dim lbl As New Label, err As CTMTC.e_TMTC_ERRORCODES
+        Try
+            Assert.True(ci.Execute_WakeUpViaBroadcast(0, &H7FF, 50, 0, 0, 0, False, False, False, False, False, 0, False, "",
+                                                      1, 5, 7, 7, False, "", 0, 0, False, False, Now, err, lbl), lbl.Text)
+            Assert.Equal("Wakeup...OK", lbl.Text)
+        Finally
+            ci.CloseConnection()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WakeUpFromSerialNumber_WakesThatDevice_WhichRefusesOptionsUnderAnotherBuildingPassword()
+        Dim ci = OpenDongle()
+        Dim lbl As New Label
+        Try
+            Assert.True(ci.Execute_WakeUpFromSerialNumber(True, "RD000001", 0, True, True, "BLD00001", False, False, 1, 5, 7, 7, lbl), lbl.Text)
+            Assert.Equal("Wakeup...OK", lbl.Text)
+            Assert.False(ci.Execute_WakeUpFromSerialNumber(True, "RD000001", 0, True, False, "BLD00002", False, False, 1, 5, 7, 7, lbl))
+            Assert.Equal("Wakeup...Failed TMTC_RECEIVED_BAD_TM_RESPONSE", lbl.Text)
+        Finally
+            ci.CloseConnection()
+        End Try
     End Sub
 
 End Class
