@@ -1,0 +1,96 @@
+' Shared by the device stand-ins (Wsl868Device, GsmDevice, BitxxrmDevice, Rs232Device): the device
+' end of a virtual serial cable, i.e. the pty that stubs/cable.sh links at /tmp/ttyNAME.dev, opened
+' as a FileStream. It stands in for the device's UART: a reader thread queues what the PC sends so
+' a device can wait for a byte with a timeout, and each reply goes out in one write.
+Public Class Cable
+    Private m_Stream As System.IO.FileStream
+    Private m_Rx As New System.Collections.Concurrent.BlockingCollection(Of Byte)
+
+    Public Sub New(path As String)
+        m_Stream = New System.IO.FileStream(path, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.ReadWrite, 1)
+        Dim reader As New System.Threading.Thread(AddressOf ReadLoop)
+        reader.IsBackground = True
+        reader.Start()
+    End Sub
+
+    Private Sub ReadLoop()
+        Dim buffer(255) As Byte
+        Dim n As Integer
+        Try
+            Do
+                n = m_Stream.Read(buffer, 0, buffer.Length)
+                For i = 0 To n - 1
+                    m_Rx.Add(buffer(i))
+                Next
+            Loop While n > 0
+        Catch ex As Exception
+            Console.Error.WriteLine("cable: " & ex.Message)
+        End Try
+        m_Rx.CompleteAdding()
+    End Sub
+
+    ''' <summary>Next byte from the PC, or -1 when none came within timeoutMs (-1 waits for ever).
+    ''' Throws EndOfStreamException when the cable is gone.</summary>
+    Public Function ReadByte(Optional timeoutMs As Integer = -1) As Integer
+        Dim b As Byte
+        If m_Rx.TryTake(b, timeoutMs) Then Return b
+        If m_Rx.IsCompleted Then Throw New System.IO.EndOfStreamException("cable closed")
+        Return -1
+    End Function
+
+    ''' <summary>Reads count bytes, each within timeoutMs of the one before; Nothing on a gap.</summary>
+    Public Function ReadBytes(count As Integer, timeoutMs As Integer) As Byte()
+        Dim data(count - 1) As Byte
+        For i = 0 To count - 1
+            Dim b = ReadByte(timeoutMs)
+            If b < 0 Then Return Nothing
+            data(i) = CByte(b)
+        Next
+        Return data
+    End Function
+
+    Public Function Pending() As Boolean
+        Return m_Rx.Count > 0
+    End Function
+
+    Public Sub Write(data() As Byte)
+        m_Stream.Write(data, 0, data.Length)
+        m_Stream.Flush()
+    End Sub
+
+    Public Sub Write(text As String)
+        Write(System.Text.Encoding.ASCII.GetBytes(text))
+    End Sub
+
+    ''' <summary>The TM (PROTOCOLS.md section 2) answering a valid TC, or Nothing when tc is not one:
+    ''' addresses swapped, type/subtype and counter of the TC echoed at [15..17], the TC data as
+    ''' the TM data, dated now, numbered by the device's own counter.</summary>
+    Public Shared Function AnswerTC(tc() As Byte, ByRef tmCounter As UShort) As Byte()
+        If tc Is Nothing OrElse tc.Length < 10 OrElse tc(0) <> &H8 OrElse tc(3) <> tc.Length Then Return Nothing
+        Dim cs As Byte = &HFF
+        For Each b In tc
+            cs = cs Xor b
+        Next
+        If cs <> 0 Then Return Nothing
+        Dim n = tc.Length - 10
+        Dim tm(19 + n - 1) As Byte
+        tmCounter = CUShort((tmCounter + 1) And &HFFFF)
+        Dim t = DateTime.Now
+        tm(0) = &HC
+        tm(1) = CByte(tmCounter And &HFF)
+        tm(2) = CByte(tmCounter >> 8)
+        tm(3) = CByte(tm.Length)
+        tm(4) = tc(6) : tm(5) = tc(7) : tm(6) = tc(4) : tm(7) = tc(5)
+        tm(8) = tc(8)
+        tm(9) = CByte(t.Year - 2000) : tm(10) = CByte(t.Month) : tm(11) = CByte(t.Day)
+        tm(12) = CByte(t.Hour) : tm(13) = CByte(t.Minute) : tm(14) = CByte(t.Second)
+        tm(15) = tc(8) : tm(16) = tc(1) : tm(17) = tc(2)
+        Array.Copy(tc, 9, tm, 18, n)
+        cs = &HFF
+        For i = 0 To tm.Length - 2
+            cs = cs Xor tm(i)
+        Next
+        tm(tm.Length - 1) = cs
+        Return tm
+    End Function
+End Class

@@ -1,0 +1,66 @@
+' Stands in for the GSM modem with its CSD data call as CGSMCommPort and CInterfaces talk to it
+' (PROTOCOLS.md section 4): AT commands ending in CR (LF ignored) answered "\r\nOK\r\n" or
+' "\r\nERROR\r\n" in one burst, echo on until ATE0, AT+CSQ from its own signal value, ATD<number>
+' connects ("\r\nCONNECT 9600\r\n") to a remote that answers each TC with its matching TM, "+++"
+' (no guard time, no reply) returns to command mode and ATH hangs up.
+' Run: mono Devices.exe Gsm /tmp/ttyUSB1.dev
+Public Class GsmDevice
+    Private Shared m_Cable As Cable
+    Private Shared m_Echo As Boolean = True
+    Private Shared m_DataMode As Boolean = False
+    Private Shared m_Signal As Integer = 20
+    Private Shared m_TmCounter As UShort = &H200
+
+    Public Shared Sub Run(path As String, args() As String)
+        m_Cable = New Cable(path)
+        Dim line As String = ""
+        Do
+            Dim b = m_Cable.ReadByte()
+            If m_DataMode Then
+                DataByte(b)
+            ElseIf b = 13 Then
+                CommandLine(line.Trim())
+                line = ""
+            ElseIf b <> 10 Then
+                line &= Chr(b)
+            End If
+        Loop
+    End Sub
+
+    Private Shared Sub CommandLine(cmd As String)
+        Dim echo = If(m_Echo, cmd & vbCr, "")
+        Dim reply = "OK"
+        Select Case True
+            Case cmd = "" : Return
+            Case cmd.ToUpper() = "AT"
+            Case cmd.ToUpper() = "ATE0" : m_Echo = False
+            Case cmd.ToUpper() = "ATE1" : m_Echo = True
+            Case cmd.ToUpper() = "ATH", cmd.ToUpper() = "ATH0"
+            Case cmd.ToUpper() = "AT+CSQ" : reply = "+CSQ: " & m_Signal & ",0" & vbCrLf & vbCrLf & "OK"
+            Case cmd.ToUpper().StartsWith("ATD") AndAlso cmd.Length > 3
+                m_DataMode = True
+                reply = "CONNECT 9600"
+            Case Else : reply = "ERROR"
+        End Select
+        m_Cable.Write(echo & vbCrLf & reply & vbCrLf)
+    End Sub
+
+    ''' <summary>Data mode: "+++" leaves it quietly; a TC (first byte 08) read whole by its length
+    ''' byte gets the remote's TM; anything else is passed on to the remote and lost.</summary>
+    Private Shared Sub DataByte(b As Integer)
+        If b = Asc("+") Then
+            If m_Cable.ReadByte(1000) = Asc("+") AndAlso m_Cable.ReadByte(1000) = Asc("+") Then m_DataMode = False
+        ElseIf b = &H8 Then
+            Dim head = m_Cable.ReadBytes(3, 1000)
+            If head Is Nothing OrElse head(2) < 10 Then Return
+            Dim rest = m_Cable.ReadBytes(head(2) - 4, 1000)
+            If rest Is Nothing Then Return
+            Dim tc(head(2) - 1) As Byte
+            tc(0) = &H8
+            head.CopyTo(tc, 1)
+            rest.CopyTo(tc, 4)
+            Dim tm = Cable.AnswerTC(tc, m_TmCounter)
+            If tm IsNot Nothing Then m_Cable.Write(tm)
+        End If
+    End Sub
+End Class

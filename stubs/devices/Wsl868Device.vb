@@ -1,0 +1,156 @@
+' Stands in for the WSL868 868 MHz USB radio dongle (a plain WSL868: DTF 3,0,0, FW 1.2.0) as
+' CWSL868CommPort talks to it: API frames 7E LEN payload cs (PROTOCOLS.md section 1). Every AT
+' command answers from the dongle's own settings (a value written is read back, KC write increments
+' one key counter, unknown command -> status 2); a TX request gets its TX status, and a TC inside it
+' gets the matching TM back in an RX frame from the addressed node; RS streams RSSI samples until
+' the PC sends anything.
+' Run: mono Devices.exe Wsl868 /tmp/ttyUSB0.dev
+Public Class Wsl868Device
+    Private Shared m_Cable As Cable
+    Private Shared m_Settings As New Dictionary(Of String, Byte())
+    Private Shared m_KeyCounters(10) As UShort
+    Private Shared m_Password As String = ""
+    Private Shared m_TmCounter As UShort = &H100
+
+    Public Shared Sub Run(path As String, args() As String)
+        m_Settings("VR") = New Byte() {1, 2, 0, 2, 3, 0, 0}   ' FW 1.2.0, board 2, DTF 3.0.0 = "WSL868"
+        m_Settings("SN") = System.Text.Encoding.ASCII.GetBytes("WS000042")
+        m_Settings("SF") = {0}
+        m_Settings("ID") = {1}
+        m_Settings("CH") = {5}
+        m_Settings("MY") = {&H34, &H12}
+        m_Settings("PA") = {7}
+        m_Settings("PL") = {64}
+        m_Settings("RF") = {0}
+        m_Settings("CS") = {0}
+        m_Settings("WT") = {&H7C, &H15}                       ' 5500 ms
+        m_Settings("PX") = {0}
+        m_Cable = New Cable(path)
+        Dim payload() As Byte = ReadFrame(m_Cable.ReadByte())
+        Do
+            If payload IsNot Nothing Then Answer(payload)
+            payload = ReadFrame(m_Cable.ReadByte())
+        Loop
+    End Sub
+
+    ''' <summary>Reads one API frame starting with the byte given, returns its payload, or Nothing
+    ''' for a stray byte (such as the "0" the PC writes on close), a gap or a bad checksum.</summary>
+    Private Shared Function ReadFrame(first As Integer) As Byte()
+        If first <> &H7E Then Return Nothing
+        Dim len = m_Cable.ReadBytes(2, 1000)
+        If len Is Nothing Then Return Nothing
+        Dim payload = m_Cable.ReadBytes(len(0) * 256 + len(1) + 1, 1000)
+        If payload Is Nothing Then Return Nothing
+        Dim sum = 0
+        For Each b In payload
+            sum += b
+        Next
+        If (sum And &HFF) <> &HFF Then Return Nothing
+        ReDim Preserve payload(payload.Length - 2)
+        Return payload
+    End Function
+
+    Private Shared Sub SendFrame(ParamArray payload() As Byte)
+        Dim frame(payload.Length + 3) As Byte
+        Dim sum = 0
+        frame(0) = &H7E
+        frame(1) = CByte(payload.Length >> 8)
+        frame(2) = CByte(payload.Length And &HFF)
+        payload.CopyTo(frame, 3)
+        For Each b In payload
+            sum += b
+        Next
+        frame(frame.Length - 1) = CByte(255 - (sum And &HFF))
+        m_Cable.Write(frame)
+    End Sub
+
+    Private Shared Sub Answer(payload() As Byte)
+        Select Case payload(0)
+            Case &H8
+                If payload.Length >= 4 Then AnswerATCommand(payload)
+            Case &H2, &H3, &H4
+                If payload.Length >= 5 Then AnswerTX(payload)
+        End Select
+    End Sub
+
+    ''' <summary>08 fid c1 c2 param -> 88 fid c1 c2 status data.</summary>
+    Private Shared Sub AnswerATCommand(payload() As Byte)
+        Dim fid = payload(1)
+        Dim cmd = Chr(payload(2)) & Chr(payload(3))
+        Dim param(payload.Length - 5) As Byte
+        Array.Copy(payload, 4, param, 0, param.Length)
+        Dim status As Byte = 0
+        Dim data() As Byte = {}
+        Select Case cmd
+            Case "VR"
+                data = m_Settings(cmd)
+            Case "SN", "SF", "ID", "CH", "MY", "PA", "PL", "RF", "CS", "WT", "PX"
+                If param.Length = 0 Then
+                    data = m_Settings(cmd)
+                ElseIf cmd = "SN" AndAlso param.Length <> 8 OrElse cmd <> "SN" AndAlso param.Length <> m_Settings(cmd).Length Then
+                    status = 3
+                ElseIf Not (cmd = "CH" AndAlso param(0) = &H63) Then   ' CH 63h halts transmission, no new channel
+                    m_Settings(cmd) = param
+                End If
+            Case "KC"
+                If param.Length = 0 Then
+                    data = New Byte(m_KeyCounters.Length * 2 - 1) {}
+                    For i = 0 To m_KeyCounters.Length - 1
+                        data(2 * i) = CByte(m_KeyCounters(i) And &HFF)
+                        data(2 * i + 1) = CByte(m_KeyCounters(i) >> 8)
+                    Next
+                ElseIf param(0) < m_KeyCounters.Length Then
+                    m_KeyCounters(param(0)) = CUShort((m_KeyCounters(param(0)) + 1) And &HFFFF)
+                Else
+                    status = 3
+                End If
+            Case "WU"
+                m_Password = System.Text.Encoding.ASCII.GetString(param)
+            Case "RU"
+                data = {If(System.Text.Encoding.ASCII.GetString(param) = m_Password, CByte(1), CByte(0))}
+            Case "WR", "FR"
+            Case "RS"
+                SendFrame(&H88, fid, payload(2), payload(3), 0)
+                StreamRssi()
+                Return
+            Case Else
+                status = 2
+        End Select
+        Dim response(4 + data.Length) As Byte
+        response(0) = &H88 : response(1) = fid : response(2) = payload(2) : response(3) = payload(3)
+        response(4) = status
+        data.CopyTo(response, 5)
+        SendFrame(response)
+    End Sub
+
+    ''' <summary>RSSI logger (PROTOCOLS.md 1.8): after the RS answer, bursts of raw |RSSI| bytes until
+    ''' the PC sends anything; then the line stays quiet a while before that command is answered.</summary>
+    Private Shared Sub StreamRssi()
+        Dim rnd As New Random()
+        Dim burst(63) As Byte
+        Threading.Thread.Sleep(200)
+        Do Until m_Cable.Pending()
+            For i = 0 To burst.Length - 1
+                burst(i) = CByte(60 + rnd.Next(0, 21))    ' -60 .. -80 dBm
+            Next
+            m_Cable.Write(burst)
+            Threading.Thread.Sleep(50)
+        Loop
+        Threading.Thread.Sleep(150)
+    End Sub
+
+    ''' <summary>type fid dst_lo dst_hi options data -> TX status 89 fid 00; a TC in data gets its TM
+    ''' back from the addressed node in an RX frame 81 src_hi src_lo rssi lqi options TM.</summary>
+    Private Shared Sub AnswerTX(payload() As Byte)
+        SendFrame(&H89, payload(1), 0)
+        Dim tc(payload.Length - 6) As Byte
+        Array.Copy(payload, 5, tc, 0, tc.Length)
+        Dim tm = Cable.AnswerTC(tc, m_TmCounter)
+        If tm Is Nothing Then Return
+        Threading.Thread.Sleep(50)
+        Dim rx(5 + tm.Length) As Byte
+        rx(0) = &H81 : rx(1) = payload(3) : rx(2) = payload(2) : rx(3) = 70 : rx(4) = 200 : rx(5) = 0
+        tm.CopyTo(rx, 6)
+        SendFrame(rx)
+    End Sub
+End Class
