@@ -287,7 +287,8 @@ Public Class CBITxxRMCommPort
                 .DataBits = 8 'DataBits
                 .StopBits = StopBits
                 .Handshake = Handshake
-                .ReceivedBytesThreshold = 1
+                ' Mono throws NotImplementedException on this setter; 1 is already its default there.
+                If Type.GetType("Mono.Runtime") Is Nothing Then .ReceivedBytesThreshold = 1
                 .ReadTimeout = ReadTimeoutMS
             End With
             serialPort.Open()

@@ -777,7 +777,8 @@ Public Class CWSL868CommPort
                 .StopBits = StopBits
                 .Handshake = Handshake
                 ' DataReceived is raised as soon as one byte is pending.
-                .ReceivedBytesThreshold = 1
+                ' Mono throws NotImplementedException on this setter; 1 is already its default there.
+                If Type.GetType("Mono.Runtime") Is Nothing Then .ReceivedBytesThreshold = 1
                 .WriteTimeout = 1500
             End With
 
