@@ -11,6 +11,7 @@ Public Class Wsl868Device
     Private Shared m_KeyCounters(10) As UShort
     Private Shared m_Password As String = ""
     Private Shared m_TmCounter As UShort = &H100
+    Private Shared m_Rssi As Integer = 70                      ' received level, -70 dBm
 
     Public Shared Sub Run(path As String, args() As String)
         m_Settings("VR") = New Byte() {1, 2, 0, 2, 3, 0, 0}   ' FW 1.2.0, board 2, DTF 3.0.0 = "WSL868"
@@ -123,18 +124,20 @@ Public Class Wsl868Device
         SendFrame(response)
     End Sub
 
-    ''' <summary>RSSI logger (PROTOCOLS.md 1.8): after the RS answer, bursts of raw |RSSI| bytes until
-    ''' the PC sends anything; then the line stays quiet a while before that command is answered.</summary>
+    ''' <summary>RSSI logger (PROTOCOLS.md 1.8): after the RS answer, raw |RSSI| bytes, 16 every 25 ms (the
+    ''' PC takes at most 17 per DataReceived), until the PC sends anything; then the line stays quiet a
+    ''' while before that command is answered.</summary>
     Private Shared Sub StreamRssi()
-        Dim rnd As New Random()
-        Dim burst(63) As Byte
+        Dim burst(15) As Byte
+        Dim n = 0
         Threading.Thread.Sleep(200)
         Do Until m_Cable.Pending()
             For i = 0 To burst.Length - 1
-                burst(i) = CByte(60 + rnd.Next(0, 21))    ' -60 .. -80 dBm
+                burst(i) = CByte(m_Rssi - 5 + n Mod 11)    ' swings from -65 to -75 dBm
+                n += 1
             Next
             m_Cable.Write(burst)
-            Threading.Thread.Sleep(50)
+            Threading.Thread.Sleep(25)
         Loop
         Threading.Thread.Sleep(150)
     End Sub

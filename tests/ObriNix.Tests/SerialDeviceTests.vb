@@ -37,4 +37,103 @@ Public Class SerialDeviceTests
             ci.CloseConnection()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub Wsl868_DeviceErrorStatus_FailsTheCommandAtOnce()
+        Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
+        Dim boxes As New List(Of String)
+        Try
+            Assert.True(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.WSL868, "/dev/ttyUSB0", 9600, IO.Ports.Handshake.None, boxes))
+            ' The dongle has 11 key counters; it rejects index 20 with a non-zero status.
+            Dim watch = Stopwatch.StartNew()
+            Assert.Equal(CInterfaces.e_INTERFACE_RESPONSE.COMMAND_NOT_SUPPORTED, ci.WSL868_IncrementCounter(20, True))
+            Assert.True(watch.ElapsedMilliseconds < 3000, "answered, not timed out")
+            Assert.Equal(CInterfaces.e_INTERFACE_RESPONSE.SUCCESS, ci.WSL868_IncrementCounter(3, True))
+        Finally
+            ci.CloseConnection()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Wsl868_SilentDevice_OpenTimesOutAndSaysSo()
+        Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
+        Dim boxes As New List(Of String)
+        Try
+            Assert.False(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.WSL868, DeviceFixture.SilentPort, 9600, IO.Ports.Handshake.None, boxes))
+            Assert.Contains(boxes, Function(b) b.Contains("Impossibile comunicare con la chiavetta WSL868"))
+        Finally
+            ci.CloseConnection()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Wsl868_RssiLogger_AveragesStreamedSamples()
+        Dim dongle As New CWSL868
+        Dim entry As New CInterfaces.t_PORT_LIST_ENTRY With {.Number = "/dev/ttyUSB0", .InterfaceType = CInterfaces.t_INTERFACE_PORT.WSL868}
+        dongle.AcquisitionMode = CWSL868.e_ACQUISITION_MODE.MEAN
+        Try
+            Dim boxes As New List(Of String)
+            Assert.True(DeviceFixture.ClosingMessageBoxes(Function() dongle.OpenConnetion(entry), boxes), String.Join("|", boxes))
+            Dim start = Now
+            Assert.True(dongle.EnableForRSSI(), "RS")
+            Dim watch = Stopwatch.StartNew()
+            Do While dongle.GetDataUntilTime(start).Length < 2 AndAlso watch.ElapsedMilliseconds < 5000
+                Application.DoEvents()
+            Loop
+            Dim samples = dongle.GetDataUntilTime(start)
+            Assert.True(samples.Length >= 2, "samples: " & samples.Length)
+            ' The stand-in's samples swing between -65 and -75 dBm around -70.
+            Assert.All(samples, Sub(s) Assert.InRange(s.value, -71.0, -69.0))
+            Assert.True(dongle.StopForRSSI(), "stop")
+        Finally
+            dongle.CloseConnection()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Gsm_OpenDialsTheModem_ThenAnATCommandGetsItsReply()
+        Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
+        Dim boxes As New List(Of String)
+        Dim reply As String = ""
+        Try
+            Assert.True(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.GSM, "/dev/ttyUSB1", 115200, IO.Ports.Handshake.RequestToSend, boxes, "0123456789"))
+            Assert.Contains(boxes, Function(b) b.Contains("CONNECT"))
+            Assert.True(ci.SendATcmdWaitResponse("AT+CSQ", reply, 1000, True, "OK"))
+            Assert.Contains("+CSQ: 20,0", reply)
+        Finally
+            ci.CloseConnection()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Rs232_TCGetsItsMatchingTM()
+        Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
+        Dim boxes As New List(Of String)
+        Dim tm() As Byte = Nothing
+        Try
+            Assert.True(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.RS232, "/dev/ttyS1", 9600, IO.Ports.Handshake.None, boxes))
+            Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, ci.SendTCWaitTM(Rs232Channel(), &H13, New Byte() {&H41, &H42}, tm))
+            ' The stand-in sends the TC's data back in its TM.
+            Assert.Equal(New Byte() {&H41, &H42}, tm.Skip(tm.Length - 3).Take(2).ToArray())
+        Finally
+            ci.CloseConnection()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Hdlc_RequestGetsItsReplyFrame()
+        Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
+        Dim boxes As New List(Of String)
+        Dim reply() As HDLC = Nothing
+        ci.ProtocolType = CInterfaces.e_PROTOCOL_TYPE.HDLC
+        Try
+            Assert.True(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.RS232, "/dev/ttyS2", 230400, IO.Ports.Handshake.None, boxes))
+            Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, ci.SendTCWaitTMHDLC(Rs232Channel(), &H103US, New Byte() {&H7E, 1}, reply))
+            ' Reply: the device's serial number 800 (LE32), then the request's info, escapes undone.
+            Assert.Equal(6, reply(0).ushortLenInfo)
+            Assert.Equal(New Byte() {&H20, 3, 0, 0, &H7E, 1}, reply(0).raw.Skip(4).Take(6).ToArray())
+        Finally
+            ci.CloseConnection()
+        End Try
+    End Sub
 End Class
