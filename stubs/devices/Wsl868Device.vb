@@ -3,8 +3,10 @@
 ' command answers from the dongle's own settings (a value written is read back, KC write increments
 ' one key counter, unknown command -> status 2); a TX request gets its TX status, and a TC inside it
 ' gets the matching TM back in an RX frame from the addressed node; RS streams RSSI samples until
-' the PC sends anything.
-' Run: mono Devices.exe Wsl868 /tmp/ttyUSB0.dev
+' the PC sends anything. A wake-up TC (1C, in a WOR frame) is answered by the radio device that
+' sleeps behind the dongle (Wsl868RadioDevice). With mbus=HEX[,HEX...] the dongle is in M-Bus mode
+' and sends those meter telegrams, one after each quiet second.
+' Run: mono Devices.exe Wsl868 /tmp/ttyUSB0.dev [mbus=HEX[,HEX...]]
 Public Class Wsl868Device
     Private Shared m_Cable As Cable
     Private Shared m_Settings As New Dictionary(Of String, Byte())
@@ -27,10 +29,20 @@ Public Class Wsl868Device
         m_Settings("WT") = {&H7C, &H15}                       ' 5500 ms
         m_Settings("PX") = {0}
         m_Cable = New Cable(path)
-        Dim payload() As Byte = ReadFrame(m_Cable.ReadByte())
+        ' M-Bus mode (argument mbus=HEX[,HEX...]): after each quiet second the next meter telegram goes
+        ' out raw (L C M A ..., no 7E framing), as the dongle passes on what it hears in that mode.
+        Dim telegrams = args.Where(Function(a) a.StartsWith("mbus=")).SelectMany(Function(a) a.Substring(5).Split(","c)) _
+                            .Select(Function(h) Enumerable.Range(0, h.Length \ 2).Select(Function(i) Convert.ToByte(h.Substring(2 * i, 2), 16)).ToArray()).ToList()
+        Dim nextTelegram = 0
         Do
-            If payload IsNot Nothing Then Answer(payload)
-            payload = ReadFrame(m_Cable.ReadByte())
+            Dim first = m_Cable.ReadByte(If(telegrams.Count > 0, 1000, -1))
+            If first < 0 Then
+                m_Cable.Write(telegrams(nextTelegram Mod telegrams.Count))
+                nextTelegram += 1
+            Else
+                Dim payload() As Byte = ReadFrame(first)
+                If payload IsNot Nothing Then Answer(payload)
+            End If
         Loop
     End Sub
 
@@ -145,14 +157,17 @@ Public Class Wsl868Device
     ''' <summary>type fid dst_lo dst_hi options data -> TX status 89 fid 00; a TC in data gets its TM
     ''' back from the addressed node in an RX frame 81 src_hi src_lo rssi lqi options TM.</summary>
     Private Shared Sub AnswerTX(payload() As Byte)
+        ' A WOR frame (type 04) goes out behind a preamble as long as the wake-up time WT.
+        If payload(0) = &H4 Then Threading.Thread.Sleep(m_Settings("WT")(0) + 256 * m_Settings("WT")(1))
         SendFrame(&H89, payload(1), 0)
         Dim tc(payload.Length - 6) As Byte
         Array.Copy(payload, 5, tc, 0, tc.Length)
-        Dim tm = Cable.AnswerTC(tc, m_TmCounter)
+        Dim delayMs = 0
+        Dim tm = If(tc.Length > 8 AndAlso tc(8) = &H1C, Wsl868RadioDevice.AnswerWakeUp(tc, m_TmCounter, delayMs), Cable.AnswerTC(tc, m_TmCounter))
         If tm Is Nothing Then Return
-        Threading.Thread.Sleep(50)
+        Threading.Thread.Sleep(50 + delayMs)
         Dim rx(5 + tm.Length) As Byte
-        rx(0) = &H81 : rx(1) = payload(3) : rx(2) = payload(2) : rx(3) = 70 : rx(4) = 200 : rx(5) = 0
+        rx(0) = &H81 : rx(1) = tm(5) : rx(2) = tm(4) : rx(3) = 70 : rx(4) = 200 : rx(5) = 0
         tm.CopyTo(rx, 6)
         SendFrame(rx)
     End Sub
