@@ -380,27 +380,26 @@ Public Class CBITxxRMCommPort
 
         If CallingActionCommandMode = t_CommandMode.COMMAND_MODE_AT Then
             strRcvAux = ""
-            ' An AT reply is everything that arrives within 500 ms of this event. The loop ends
-            ' only when timer1's Tick sets m_gTimeoutIsExpired, and bytes arriving after that are
-            ' left for a later DataReceived.
-            timer1_EnabledTimeout(500)
+            ' An AT reply is everything that arrives within 500 ms of this event; bytes arriving
+            ' after that are left for a later DataReceived. The window is timed by the clock: a
+            ' WinForms timer would tick only on a thread that pumps messages, which this serial
+            ' thread does not. ReadExisting is called only with bytes waiting, since with none it
+            ' waits ReadTimeout and throws (Mono).
+            Dim daCollectEnd As DateTime = Now.AddMilliseconds(500)
             Do
-                strRcv = serialPort.ReadExisting()
-                strRcvAux &= strRcv
-            Loop Until m_gTimeoutIsExpired
-            ' Cleared before ParseReceivedString, which would otherwise treat every AT reply as a
-            ' timeout, because the collection loop only exits with the flag set.
+                If serialPort.BytesToRead > 0 Then strRcvAux &= serialPort.ReadExisting()
+            Loop Until Now >= daCollectEnd
+            ' Cleared before ParseReceivedString, which treats a set flag as a timeout.
             m_gTimeoutIsExpired = False
 
             LogDebugRX(strRcvAux)
-            ' Counts this burst as one reply for SendATcmdWaitResponse. Any text counts, including
-            ' an error string.
+            ParseReceivedString(strRcvAux)
+            ' Counts this burst as one reply for SendATcmdWaitResponse, once the reply it reads is
+            ' stored. Any text counts, including an error string.
             CheckCommandInterfaceFlags()
             ' The send path already released the port right after writing; this sets it again once
             ' the reply is in.
             m_PortStatus = e_PORTSTATUS.IDLE
-
-            ParseReceivedString(strRcvAux)
 
             RaiseEvent BITxxRMEvent(t_BITxxRMEvents.RESPONSE_AT, Nothing, strRcvAux)
 
