@@ -1,7 +1,8 @@
 ''' <summary>
-''' The XBee tab's jobs through CInterfaces and CXBEECommPort as the window calls them, against the
-''' XBee stand-in (stubs/devices/XBeeDevice.vb) on its own virtual cable /dev/ttyUSB5. Each test
-''' starts a fresh stand-in with its own settings. Needs LD_PRELOAD=stubs/ptyserial.so (README).
+''' The XBee and BITxxRM tabs' jobs through CInterfaces and the drivers as the window calls them,
+''' against the stand-ins (stubs/devices/XBeeDevice.vb, BitxxrmDevice.vb) on a virtual cable of their
+''' own, /dev/ttyUSB5. Each test starts a fresh stand-in with its own settings. Needs
+''' LD_PRELOAD=stubs/ptyserial.so (README).
 ''' </summary>
 <Collection("Devices")>
 Public Class XBeeTests
@@ -14,50 +15,25 @@ Public Class XBeeTests
     Private ReadOnly m_Boxes As New List(Of String)
 
     ''' <summary>
-    ''' Starts the stand-in with the given settings and opens it as the window does for the XBee
-    ''' radio button (RTS handshake, 9600 8N1).
+    ''' Starts the XBee stand-in (or the BITxxRM one) with the given settings and opens it as the window
+    ''' does for that radio button (RTS handshake, 9600 8N1).
     ''' </summary>
     Private Function Open(ParamArray settings() As String) As Boolean
+        Return Open(CInterfaces.t_INTERFACE_PORT.XBEE, settings)
+    End Function
+
+    Private Function Open(port As CInterfaces.t_INTERFACE_PORT, ParamArray settings() As String) As Boolean
+        Dim kind = If(port = CInterfaces.t_INTERFACE_PORT.XBEE, "XBee", "Bitxxrm")
         Run("stubs/cable.sh USB5")
-        Run("[ -f stubs/devices/bin/Debug/net48/Devices.exe ] || dotnet build -nologo -v q stubs/devices/Devices.vbproj")
-        m_Device = Process.Start(New ProcessStartInfo("mono", "stubs/devices/bin/Debug/net48/Devices.exe XBee /tmp/ttyUSB5.dev " & String.Join(" ", settings)) With {.WorkingDirectory = m_Root, .UseShellExecute = False})
+        m_Device = Process.Start(New ProcessStartInfo("mono", "stubs/devices/bin/Debug/net48/Devices.exe " & kind & " /tmp/ttyUSB5.dev " & String.Join(" ", settings)) With {.WorkingDirectory = m_Root, .UseShellExecute = False})
         Threading.Thread.Sleep(1500)
-        m_CI.CurrentInterface = CInterfaces.t_INTERFACE_PORT.XBEE
-        m_CI.CurrentMode = CInterfaces.t_INTERFACE_MODE.XBEE_TX64
-        m_CI.CommPortName = PortName
-        m_CI.CommBaudRate = 9600
-        m_CI.CommParityBit = IO.Ports.Parity.None
-        m_CI.CommDataBits = 8
-        m_CI.CommStopBit = IO.Ports.StopBits.One
-        m_CI.CommHandshake = IO.Ports.Handshake.RequestToSend
-        Return ClosingMessageBoxes(Function() m_CI.OpenConnection(True, True))
+        Return DeviceFixture.OpenConnection(m_CI, port, PortName, 9600, IO.Ports.Handshake.RequestToSend, m_Boxes)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If m_CI.XBEEInterface IsNot Nothing Then m_CI.CloseConnection()
+        If m_CI.XBEEInterface IsNot Nothing Or m_CI.BITxxRMInterface IsNot Nothing Then m_CI.CloseConnection()
         If m_Device IsNot Nothing AndAlso Not m_Device.HasExited Then m_Device.Kill()
     End Sub
-
-    ''' <summary>Runs job, closing each message box shown meanwhile (on any thread); their texts go
-    ''' to m_Boxes.</summary>
-    Private Function ClosingMessageBoxes(Of T)(job As Func(Of T)) As T
-        Dim closer As New Timer With {.Interval = 100}
-        AddHandler closer.Tick,
-            Sub()
-                For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                    Dim text = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-                    m_Boxes.Add(f.Text & ": " & If(text Is Nothing, "", CStr(text.GetValue(f))))
-                    f.BeginInvoke(New MethodInvoker(AddressOf f.Close))
-                Next
-            End Sub
-        closer.Start()
-        Try
-            Return job()
-        Finally
-            closer.Stop()
-            closer.Dispose()
-        End Try
-    End Function
 
     Private Shared Sub Run(command As String)
         Process.Start(New ProcessStartInfo("bash", "-c """ & command & """") With {.WorkingDirectory = m_Root, .UseShellExecute = False}).WaitForExit()
@@ -137,9 +113,26 @@ Public Class XBeeTests
     Public Sub NodeIdentifierTooLong_IsRejected_AndTheWindowIsTold()
         Assert.True(Open("AP=1"))
         Dim ni As String = ""
-        Assert.False(ClosingMessageBoxes(Function() m_CI.XBEEInterface.XBEE_WRITE_NetworkIdentifier("A NAME OF TWENTY-ONE!", 1000)))
-        Assert.True(ClosingMessageBoxes(Function() m_CI.XBEEInterface.XBEE_READ_NetworkIdentifier(ni, 1000)))
+        Assert.False(DeviceFixture.ClosingMessageBoxes(Function() m_CI.XBEEInterface.XBEE_WRITE_NetworkIdentifier("A NAME OF TWENTY-ONE!", 1000), m_Boxes))
+        Assert.True(DeviceFixture.ClosingMessageBoxes(Function() m_CI.XBEEInterface.XBEE_READ_NetworkIdentifier(ni, 1000), m_Boxes))
         Assert.Equal("XBEE", ni)
         Assert.Contains(m_Boxes, Function(b) b.Contains("AT_NI_NodeIdentifier Failed"))
+    End Sub
+
+    <Fact>
+    Public Sub Bitxxrm_Open_ThenPowerLevelWrittenIsReadBack()
+        Assert.True(Open(CInterfaces.t_INTERFACE_PORT.BITxxRM), String.Join("|", m_Boxes))
+        Dim level As Byte
+        Assert.True(m_CI.BITxxRMInterface.Write_PowerLevel(12, False, 1000))
+        Assert.True(m_CI.BITxxRMInterface.Read_PowerLevel(level, False, 1000))
+        Assert.Equal(CByte(12), level)
+    End Sub
+
+    <Fact>
+    Public Sub Bitxxrm_ATCommandGetsItsReply()
+        Assert.True(Open(CInterfaces.t_INTERFACE_PORT.BITxxRM))
+        Dim reply As String = ""
+        Assert.True(m_CI.SendATcmdWaitResponse("AT+CH=???", reply, 1000, False, ""))
+        Assert.Equal("3", reply.Trim())
     End Sub
 End Class
