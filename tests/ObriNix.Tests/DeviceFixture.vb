@@ -1,3 +1,6 @@
+' The drivers and the window share WinForms' one message loop under Mono: tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Shared by the tests that talk to the serial device stand-ins: starts the cables and stand-ins once
 ''' (stubs/start-devices.sh) plus one cable with nothing at its far end (/dev/ttyS3), and stops the
