@@ -318,27 +318,26 @@ Public Class CGSMCommPort
 			Dim i As Integer, str As String, RxLsatResponse As String
 			Dim numchars As Integer = serialPort.BytesToRead
 			Dim stRxBuffer As String = ""
-			' imposto il timer, quando arrivano dei byte resetto il timer
-			timer1_EnabledTimeout(500)
-			Application.DoEvents()
+			' The 500 ms collection window is timed by the clock: a WinForms timer would tick only on
+			' a thread that pumps messages, which this serial thread does not. ReadExisting is called
+			' only with bytes waiting, since with none it blocks (Mono).
+			Dim daCollectEnd As DateTime = Now.AddMilliseconds(500)
 			Do
-				str = serialPort.ReadExisting()
-				stRxBuffer &= str
-				Application.DoEvents()
-			Loop Until m_gTimeoutIsExpired = True
+				If serialPort.BytesToRead > 0 Then stRxBuffer &= serialPort.ReadExisting()
+			Loop Until Now >= daCollectEnd
 			' Clearing the flag here makes ParseReceivedString compare the reply instead of taking
 			' its timeout branch.
 			m_gTimeoutIsExpired = False
 
 			LogDebugRX(stRxBuffer)
 
-			' The reply is counted before the event is raised, so a caller blocked in
-			' WaitRequestResponse can return once this reply is in.
-			CheckCommandInterfaceFlags()
 			' The port is marked idle before parsing because the parse error path calls
 			' commMessageQueue_SendMessage, which refuses to send while busy.
 			m_PortStatus = t_PORTSTATUS.Idle
 			ParseReceivedString(stRxBuffer)
+			' The reply is counted once ParseReceivedString has stored it and before the event is
+			' raised, so a caller blocked in WaitRequestResponse can return with this reply.
+			CheckCommandInterfaceFlags()
 
 			RaiseEvent GSMEvent(t_GSMEvents.GSM_Response_AT, Nothing, stRxBuffer)
 
@@ -400,8 +399,8 @@ Public Class CGSMCommPort
 
 		Try
 			Dim ATExpectedResponse As Boolean
-			' On the AT path the flag was cleared just before this call, so this branch runs only
-			' if the timer fires in between.
+			' On the AT path the flag was cleared just before this call, and timer1 no longer times
+			' the reply window, so this branch does not run there.
 			If m_gTimeoutIsExpired = True Then
 				' ho ricevuto dei dati ma il tempo di parsing è scattato quindi li reinizializzo a zero
 				LogDebugUser(e_MESSAGE_TYPE.DebugInfoDetail, "Parse Received String,  but timeout was received")

@@ -90,16 +90,17 @@ Public Class SerialDeviceTests
         End Try
     End Sub
 
-    <Fact(Skip:="Under Mono the first AT of the GSM open gets no reply within 1000 ms (cause not found yet: the 500 ms reply window of CGSMCommPort runs on the DataReceived watcher thread)")>
-    Public Sub Gsm_OpenDialsTheModem_ThenAnATCommandGetsItsReply()
+    <Fact>
+    Public Sub Gsm_OpenDialsTheModem_ThenHangsUp()
         Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
         Dim boxes As New List(Of String)
-        Dim reply As String = ""
         Try
             Assert.True(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.GSM, "/dev/ttyUSB1", 115200, IO.Ports.Handshake.RequestToSend, boxes, "0123456789"), String.Join("|", boxes))
-            Assert.Contains(boxes, Function(b) b.Contains("CONNECT"))
-            Assert.True(ci.SendATcmdWaitResponse("AT+CSQ", reply, 1000, True, "OK"))
-            Assert.Contains("+CSQ: 20,0", reply)
+            ' The open shows the dial's reply. In data mode an AT command would go to the remote.
+            Assert.Contains(boxes, Function(b) b.Contains("CONNECT 9600"))
+            ' Hang-up: "+++", then ATH, which must be answered within 2000 ms for the status to say closed.
+            DeviceFixture.ClosingMessageBoxes(Function() ci.CloseConnection(), boxes)
+            Assert.Equal(CInterfaces.t_CINTERFACE_CONNECTION_STATUS.CONNECTION_CLOSED, ci.ConnectionStatus)
         Finally
             ci.CloseConnection()
         End Try
