@@ -575,6 +575,38 @@ Partial Public Class frmConnection
 
     End Sub
 
+    Private Sub Button3_Click(ByVal sender As System.Object, _
+                           ByVal e As System.EventArgs) Handles Button3.Click
+
+        Dim u16WakeupTime As UInt16
+
+        If Not (m_CInterface.WSL868Interface.WSL868_GetWakeupFromWor(u16WakeupTime, 1000)) Then
+            MessageBox.Show("Errors during Reading of WSL868 Info")
+            Exit Sub
+        End If
+
+        Me.txtWSL868_WakeupTime.Text = u16WakeupTime.ToString
+
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As System.Object, _
+                           ByVal e As System.EventArgs) Handles Button1.Click
+
+        ' The wake-up time is in milliseconds (5500 by default), so it takes 16 bits.
+        Dim u16WakeupTime As UInt16
+
+        If Not CUtils.ConvertString2Uint16(Me.txtWSL868_WakeupTime.Text, u16WakeupTime) Then
+            MessageBox.Show("Invalid Wakeup Value")
+            Exit Sub
+        End If
+
+        If Not (m_CInterface.WSL868Interface.WSL868_SetWakeupFromWor(u16WakeupTime, 1000)) Then
+            MessageBox.Show("Errors during Writing of WSL868 Info")
+            Exit Sub
+        End If
+
+    End Sub
+
     Private Sub Button37_Click(ByVal sender As System.Object, _
                            ByVal e As System.EventArgs) Handles Button37.Click
 
