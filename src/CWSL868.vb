@@ -81,7 +81,8 @@ Public Class CWSL868
         End Set
     End Property
     Private Sub onRXPacketHandler(ByVal TMTC_channel As CInterfaces.t_CHANNEL, ByVal RxPacket As CInterfaces.t_CommandInterfaceHandler, ByVal msg As String)
-
+        ' Samples arrive on the serial thread; GetDataUntilTime reads them under the same lock.
+        SyncLock m_RssiSamples
         If RxPacket.Response = CInterfaces.e_INTERFACE_REQUEST.RX_RSSI_BUFFER Then
             If m_AcquisitionMode = e_ACQUISITION_MODE.MEAN Then
                 For i = 0 To RxPacket.stPackage.RFdata.Length - 1
@@ -134,6 +135,7 @@ Public Class CWSL868
                 Next
             End If
         End If
+        End SyncLock
 
     End Sub
     Private Function AddNewData() As Double
