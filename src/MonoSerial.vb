@@ -14,22 +14,22 @@ Public Module MonoSerial
         Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
         Dim raise = GetType(SerialPort).GetMethod("OnDataReceived", flags, Nothing, New Type() {GetType(SerialDataReceivedEventArgs)}, Nothing)
         Dim args = Activator.CreateInstance(GetType(SerialDataReceivedEventArgs), flags, Nothing, New Object() {SerialData.Chars}, Nothing)
+        ' One watcher per opening: it ends when that opening's stream is closed.
+        Dim stream = port.BaseStream
         Dim watcher As New Thread(
             Sub()
-                ' Bytes a handler leaves for later are raised again only when more arrive.
-                Dim iLeft As Integer = 0
                 Try
-                    While port.IsOpen
+                    While port.IsOpen AndAlso port.BaseStream Is stream
                         Dim iPending = port.BytesToRead
-                        If iPending > 0 And iPending <> iLeft Then
+                        If iPending > 0 Then
                             Try
                                 raise.Invoke(port, New Object() {args})
                             Catch ex As TargetInvocationException
                                 ' A handler's own fault; the next bytes are raised as usual.
                             End Try
-                            iLeft = port.BytesToRead
+                            ' Bytes a handler leaves for later are raised again after a pause.
+                            If port.BytesToRead = iPending Then Thread.Sleep(10)
                         Else
-                            If iPending = 0 Then iLeft = 0
                             Thread.Sleep(5)
                         End If
                     End While
