@@ -11,7 +11,7 @@ Public Class DeviceFixture
     Implements IDisposable
 
     Public Const SilentPort As String = "/dev/ttyS3"
-    Private Shared ReadOnly m_Root As String = FindRoot()
+    Public Shared ReadOnly Root As String = FindRoot()
 
     Public Sub New()
         Shell("stubs/start-devices.sh")
@@ -24,8 +24,8 @@ Public Class DeviceFixture
         Shell("stubs/start-devices.sh stop")
     End Sub
 
-    Private Shared Sub Shell(command As String)
-        Dim p = Process.Start(New ProcessStartInfo("bash", "-c """ & command & """") With {.WorkingDirectory = m_Root, .UseShellExecute = False})
+    Public Shared Sub Shell(command As String)
+        Dim p = Process.Start(New ProcessStartInfo("bash", "-c """ & command & """") With {.WorkingDirectory = Root, .UseShellExecute = False})
         p.WaitForExit()
         If p.ExitCode <> 0 Then Throw New InvalidOperationException(command & " failed with " & p.ExitCode)
     End Sub

@@ -9,7 +9,6 @@ Public Class XBeeTests
     Implements IDisposable
 
     Private Const PortName As String = "/dev/ttyUSB5"
-    Private Shared ReadOnly m_Root As String = FindRoot()
     Private m_Device As Process
     Private ReadOnly m_CI As New CInterfaces(False, False, "SAVE_ENERGY", False)
     Private ReadOnly m_Boxes As New List(Of String)
@@ -24,8 +23,8 @@ Public Class XBeeTests
 
     Private Function Open(port As CInterfaces.t_INTERFACE_PORT, ParamArray settings() As String) As Boolean
         Dim kind = If(port = CInterfaces.t_INTERFACE_PORT.XBEE, "XBee", "Bitxxrm")
-        Run("stubs/cable.sh USB5")
-        m_Device = Process.Start(New ProcessStartInfo("mono", "stubs/devices/bin/Debug/net48/Devices.exe " & kind & " /tmp/ttyUSB5.dev " & String.Join(" ", settings)) With {.WorkingDirectory = m_Root, .UseShellExecute = False})
+        DeviceFixture.Shell("stubs/cable.sh USB5")
+        m_Device = Process.Start(New ProcessStartInfo("mono", "stubs/devices/bin/Debug/net48/Devices.exe " & kind & " /tmp/ttyUSB5.dev " & String.Join(" ", settings)) With {.WorkingDirectory = DeviceFixture.Root, .UseShellExecute = False})
         Threading.Thread.Sleep(1500)
         Return DeviceFixture.OpenConnection(m_CI, port, PortName, 9600, IO.Ports.Handshake.RequestToSend, m_Boxes)
     End Function
@@ -34,18 +33,6 @@ Public Class XBeeTests
         If m_CI.XBEEInterface IsNot Nothing Or m_CI.BITxxRMInterface IsNot Nothing Then m_CI.CloseConnection()
         If m_Device IsNot Nothing AndAlso Not m_Device.HasExited Then m_Device.Kill()
     End Sub
-
-    Private Shared Sub Run(command As String)
-        Process.Start(New ProcessStartInfo("bash", "-c """ & command & """") With {.WorkingDirectory = m_Root, .UseShellExecute = False}).WaitForExit()
-    End Sub
-
-    Private Shared Function FindRoot() As String
-        Dim dir = AppDomain.CurrentDomain.BaseDirectory
-        Do Until IO.File.Exists(IO.Path.Combine(dir, "stubs", "cable.sh"))
-            dir = IO.Path.GetDirectoryName(dir.TrimEnd("/"c))
-        Loop
-        Return dir
-    End Function
 
     <Fact>
     Public Sub Open_EntersApiModeFromCommandMode_AndReadsTheNetworkInfo()
