@@ -62,6 +62,21 @@ Public Class Cable
         Write(System.Text.Encoding.ASCII.GetBytes(text))
     End Sub
 
+    ''' <summary>A raw TC whose first byte (08) was just read: reads the rest by its length byte and
+    ''' writes back the matching TM; a short or broken TC gets nothing.</summary>
+    Public Sub AnswerRawTC(ByRef tmCounter As UShort)
+        Dim head = ReadBytes(3, 1000)
+        If head Is Nothing OrElse head(2) < 10 Then Return
+        Dim rest = ReadBytes(head(2) - 4, 1000)
+        If rest Is Nothing Then Return
+        Dim tc(head(2) - 1) As Byte
+        tc(0) = &H8
+        head.CopyTo(tc, 1)
+        rest.CopyTo(tc, 4)
+        Dim tm = AnswerTC(tc, tmCounter)
+        If tm IsNot Nothing Then Write(tm)
+    End Sub
+
     ''' <summary>The TM (PROTOCOLS.md section 2) answering a valid TC, or Nothing when tc is not one:
     ''' addresses swapped, type/subtype and counter of the TC echoed at [15..17], the TC data as
     ''' the TM data, dated now, numbered by the device's own counter.</summary>

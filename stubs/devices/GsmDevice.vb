@@ -51,16 +51,7 @@ Public Class GsmDevice
         If b = Asc("+") Then
             If m_Cable.ReadByte(1000) = Asc("+") AndAlso m_Cable.ReadByte(1000) = Asc("+") Then m_DataMode = False
         ElseIf b = &H8 Then
-            Dim head = m_Cable.ReadBytes(3, 1000)
-            If head Is Nothing OrElse head(2) < 10 Then Return
-            Dim rest = m_Cable.ReadBytes(head(2) - 4, 1000)
-            If rest Is Nothing Then Return
-            Dim tc(head(2) - 1) As Byte
-            tc(0) = &H8
-            head.CopyTo(tc, 1)
-            rest.CopyTo(tc, 4)
-            Dim tm = Cable.AnswerTC(tc, m_TmCounter)
-            If tm IsNot Nothing Then m_Cable.Write(tm)
+            m_Cable.AnswerRawTC(m_TmCounter)
         End If
     End Sub
 End Class

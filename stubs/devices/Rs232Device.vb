@@ -19,22 +19,9 @@ Public Class Rs232Device
             If hdlc Then
                 If b = &H7E Then AnswerFrame()
             ElseIf b = &H8 Then
-                AnswerTC()
+                m_Cable.AnswerRawTC(m_TmCounter)
             End If
         Loop
-    End Sub
-
-    Private Shared Sub AnswerTC()
-        Dim head = m_Cable.ReadBytes(3, 1000)
-        If head Is Nothing OrElse head(2) < 10 Then Return
-        Dim rest = m_Cable.ReadBytes(head(2) - 4, 1000)
-        If rest Is Nothing Then Return
-        Dim tc(head(2) - 1) As Byte
-        tc(0) = &H8
-        head.CopyTo(tc, 1)
-        rest.CopyTo(tc, 4)
-        Dim tm = Cable.AnswerTC(tc, m_TmCounter)
-        If tm IsNot Nothing Then m_Cable.Write(tm)
     End Sub
 
     ''' <summary>Reads the rest of an HDLC frame after its 7E flag, checks it and answers it.</summary>
