@@ -496,6 +496,18 @@ Public Class CXBEECommPort
     End Function
 
     ''' <summary>
+    ''' A 1-byte parameter; False when the module answers with a wider value.
+    ''' </summary>
+    Private Function XBEE_ReadByte(ByVal ATCommand As t_XbeeCommands, ByRef Value As Byte, ByVal Timeout As Integer) As Boolean
+        Dim u64Value As UInt64
+        If Not XBEE_ReadNumber(ATCommand, u64Value, Timeout) OrElse u64Value > Byte.MaxValue Then
+            Return False
+        End If
+        Value = CByte(u64Value)
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Writes the parameter, then WR so the module keeps it over a reset.
     ''' </summary>
     Private Function XBEE_WriteParameter(ByVal ATCommand As t_XbeeCommands, ByVal Parameter() As Byte, ByVal Timeout As Integer) As Boolean
@@ -585,17 +597,7 @@ Public Class CXBEECommPort
     ''' A2: bit 0 reassign PAN id, bit 1 reassign channel, bit 2 allow association.
     ''' </summary>
     Public Function XBEE_Get_CoordinatorAssociationStatus(ByRef Value As Byte, ByVal Timeout As Integer) As Boolean
-        Dim u64Value As UInt64
-        Try
-            If Not XBEE_ReadNumber(t_XbeeCommands.AT_A2_CoordinatorAssociation, u64Value, Timeout) Then
-                Return False
-            End If
-            Value = CByte(u64Value)
-            Return True
-        Catch ex As Exception
-            TraceException(m_MODULENAME, ex)
-            Return False
-        End Try
+        Return XBEE_ReadByte(t_XbeeCommands.AT_A2_CoordinatorAssociation, Value, Timeout)
     End Function
 
     ''' <summary>
@@ -610,17 +612,7 @@ Public Class CXBEECommPort
     ''' coordinator on pin wake.
     ''' </summary>
     Public Function XBEE_GET_EndDeviceNetworkAssociation(ByRef Value As Byte, ByVal Timeout As Integer) As Boolean
-        Dim u64Value As UInt64
-        Try
-            If Not XBEE_ReadNumber(t_XbeeCommands.AT_A1_EndDeviceAssociation, u64Value, Timeout) Then
-                Return False
-            End If
-            Value = CByte(u64Value)
-            Return True
-        Catch ex As Exception
-            TraceException(m_MODULENAME, ex)
-            Return False
-        End Try
+        Return XBEE_ReadByte(t_XbeeCommands.AT_A1_EndDeviceAssociation, Value, Timeout)
     End Function
 
     ''' <summary>
@@ -634,11 +626,11 @@ Public Class CXBEECommPort
     ''' CE: 0 end device, 1 coordinator.
     ''' </summary>
     Public Function XBEE_Get_CoordinatorEnabledStatus(ByRef Value As CWSL868CommPort.t_CoordinatorEnable, ByVal Timeout As Integer) As Boolean
-        Dim u64Value As UInt64
-        If Not XBEE_ReadNumber(t_XbeeCommands.AT_CE_CoordinatorEnable, u64Value, Timeout) Then
+        Dim u8Value As Byte
+        If Not XBEE_ReadByte(t_XbeeCommands.AT_CE_CoordinatorEnable, u8Value, Timeout) Then
             Return False
         End If
-        Value = CType(u64Value, CWSL868CommPort.t_CoordinatorEnable)
+        Value = CType(u8Value, CWSL868CommPort.t_CoordinatorEnable)
         Return True
     End Function
 
@@ -647,17 +639,12 @@ Public Class CXBEECommPort
     End Function
 
     Public Function XBEE_GetAssociationInfo(ByRef Value As t_AssociationIndication, ByVal Timeout As Integer) As Boolean
-        Dim u64Value As UInt64
-        Try
-            If Not XBEE_ReadNumber(t_XbeeCommands.AT_AI_AssociationIndication, u64Value, Timeout) Then
-                Return False
-            End If
-            Value = CType(CByte(u64Value), t_AssociationIndication)
-            Return True
-        Catch ex As Exception
-            TraceException(m_MODULENAME, ex)
+        Dim u8Value As Byte
+        If Not XBEE_ReadByte(t_XbeeCommands.AT_AI_AssociationIndication, u8Value, Timeout) Then
             Return False
-        End Try
+        End If
+        Value = CType(u8Value, t_AssociationIndication)
+        Return True
     End Function
 
     ''' <summary>
