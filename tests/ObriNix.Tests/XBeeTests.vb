@@ -31,7 +31,11 @@ Public Class XBeeTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If m_CI.XBEEInterface IsNot Nothing Or m_CI.BITxxRMInterface IsNot Nothing Then m_CI.CloseConnection()
-        If m_Device IsNot Nothing AndAlso Not m_Device.HasExited Then m_Device.Kill()
+        ' The next test's stand-in reads the same cable, so this one must be gone first.
+        If m_Device IsNot Nothing AndAlso Not m_Device.HasExited Then
+            m_Device.Kill()
+            m_Device.WaitForExit()
+        End If
     End Sub
 
     <Fact>
