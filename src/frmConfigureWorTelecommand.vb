@@ -524,8 +524,6 @@ Public Class frmConfigureWorTelecommand
         Dim u16WakeupFromWorValue As UInt16
         ' All four transceiver calls pass the same 4000 value.
         If m_CInterface.WSL868Interface.WSL868_GetWakeupFromWor(u16WakeupFromWorValue, 4000) Then
-            ' The value read here is a UInt16, but the write button converts the same text to a
-            ' Byte.
             txtWSL868_WakeupTime.Text = u16WakeupFromWorValue.ToString
         Else
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -539,14 +537,14 @@ Public Class frmConfigureWorTelecommand
             MessageBox.Show("Selected an unsupported interface", m_strModuleInfo, MessageBoxButtons.OK)
             Return
         End If
-        Dim u8WakeupFromWorValue As Byte
-        ' An invalid byte value stops here, and nothing is sent to the transceiver.
-        If Not ConvertStringToByteValue(txtWSL868_WakeupTime.Text, u8WakeupFromWorValue) Then
+        Dim u16WakeupFromWorValue As UInt16
+        ' An invalid value stops here, and nothing is sent to the transceiver.
+        If Not ConvertString2Uint16(txtWSL868_WakeupTime.Text, u16WakeupFromWorValue) Then
             MessageBox.Show("Invalid Wakeup Value")
             Return
         End If
         ' A successful write gives no confirmation; only a failure shows a message.
-        If Not m_CInterface.WSL868Interface.WSL868_SetWakeupFromWor(u8WakeupFromWorValue, 4000) Then
+        If Not m_CInterface.WSL868Interface.WSL868_SetWakeupFromWor(u16WakeupFromWorValue, 4000) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Return
         End If

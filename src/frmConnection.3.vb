@@ -71,9 +71,8 @@ Partial Public Class frmConnection
         End If
 
         '== enable or disable connection buttons
-        If (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED) Then
-            ' Close stays enabled in both branches; only Open changes. WSL868_CONNECTED_IN_USE is
-            ' not in this test, so Open stays enabled for that link.
+        If (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.WSL868_CONNECTED_IN_USE) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.BITxxRM_CONNECTED) Then
+            ' Close stays enabled in both branches; only Open changes.
             tsbuttOpenConnection.Enabled = False
             tsbuttCloseConnection.Enabled = True
 
@@ -119,7 +118,7 @@ Partial Public Class frmConnection
         End If
 
         '=====================================================================================
-        If (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED) Then
+        If (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.WSL868_CONNECTED_IN_USE) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.BITxxRM_CONNECTED) Then
             ' This repeats the button test above and gives the same result.
             tsbuttOpenConnection.Enabled = False
             tsbuttCloseConnection.Enabled = True

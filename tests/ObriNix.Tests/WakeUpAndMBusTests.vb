@@ -59,7 +59,7 @@ End Class
 <Collection("Devices")>
 Public Class WakeUpTests
 
-    Private Shared Function OpenDongle(Optional port As String = "/dev/ttyUSB0") As CInterfaces
+    Friend Shared Function OpenDongle(Optional port As String = "/dev/ttyUSB0") As CInterfaces
         Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
         Dim boxes As New List(Of String)
         Assert.True(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.WSL868, port, 9600, IO.Ports.Handshake.None, boxes), String.Join("|", boxes))

@@ -1,6 +1,11 @@
 Imports System.Reflection
 Imports ObriNix
 
+''' <summary>
+''' The main window and the wake-up dialog; the jobs that need a dongle use the WSL868 stand-in on
+''' /dev/ttyUSB0 (DeviceFixture).
+''' </summary>
+<Collection("Devices")>
 Public Class WindowTests
     Implements IDisposable
 
@@ -100,6 +105,45 @@ Public Class WindowTests
             Assert.Equal(CDevice868.e_TC_WAKEUP_FROM_WOR_TYPE.USE_SERIAL, d.WakeupMode)
             Assert.Equal(2030, d.UpdateRTCC_ForceDateValue.Year)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub Wsl868Open_DisablesOpenUntilClose()
+        Using f = ShowWindow()
+            Find(Of RadioButton)(f, "rdbInterfaceWSL868").Checked = True
+            Find(Of TextBox)(f, "txtCOMBaudRate").Text = "9600"
+            Find(Of ComboBox)(f, "cbbCOMPortsHandshake").Text = "None"
+            Dim toolStrip = Find(Of ToolStrip)(f, "ToolStrip1")
+            CType(toolStrip.Items("cboInterfaceList"), ToolStripComboBox).Text = "RS232 - /dev/ttyUSB0"
+            Dim open = toolStrip.Items("tsbuttOpenConnection")
+            open.PerformClick()
+            Pump(200)
+            Assert.Equal("0x05", Find(Of TextBox)(f, "txtCH").Text)
+            Assert.False(open.Enabled)
+            toolStrip.Items("tsbuttCloseConnection").PerformClick()
+            Assert.True(open.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WakeupDialog_WakeupTimeWrittenIsReadBack()
+        ' The dongle is opened with a wake-up time of 300, so 5500 is read back only if written.
+        Dim ci = WakeUpTests.OpenDongle()
+        Try
+            Using d As New frmConfigureWorTelecommand(ci, Nothing)
+                d.BuildingPassword = ""
+                d.RadioPreampleDuration = 5500
+                d.Show()
+                Pump(100)
+                Find(Of Button)(d, "Button12").PerformClick()
+                Find(Of TextBox)(d, "txtWSL868_WakeupTime").Text = ""
+                Find(Of Button)(d, "Button14").PerformClick()
+                Assert.Empty(m_Messages)
+                Assert.Equal("5500", Find(Of TextBox)(d, "txtWSL868_WakeupTime").Text)
+            End Using
+        Finally
+            ci.CloseConnection()
+        End Try
     End Sub
 
 End Class
