@@ -310,12 +310,12 @@ Partial Public Class CInterfaces
             ' text passed to the dial call.
             If (ResponseString.Contains("CONNECT") = True) Then
                 TraceLogger.TraceLogMessage(DateTime.Now, Me.CommPortName, "GSM Data Connection Established", Color.White, True, Color.Blue, 0, False, Nothing)
-                MessageBox.Show(ResponseString & " sulla porta " & Me.m_CommPortName & " !!)")
+                MessageBox.Show(ResponseString & " sulla porta " & Me.CommPortName & " !!)")
                 Me.m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED
                 Return (True)
             Else
                 TraceLogger.TraceLogMessage(DateTime.Now, Me.CommPortName, "GSM Data Connection FAILED!!", Color.White, True, Color.Blue, 0, False, Nothing)
-                MessageBox.Show(ResponseString & " sulla porta " & Me.m_CommPortName & " !!)")
+                MessageBox.Show(ResponseString & " sulla porta " & Me.CommPortName & " !!)")
                 Me.m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.GSM_FAILED
                 Me.GSMInterface.ClosePort()
                 Return (False)
