@@ -268,7 +268,7 @@ Public Class CWSL868
             ' attaches later go to this instance.
             m_CInterface = New CInterfaces(False, False, "", False)
             m_CommPort = CommPort
-            If m_CInterface.Execute_OpenConnection(m_CommPort, boHideMsg, True) = False Then
+            If m_CInterface.Execute_OpenConnection(m_CommPort, Not boHideMsg, True) = False Then
                 m_Status = e_ConnectionStatus.BUSY
                 GoTo checkver
             End If
