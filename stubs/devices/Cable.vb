@@ -1,13 +1,16 @@
 ' Shared by the device stand-ins (Wsl868Device, GsmDevice, BitxxrmDevice, Rs232Device): the device
 ' end of a virtual serial cable, i.e. the pty that stubs/cable.sh links at /tmp/ttyNAME.dev, opened
-' as a FileStream. It stands in for the device's UART: a reader thread queues what the PC sends so
-' a device can wait for a byte with a timeout, and each reply goes out in one write.
+' as two FileStreams, one for the reader and one for the writer, so that each reply goes out once.
+' It stands in for the device's UART: a reader thread queues what the PC sends so a device can wait
+' for a byte with a timeout, and each reply goes out in one write.
 Public Class Cable
-    Private m_Stream As System.IO.FileStream
+    Private m_Reader As System.IO.FileStream
+    Private m_Writer As System.IO.FileStream
     Private m_Rx As New System.Collections.Concurrent.BlockingCollection(Of Byte)
 
     Public Sub New(path As String)
-        m_Stream = New System.IO.FileStream(path, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.ReadWrite, 1)
+        m_Reader = New System.IO.FileStream(path, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite, 1)
+        m_Writer = New System.IO.FileStream(path, System.IO.FileMode.Open, System.IO.FileAccess.Write, System.IO.FileShare.ReadWrite, 1)
         Dim reader As New System.Threading.Thread(AddressOf ReadLoop)
         reader.IsBackground = True
         reader.Start()
@@ -18,7 +21,7 @@ Public Class Cable
         Dim n As Integer
         Try
             Do
-                n = m_Stream.Read(buffer, 0, buffer.Length)
+                n = m_Reader.Read(buffer, 0, buffer.Length)
                 For i = 0 To n - 1
                     m_Rx.Add(buffer(i))
                 Next
@@ -54,8 +57,8 @@ Public Class Cable
     End Function
 
     Public Sub Write(data() As Byte)
-        m_Stream.Write(data, 0, data.Length)
-        m_Stream.Flush()
+        m_Writer.Write(data, 0, data.Length)
+        m_Writer.Flush()
     End Sub
 
     Public Sub Write(text As String)
