@@ -728,6 +728,16 @@ Public Class CTMTC
     End Function
 
     ''' <summary>
+    ''' The TC type/subtype name, or its hex value (e.g. an HDLC control word) when it has none.
+    ''' </summary>
+    Public Shared Function ConvertTypeSubTypeToString(ByVal u16TypeSubtype As UInt16) As String
+        If u16TypeSubtype <= Byte.MaxValue AndAlso [Enum].IsDefined(GetType(t_TMTC_TC_TypeSubType), CByte(u16TypeSubtype)) Then
+            Return CType(CByte(u16TypeSubtype), t_TMTC_TC_TypeSubType).ToString
+        End If
+        Return "0x" & u16TypeSubtype.ToString("X4")
+    End Function
+
+    ''' <summary>
     ''' Ottiene le informazioni relative all’origine di una Telemetria
     ''' </summary>
     ''' <param name="tmtcPacket">Oggetto contenente il pacchetto</param>
@@ -738,16 +748,6 @@ Public Class CTMTC
     ''' <history>
     ''' 25/02/2019 Creata x gestione Telemetrie in Out à Coda con ordine Fifo
     ''' </history>
-    ''' <summary>
-    ''' The TC type/subtype name, or its hex value (e.g. an HDLC control word) when it has none.
-    ''' </summary>
-    Public Shared Function ConvertTypeSubTypeToString(ByVal u16TypeSubtype As UInt16) As String
-        If u16TypeSubtype <= Byte.MaxValue AndAlso [Enum].IsDefined(GetType(t_TMTC_TC_TypeSubType), CByte(u16TypeSubtype)) Then
-            Return CType(CByte(u16TypeSubtype), t_TMTC_TC_TypeSubType).ToString
-        End If
-        Return "0x" & u16TypeSubtype.ToString("X4")
-    End Function
-
     Public Shared Function GetTM_SrcTCInfo(ByVal tmtcPacket As Byte(),
                                            ByRef u16SrcSeqCntr As UShort,
                                            ByRef TypeSubtype As Byte) As Boolean
