@@ -6,7 +6,7 @@
 #   /dev/ttyUSB1  GSM modem                stubs/devices/GsmDevice.vb
 #   /dev/ttyUSB2  BITxxRM radio modem      stubs/devices/BitxxrmDevice.vb
 #   /dev/ttyUSB4  WSL868 dongle in M-Bus mode, sending a MAD meter telegram (1000 L)
-#   /dev/ttyUSB3  XBee module              stubs/devices/XBeeDevice.vb (once it exists)
+#   /dev/ttyUSB3  XBee module              stubs/devices/XBeeDevice.vb
 #   /dev/ttyS1    RS232 peer, TM/TC        stubs/devices/Rs232Device.vb Tmtc
 #   /dev/ttyS2    RS232 peer, HDLC         stubs/devices/Rs232Device.vb Hdlc
 # The stand-ins run in the background (log /tmp/ttyNAME.dev.log); running the script again restarts them with
@@ -40,6 +40,6 @@ start USB0 Wsl868 /tmp/ttyUSB0.dev
 start USB1 Gsm /tmp/ttyUSB1.dev
 start USB2 Bitxxrm /tmp/ttyUSB2.dev
 start USB4 Wsl868 /tmp/ttyUSB4.dev mbus=2044C5147856341201077A2A2000002F2F0000000000000413E80300000000000000
-[ -f stubs/devices/XBeeDevice.vb ] && start USB3 XBee /tmp/ttyUSB3.dev
+start USB3 XBee /tmp/ttyUSB3.dev
 start S1 Rs232 /tmp/ttyS1.dev Tmtc
 start S2 Rs232 /tmp/ttyS2.dev Hdlc

@@ -1,4 +1,4 @@
-' Stands in for the BITxxRM radio modem as CBITxxRMCommPort talks to it (PROTOCOLS.md section 5):
+' Stands in for the BITxxRM radio modem as CBITxxRMCommPort talks to it:
 ' commands "AT+xx=..." (or the remote form "AT+RCxx=...") ending in CR. A read "AT+xx=???" answers
 ' the setting's value in decimal, a write "AT+xx=ddd" stores it and answers "Ok"; "AT+CF=SET" keeps
 ' the settings as the saved ones, "AT+CF=RST" goes back to them, "AT+CF=???" lists the settings;

@@ -1,8 +1,9 @@
-' Shared by the device stand-ins (Wsl868Device, GsmDevice, BitxxrmDevice, Rs232Device): the device
-' end of a virtual serial cable, i.e. the pty that stubs/cable.sh links at /tmp/ttyNAME.dev, opened
-' as two FileStreams, one for the reader and one for the writer, so that each reply goes out once.
-' It stands in for the device's UART: a reader thread queues what the PC sends so a device can wait
-' for a byte with a timeout, and each reply goes out in one write.
+' Shared by the device stand-ins (Wsl868Device, Wsl868RadioDevice, GsmDevice, BitxxrmDevice,
+' Rs232Device, XBeeDevice): the device end of a virtual serial cable, i.e. the pty that
+' stubs/cable.sh links at /tmp/ttyNAME.dev, opened as two FileStreams, one for the reader and one
+' for the writer, so that each reply goes out once. It stands in for the device's UART: a reader
+' thread queues what the PC sends so a device can wait for a byte with a timeout, and each reply
+' goes out in one write.
 Public Class Cable
     Private m_Reader As System.IO.FileStream
     Private m_Writer As System.IO.FileStream
@@ -80,7 +81,7 @@ Public Class Cable
         If tm IsNot Nothing Then Write(tm)
     End Sub
 
-    ''' <summary>The TM (PROTOCOLS.md section 2) answering a valid TC, or Nothing when tc is not one:
+    ''' <summary>The TM answering a valid TC, or Nothing when tc is not one:
     ''' addresses swapped, type/subtype and counter of the TC echoed at [15..17], the TC data as
     ''' the TM data, dated now, numbered by the device's own counter.</summary>
     Public Shared Function AnswerTC(tc() As Byte, ByRef tmCounter As UShort) As Byte()

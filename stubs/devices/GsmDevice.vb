@@ -1,5 +1,5 @@
-' Stands in for the GSM modem with its CSD data call as CGSMCommPort and CInterfaces talk to it
-' (PROTOCOLS.md section 4): AT commands ending in CR (LF ignored) answered "\r\nOK\r\n" or
+' Stands in for the GSM modem with its CSD data call as CGSMCommPort and CInterfaces talk to it:
+' AT commands ending in CR (LF ignored) answered "\r\nOK\r\n" or
 ' "\r\nERROR\r\n" in one burst, echo on until ATE0, AT+CSQ from its own signal value, ATD<number>
 ' connects ("\r\nCONNECT 9600\r\n") to a remote that answers each TC with its matching TM, "+++"
 ' (no guard time, no reply) returns to command mode and ATH hangs up.

@@ -1,5 +1,5 @@
-' Stands in for a device wired to a plain RS232 port as CRS232CommPort talks to it (PROTOCOLS.md
-' section 3), in the mode given by the third argument:
+' Stands in for a device wired to a plain RS232 port as CRS232CommPort talks to it, in the mode
+' given by the third argument:
 '   Tmtc (default): each TC (first byte 08, length in byte 3) is answered with its matching TM;
 '   Hdlc: each frame 7E esc(addr ctrl info crc) 7F with a good CRC-16/CCITT-FALSE (init FFFF) is
 '         answered with a frame from the device's own address, the same ctrl, and as info the

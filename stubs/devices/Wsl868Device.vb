@@ -1,5 +1,5 @@
 ' Stands in for the WSL868 868 MHz USB radio dongle (a plain WSL868: DTF 3,0,0, FW 1.2.0) as
-' CWSL868CommPort talks to it: API frames 7E LEN payload cs (PROTOCOLS.md section 1). Every AT
+' CWSL868CommPort talks to it: API frames 7E LEN payload cs. Every AT
 ' command answers from the dongle's own settings (a value written is read back, KC write increments
 ' one key counter, unknown command -> status 2); a TX request gets its TX status, and a TC inside it
 ' gets the matching TM back in an RX frame from the addressed node; RS streams RSSI samples until
@@ -136,7 +136,7 @@ Public Class Wsl868Device
         SendFrame(response)
     End Sub
 
-    ''' <summary>RSSI logger (PROTOCOLS.md 1.8): after the RS answer, raw |RSSI| bytes, 16 every 25 ms (the
+    ''' <summary>RSSI logger: after the RS answer, raw |RSSI| bytes, 16 every 25 ms (the
     ''' PC takes at most 17 per DataReceived), until the PC sends anything; then the line stays quiet a
     ''' while before that command is answered.</summary>
     Private Shared Sub StreamRssi()

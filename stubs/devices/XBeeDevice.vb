@@ -1,4 +1,4 @@
-' Stands in for a Digi XBee 802.15.4 module as CXBEECommPort talks to it (PROTOCOLS.md section 6).
+' Stands in for a Digi XBee 802.15.4 module as CXBEECommPort talks to it.
 ' AP=0 (transparent, the factory setting): what the PC sends would go out over the air and is dropped,
 ' except "+++" between two guard times (GT), which answers "OK" and enters command mode: lines
 ' "ATxx[ value]" ending in CR, values in hex, answered "OK", the value, or "ERROR"; ATCN, or CT
