@@ -389,7 +389,6 @@ Public Class CBITxxRMCommPort
             Do
                 If serialPort.BytesToRead > 0 Then strRcvAux &= serialPort.ReadExisting()
             Loop Until Now >= daCollectEnd
-            ' Cleared before ParseReceivedString, which treats a set flag as a timeout.
             m_gTimeoutIsExpired = False
 
             LogDebugRX(strRcvAux)

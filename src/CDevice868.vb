@@ -97,9 +97,6 @@ Public Class CDevice868
         Public RX_RSSI As Integer
     End Structure
 
-    Public Sub New()
-    End Sub
-
     Public WriteOnly Property SetCurrentInterface As CInterfaces
         Set(ByVal value As CInterfaces)
             m_CInterface = value

@@ -315,7 +315,7 @@ Public Class CGSMCommPort
 	Public Sub commMessageQueue_onDataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles serialPort.DataReceived
 
 		If CallingActionCommandMode = t_CommandMode.GSM_COMMAND_MODE_AT Then
-			Dim i As Integer, str As String, RxLsatResponse As String
+			Dim i As Integer, RxLsatResponse As String
 			Dim numchars As Integer = serialPort.BytesToRead
 			Dim stRxBuffer As String = ""
 			' The 500 ms collection window is timed by the clock: a WinForms timer would tick only on
@@ -325,8 +325,6 @@ Public Class CGSMCommPort
 			Do
 				If serialPort.BytesToRead > 0 Then stRxBuffer &= serialPort.ReadExisting()
 			Loop Until Now >= daCollectEnd
-			' Clearing the flag here makes ParseReceivedString compare the reply instead of taking
-			' its timeout branch.
 			m_gTimeoutIsExpired = False
 
 			LogDebugRX(stRxBuffer)
