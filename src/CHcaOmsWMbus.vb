@@ -1,7 +1,7 @@
 Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
 
 
-Public Sub New(ByVal payload() As Byte, ByVal AESKeyMBUS As String)
+    Public Sub New(ByVal payload() As Byte, ByVal AESKeyMBUS As String)
         MyBase.New(payload, AESKeyMBUS)
     End Sub
 

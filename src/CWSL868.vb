@@ -83,58 +83,58 @@ Public Class CWSL868
     Private Sub onRXPacketHandler(ByVal TMTC_channel As CInterfaces.t_CHANNEL, ByVal RxPacket As CInterfaces.t_CommandInterfaceHandler, ByVal msg As String)
         ' Samples arrive on the serial thread; GetDataUntilTime reads them under the same lock.
         SyncLock m_RssiSamples
-        If RxPacket.Response = CInterfaces.e_INTERFACE_REQUEST.RX_RSSI_BUFFER Then
-            If m_AcquisitionMode = e_ACQUISITION_MODE.MEAN Then
-                For i = 0 To RxPacket.stPackage.RFdata.Length - 1
-                    m_meanCnt += 1
-                    ' Raw values are negated, so stored samples are negative numbers.
-                    m_meanRSSI += Convert.ToDouble(-1 * RxPacket.stPackage.RFdata(i))
-                    ' Counters persist across packets, so a window can span several buffers. With
-                    ' a window of 150 and packets of 64 values, the first sample is emitted at the
-                    ' 22nd value of the third packet.
-                    If m_meanCnt >= m_FilterSize Then
-                        AddNewData()
-                    End If
-                Next
-            ElseIf m_AcquisitionMode = e_ACQUISITION_MODE.MEAN_WITH_THRESHOLD Then
-
-                For i = 0 To RxPacket.stPackage.RFdata.Length - 1
-                    Dim value As Double = Convert.ToDouble(-1 * RxPacket.stPackage.RFdata(i))
-                    ' On the first value after a reset, m_meanCnt is 0 and 0/0 gives NaN in Double
-                    ' division. The comparison is then False, so a new window always starts in the
-                    ' accumulating branch.
-                    If Math.Abs(value - m_meanRSSI / m_meanCnt) > m_RssiThreshold Then
-                        ' A jump beyond the threshold restarts the window on this single value and
-                        ' emits it at once. For example, with mean -60, threshold 10 and value
-                        ' -75, the difference is 15, so -75 is stored and the count restarts at 1.
-                        m_meanRSSI = value
-                        m_meanCnt = 1
-                        Dim sample As T_RSSI_SAMPLE
-                        sample.time = Now
-                        sample.value = m_meanRSSI / m_meanCnt
-
-                        m_RssiSamples.Add(sample)
-                    Else
-
-
+            If RxPacket.Response = CInterfaces.e_INTERFACE_REQUEST.RX_RSSI_BUFFER Then
+                If m_AcquisitionMode = e_ACQUISITION_MODE.MEAN Then
+                    For i = 0 To RxPacket.stPackage.RFdata.Length - 1
                         m_meanCnt += 1
-                        m_meanRSSI += value
+                        ' Raw values are negated, so stored samples are negative numbers.
+                        m_meanRSSI += Convert.ToDouble(-1 * RxPacket.stPackage.RFdata(i))
+                        ' Counters persist across packets, so a window can span several buffers. With
+                        ' a window of 150 and packets of 64 values, the first sample is emitted at the
+                        ' 22nd value of the third packet.
                         If m_meanCnt >= m_FilterSize Then
-                            ' m_FilterSize only picks up a changed FilterSizeMax here, once a
-                            ' window completes in this mode. MEAN mode never refreshes it.
-                            m_FilterSize = m_FilterSizeMax
+                            AddNewData()
+                        End If
+                    Next
+                ElseIf m_AcquisitionMode = e_ACQUISITION_MODE.MEAN_WITH_THRESHOLD Then
+
+                    For i = 0 To RxPacket.stPackage.RFdata.Length - 1
+                        Dim value As Double = Convert.ToDouble(-1 * RxPacket.stPackage.RFdata(i))
+                        ' On the first value after a reset, m_meanCnt is 0 and 0/0 gives NaN in Double
+                        ' division. The comparison is then False, so a new window always starts in the
+                        ' accumulating branch.
+                        If Math.Abs(value - m_meanRSSI / m_meanCnt) > m_RssiThreshold Then
+                            ' A jump beyond the threshold restarts the window on this single value and
+                            ' emits it at once. For example, with mean -60, threshold 10 and value
+                            ' -75, the difference is 15, so -75 is stored and the count restarts at 1.
+                            m_meanRSSI = value
+                            m_meanCnt = 1
                             Dim sample As T_RSSI_SAMPLE
                             sample.time = Now
                             sample.value = m_meanRSSI / m_meanCnt
-                            m_RssiSamples.Add(sample)
-                            m_meanRSSI = 0
-                            m_meanCnt = 0
 
+                            m_RssiSamples.Add(sample)
+                        Else
+
+
+                            m_meanCnt += 1
+                            m_meanRSSI += value
+                            If m_meanCnt >= m_FilterSize Then
+                                ' m_FilterSize only picks up a changed FilterSizeMax here, once a
+                                ' window completes in this mode. MEAN mode never refreshes it.
+                                m_FilterSize = m_FilterSizeMax
+                                Dim sample As T_RSSI_SAMPLE
+                                sample.time = Now
+                                sample.value = m_meanRSSI / m_meanCnt
+                                m_RssiSamples.Add(sample)
+                                m_meanRSSI = 0
+                                m_meanCnt = 0
+
+                            End If
                         End If
-                    End If
-                Next
+                    Next
+                End If
             End If
-        End If
         End SyncLock
 
     End Sub
