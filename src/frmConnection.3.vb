@@ -71,7 +71,9 @@ Partial Public Class frmConnection
         End If
 
         '== enable or disable connection buttons
-        If (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.WSL868_CONNECTED_IN_USE) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.BITxxRM_CONNECTED) Then
+        ' A link is up: a second Open would build a second port on the same device.
+        Dim boLinkUp As Boolean = (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.WSL868_CONNECTED_IN_USE) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.BITxxRM_CONNECTED)
+        If boLinkUp Then
             ' Close stays enabled in both branches; only Open changes.
             tsbuttOpenConnection.Enabled = False
             tsbuttCloseConnection.Enabled = True
@@ -118,7 +120,7 @@ Partial Public Class frmConnection
         End If
 
         '=====================================================================================
-        If (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.WSL868_CONNECTED_IN_USE) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.BITxxRM_CONNECTED) Then
+        If boLinkUp Then
             ' This repeats the button test above and gives the same result.
             tsbuttOpenConnection.Enabled = False
             tsbuttCloseConnection.Enabled = True
