@@ -288,7 +288,7 @@ Public Class CBITxxRMCommPort
                 .StopBits = StopBits
                 .Handshake = Handshake
                 ' Mono throws NotImplementedException on this setter; 1 is already its default there.
-                If Type.GetType("Mono.Runtime") Is Nothing Then .ReceivedBytesThreshold = 1
+                If Not MonoSerial.IsMono Then .ReceivedBytesThreshold = 1
                 .ReadTimeout = ReadTimeoutMS
             End With
             serialPort.Open()

@@ -240,7 +240,7 @@ Public Class CGSMCommPort
 				.Handshake = Handshake
 				' With a threshold of 1, DataReceived fires as soon as a single byte is available.
 				' Mono throws NotImplementedException on this setter; 1 is already its default there.
-				If Type.GetType("Mono.Runtime") Is Nothing Then .ReceivedBytesThreshold = 1
+				If Not MonoSerial.IsMono Then .ReceivedBytesThreshold = 1
 				' onDataReceived: Scatta appena ricevuto un byte
 			End With
 

@@ -254,7 +254,7 @@ Partial Public Class CRS232CommPort
                 End If
                 ' DataReceived can fire as soon as a single byte arrives.
                 ' Mono throws NotImplementedException on this setter; 1 is already its default there.
-                If Type.GetType("Mono.Runtime") Is Nothing Then .ReceivedBytesThreshold = 1  '1 byte break a trigger event onDataReceived
+                If Not MonoSerial.IsMono Then .ReceivedBytesThreshold = 1  '1 byte break a trigger event onDataReceived
                 .ReadBufferSize = 4096 ' Modified 21.11.2014 replace 1024 for test Modified 08.05.2014. replace 3072
                 .WriteBufferSize = 2048
 

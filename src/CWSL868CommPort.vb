@@ -778,7 +778,7 @@ Public Class CWSL868CommPort
                 .Handshake = Handshake
                 ' DataReceived is raised as soon as one byte is pending.
                 ' Mono throws NotImplementedException on this setter; 1 is already its default there.
-                If Type.GetType("Mono.Runtime") Is Nothing Then .ReceivedBytesThreshold = 1
+                If Not MonoSerial.IsMono Then .ReceivedBytesThreshold = 1
                 .WriteTimeout = 1500
             End With
 

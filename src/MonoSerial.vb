@@ -9,8 +9,13 @@ Imports System.Threading
 ''' </summary>
 Public Module MonoSerial
 
+    ''' <summary>
+    ''' True on Mono, which also throws NotImplementedException on SerialPort.ReceivedBytesThreshold.
+    ''' </summary>
+    Public ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+
     Public Sub WatchDataReceived(ByVal port As SerialPort)
-        If Type.GetType("Mono.Runtime") Is Nothing Then Exit Sub
+        If Not IsMono Then Exit Sub
         Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
         Dim raise = GetType(SerialPort).GetMethod("OnDataReceived", flags, Nothing, New Type() {GetType(SerialDataReceivedEventArgs)}, Nothing)
         Dim args = Activator.CreateInstance(GetType(SerialDataReceivedEventArgs), flags, Nothing, New Object() {SerialData.Chars}, Nothing)
