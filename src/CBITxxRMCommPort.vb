@@ -122,11 +122,12 @@ Public Class CBITxxRMCommPort
 
     ''' <summary>
     ''' Both the UI thread and the DataReceived thread log here, so appends to the shared list are
-    ''' locked on its SyncRoot. Nothing is logged when g_LowLevelEnableLog is False.
+    ''' locked on its SyncRoot. Nothing is logged when g_LowLevelEnableLog is False or no list was
+    ''' passed to the constructor.
     ''' </summary>
     Public Sub TraceLog(ByVal msgLevel As CLogManager.e_MESSAGE_LEVEL, ByVal msgType As CLogManager.e_MESSAGE_TYPE, ByVal msg As String)
 
-        If CLogManager.g_LowLevelEnableLog = False Then Exit Sub
+        If CLogManager.g_LowLevelEnableLog = False OrElse m_MessageLogListCallback Is Nothing Then Exit Sub
 
         Dim OutLogMessage As CLogManager.t_MESSAGE = New CLogManager.t_MESSAGE
         SyncLock m_MessageLogListCallback.SyncRoot
@@ -233,7 +234,7 @@ Public Class CBITxxRMCommPort
         st = st.Replace(Chr(&HC), "<0x12>")
         HexValue = "(hex): " & HexValue & " || (text):" & st
 
-        TraceLog(CLogManager.e_MESSAGE_LEVEL.NOTICE, CLogManager.e_MESSAGE_TYPE.SEND, serialPort.PortName & " RX: " & HexValue)
+        TraceLog(CLogManager.e_MESSAGE_LEVEL.NOTICE, CLogManager.e_MESSAGE_TYPE.RECV, serialPort.PortName & " RX: " & HexValue)
 
         Return True
     End Function
@@ -272,9 +273,8 @@ Public Class CBITxxRMCommPort
 #Region "Open Close Port"
 
     ''' <summary>
-    ''' Any open connection is closed first so the new settings take effect. DataBits is always 8,
-    ''' whatever the argument. ReceivedBytesThreshold 1 raises DataReceived as soon as one byte is
-    ''' buffered. ReadTimeout bounds each ReadByte in the packet path. Any failure returns False
+    ''' Any open connection is closed first so the new settings take effect. ReceivedBytesThreshold 1
+    ''' raises DataReceived as soon as one byte is buffered. ReadTimeout bounds each ReadByte in the packet path. Any failure returns False
     ''' without logging.
     ''' </summary>
     Public Function OpenPort(ByVal PortName As String, ByVal Baudrate As Integer, ByVal Parity As System.IO.Ports.Parity, ByVal DataBits As Integer, ByVal StopBits As System.IO.Ports.StopBits, ByVal Handshake As System.IO.Ports.Handshake, Optional ByVal ReadTimeoutMS As Integer = 500) As Boolean
@@ -284,7 +284,7 @@ Public Class CBITxxRMCommPort
                 .PortName = PortName
                 .BaudRate = Baudrate
                 .Parity = Parity
-                .DataBits = 8 'DataBits
+                .DataBits = DataBits
                 .StopBits = StopBits
                 .Handshake = Handshake
                 ' Mono throws NotImplementedException on this setter; 1 is already its default there.
@@ -590,7 +590,7 @@ Public Class CBITxxRMCommPort
             ATCmd.NumberOfByteToRx = 1
 
             commMessageQueue_PutNewMsg(ATCmd)
-            commMessageQueue_SendMessage()
+            If Not commMessageQueue_SendMessage() Then Return False
 
             Return True
         Catch ex As Exception
@@ -692,6 +692,8 @@ Public Class CBITxxRMCommPort
             Return True
         Catch ex As Exception
             TraceException(m_MODULENAME, ex)
+            ' A failed AT write must not leave the port BUSY for every later command.
+            m_PortStatus = e_PORTSTATUS.IDLE
             Return False
         End Try
 

@@ -466,8 +466,9 @@ Public Class CWSL868CommPort
     End Function
 
     Public Sub TraceLog(ByVal msgLevel As SEUTILS.CLogManager.e_MESSAGE_LEVEL, ByVal msgType As SEUTILS.CLogManager.e_MESSAGE_TYPE, ByVal msg As String)
-        ' Nothing is logged unless the global low-level flag is set.
-        If SEUTILS.CLogManager.g_LowLevelEnableLog Then
+        ' Nothing is logged unless the global low-level flag is set and a list was passed to the
+        ' constructor.
+        If SEUTILS.CLogManager.g_LowLevelEnableLog AndAlso m_MessageLogListCallback IsNot Nothing Then
             Dim logMsg As New SEUTILS.CLogManager.t_MESSAGE
             With logMsg
                 ' Locked because log lines come both from the DataReceived worker thread and from

@@ -137,4 +137,20 @@ Public Class SerialDeviceTests
             ci.CloseConnection()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub Drivers_WithoutALogList_OpenWhileLowLevelLoggingIsOn()
+        Dim bitxxrm As New CBITxxRMCommPort(DeviceFixture.SilentPort, Nothing, New SEUTILS.CLogManager)
+        Dim wsl868 As New CWSL868CommPort(DeviceFixture.SilentPort, Nothing, New SEUTILS.CLogManager)
+        SEUTILS.CLogManager.g_LowLevelEnableLog = True
+        Try
+            Assert.True(bitxxrm.OpenPort(DeviceFixture.SilentPort, 9600, IO.Ports.Parity.None, 8, IO.Ports.StopBits.One, IO.Ports.Handshake.None))
+            Assert.True(bitxxrm.ClosePort())
+            Assert.True(wsl868.OpenPort(DeviceFixture.SilentPort, 9600, IO.Ports.Parity.None, 8, IO.Ports.StopBits.One, IO.Ports.Handshake.None, 500, False))
+        Finally
+            SEUTILS.CLogManager.g_LowLevelEnableLog = False
+            bitxxrm.ClosePort()
+            wsl868.ClosePort(False)
+        End Try
+    End Sub
 End Class
