@@ -200,7 +200,7 @@ Public Class CGSMCommPort
 		st = st.Replace(ControlChars.FormFeed, "<0x12>")
 		stHex = "(hex): " + stHex + " || (text):" + st
 
-		TraceLog(e_MESSAGE_LEVEL.Normal, e_MESSAGE_TYPE.DebugInfoCriticalDetail, serialPort.PortName + " RX: " + stHex)
+		TraceLog(e_MESSAGE_LEVEL.Normal, e_MESSAGE_TYPE.DebugInfoDetail, serialPort.PortName + " RX: " + stHex)
 		Return True
 
 	End Function
@@ -235,12 +235,14 @@ Public Class CGSMCommPort
 				.PortName = PortName
 				.BaudRate = Baudrate
 				.Parity = Parity
-				.DataBits = 8
+				.DataBits = DataBits
 				.StopBits = StopBits
 				.Handshake = Handshake
 				' With a threshold of 1, DataReceived fires as soon as a single byte is available.
 				' Mono throws NotImplementedException on this setter; 1 is already its default there.
 				If Not MonoSerial.IsMono Then .ReceivedBytesThreshold = 1
+				' Bounds each ReadByte of a data packet, so a packet cut short cannot hold the handler.
+				.ReadTimeout = 500
 				' onDataReceived: Scatta appena ricevuto un byte
 			End With
 
@@ -341,53 +343,63 @@ Public Class CGSMCommPort
 
 		ElseIf CallingActionCommandMode = t_CommandMode.GSM_COMMAND_MODE_DATA Then
 			' receive data - Wait for 9 bytes for the TMTC header packet ( HDR: |TYPE|SRC ADD|DST ADD|    DATA SIZE    ...etc.. 
-			Dim rxBuff(TMTC_TC_HEADER_SIZE - 1) As Byte
 			Dim i As Integer
 
-			' ReadByte blocks until a byte arrives or the port's ReadTimeout expires, so the
-			' handler waits here for the whole packet.
-			rxBuff(0) = CType(serialPort.ReadByte(), Byte)
-			' Only a first byte of TC or TM starts a packet. Otherwise just that one byte is
-			' consumed and logged, and the next bytes come through later DataReceived events.
-			If rxBuff(0) = TMTC_TC Or rxBuff(0) = TMTC_TM Then
-				rxBuff(1) = CType(serialPort.ReadByte(), Byte)
-				rxBuff(2) = CType(serialPort.ReadByte(), Byte)
-				rxBuff(3) = CType(serialPort.ReadByte(), Byte)
-				rxBuff(4) = CType(serialPort.ReadByte(), Byte)
-				rxBuff(5) = CType(serialPort.ReadByte(), Byte)
-				rxBuff(6) = CType(serialPort.ReadByte(), Byte)
-				rxBuff(7) = CType(serialPort.ReadByte(), Byte)
-				rxBuff(8) = CType(serialPort.ReadByte(), Byte)
+			Try
+				' One DataReceived event may cover a stray byte and the packet behind it, or several
+				' packets, and no new event comes for bytes already waiting. The loop reads until none
+				' are pending.
+				Do
+					Dim rxBuff(TMTC_TC_HEADER_SIZE - 1) As Byte
+					' ReadByte blocks until a byte arrives or the port's ReadTimeout (500 ms) expires, so
+					' the handler waits here for the whole packet.
+					rxBuff(0) = CType(serialPort.ReadByte(), Byte)
+					' Only a first byte of TC or TM starts a packet. Otherwise just that one byte is
+					' consumed and logged, and the loop goes on with the bytes behind it.
+					If rxBuff(0) = TMTC_TC Or rxBuff(0) = TMTC_TM Then
+						rxBuff(1) = CType(serialPort.ReadByte(), Byte)
+						rxBuff(2) = CType(serialPort.ReadByte(), Byte)
+						rxBuff(3) = CType(serialPort.ReadByte(), Byte)
+						rxBuff(4) = CType(serialPort.ReadByte(), Byte)
+						rxBuff(5) = CType(serialPort.ReadByte(), Byte)
+						rxBuff(6) = CType(serialPort.ReadByte(), Byte)
+						rxBuff(7) = CType(serialPort.ReadByte(), Byte)
+						rxBuff(8) = CType(serialPort.ReadByte(), Byte)
 
-				' A length below 9 would shrink the buffer under the header size, so the packet is
-				' dropped here and its remaining bytes are left in the port.
-				If rxBuff(3) < TMTC_TC_HEADER_SIZE Then
-					LogDebugRX("Bad TMTC")
-					TraceLog_ByteArray(rxBuff, rxBuff.Length, e_MESSAGE_TYPE.DebugInfoDetail)
-					Return
-				End If
+						' A length below 9 would shrink the buffer under the header size, so the packet is
+						' dropped here and its remaining bytes are left in the port.
+						If rxBuff(3) < TMTC_TC_HEADER_SIZE Then
+							LogDebugRX("Bad TMTC")
+							TraceLog_ByteArray(rxBuff, rxBuff.Length, e_MESSAGE_TYPE.DebugInfoDetail)
+							Return
+						End If
 
-				' Byte 3 of the header is the total packet length, header included. For example,
-				' 20 grows the buffer to 20 bytes, and the loop below reads 11 payload bytes after
-				' the 9 header bytes. Being one byte, a packet is at most 255 bytes.
-				ReDim Preserve rxBuff(rxBuff(3) - 1) ' resize array
+						' Byte 3 of the header is the total packet length, header included. For example,
+						' 20 grows the buffer to 20 bytes, and the loop below reads 11 payload bytes after
+						' the 9 header bytes. Being one byte, a packet is at most 255 bytes.
+						ReDim Preserve rxBuff(rxBuff(3) - 1) ' resize array
 
-				' reading all bytes, the packet is completed
-				For i = 0 To rxBuff.Length - TMTC_TC_HEADER_SIZE - 1
-					rxBuff(TMTC_TC_HEADER_SIZE + i) = CType(serialPort.ReadByte(), Byte)
-				Next i
+						' reading all bytes, the packet is completed
+						For i = 0 To rxBuff.Length - TMTC_TC_HEADER_SIZE - 1
+							rxBuff(TMTC_TC_HEADER_SIZE + i) = CType(serialPort.ReadByte(), Byte)
+						Next i
 
-				TraceLog_ByteArray(rxBuff, rxBuff.Length, e_MESSAGE_TYPE.DebugInfoDetail)
+						TraceLog_ByteArray(rxBuff, rxBuff.Length, e_MESSAGE_TYPE.DebugInfoDetail)
 
-				m_PortStatus = t_PORTSTATUS.Idle
-				ProcessTMTCPacket(rxBuff)
+						m_PortStatus = t_PORTSTATUS.Idle
+						ProcessTMTCPacket(rxBuff)
 
-			Else
+					Else
 
-				LogDebugRX("Bad TMTC")
-				TraceLog_ByteArray(rxBuff, rxBuff.Length, e_MESSAGE_TYPE.DebugInfoDetail)
+						LogDebugRX("Bad TMTC")
+						TraceLog_ByteArray(rxBuff, rxBuff.Length, e_MESSAGE_TYPE.DebugInfoDetail)
 
-			End If
+					End If
+				Loop While serialPort.BytesToRead > 0
+			Catch ex As TimeoutException
+				' A packet cut short is dropped with the bytes read of it.
+				TraceException(m_MODULENAME, ex)
+			End Try
 
 		End If
 
@@ -501,7 +513,7 @@ Public Class CGSMCommPort
 			msg.NumberOfByteToRx = 1
 
 			commMessageQueue_PutNewMsg(msg)
-			commMessageQueue_SendMessage()
+			If Not commMessageQueue_SendMessage() Then Return False
 			Return True
 
 		Catch ex As Exception
@@ -545,14 +557,17 @@ Public Class CGSMCommPort
 				m_PortStatus = t_PORTSTATUS.Idle
 			ElseIf CallingActionCommandMode = t_CommandMode.GSM_COMMAND_MODE_DATA Then
 				m_PortStatus = t_PORTSTATUS.busy
-				rs232SendPacket(m_GSMCurrentMsg.DataPacket)
+				Dim boSent As Boolean = rs232SendPacket(m_GSMCurrentMsg.DataPacket)
 				m_PortStatus = t_PORTSTATUS.Idle
+				If Not boSent Then Return False
 			End If
 
 			Return True
 
 		Catch ex As Exception
 			TraceException(m_MODULENAME, ex)
+			' A failed write must not leave the port busy for every later send.
+			m_PortStatus = t_PORTSTATUS.Idle
 			Return False
 		End Try
 

@@ -18,6 +18,13 @@ Public Class SerialDeviceTests
         Return ch
     End Function
 
+    ''' <summary>Bytes a device sends, written into the device end of its cable (stubs/cable.sh).</summary>
+    Private Shared Sub DeviceSends(deviceEnd As String, ParamArray data() As Byte)
+        Using cable As New IO.FileStream(deviceEnd, IO.FileMode.Open, IO.FileAccess.Write, IO.FileShare.ReadWrite, 1)
+            cable.Write(data, 0, data.Length)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Wsl868_OpenReadsTheDongle_ThenNetworkInfoWrittenIsReadBack()
         Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
@@ -91,13 +98,20 @@ Public Class SerialDeviceTests
     End Sub
 
     <Fact>
-    Public Sub Gsm_OpenDialsTheModem_ThenHangsUp()
+    Public Sub Gsm_OpenDialsTheModem_TCGetsItsTM_ThenHangsUp()
         Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
         Dim boxes As New List(Of String)
+        Dim channel = Rs232Channel()
+        Dim tm() As Byte = Nothing
+        channel.Port = CInterfaces.t_INTERFACE_PORT.GSM
         Try
             Assert.True(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.GSM, "/dev/ttyUSB1", 115200, IO.Ports.Handshake.RequestToSend, boxes, "0123456789"), String.Join("|", boxes))
             ' The open shows the dial's reply. In data mode an AT command would go to the remote.
             Assert.Contains(boxes, Function(b) b.Contains("CONNECT 9600"))
+            Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, ci.SendTCWaitTM(channel, &H13, New Byte() {&H41, &H42}, tm))
+            ' Then, in data mode, a TC header cut short after three of its nine bytes; the hang-up's
+            ' reply must not be read as its rest.
+            DeviceSends("/tmp/ttyUSB1.dev", &H8, 1, 0)
             ' Hang-up: "+++", then ATH, which must be answered within 2000 ms for the status to say closed.
             DeviceFixture.ClosingMessageBoxes(Function() ci.CloseConnection(), boxes)
             Assert.Equal(CInterfaces.t_CINTERFACE_CONNECTION_STATUS.CONNECTION_CLOSED, ci.ConnectionStatus)
@@ -151,6 +165,20 @@ Public Class SerialDeviceTests
             SEUTILS.CLogManager.g_LowLevelEnableLog = False
             bitxxrm.ClosePort()
             wsl868.ClosePort(False)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Gsm_ATCommandOnTheClosedPort_LeavesThePortFreeForTheNext()
+        Dim gsm As New CGSMCommPort("/dev/ttyUSB1", SEUTILS.CLogManager.m_aMessageLog)
+        Dim reply As String = ""
+        Try
+            ' The write throws: the port is not open yet.
+            Assert.False(gsm.SendATcmdWaitResponse("AT", reply, 1000, False, ""))
+            Assert.True(gsm.OpenPort("/dev/ttyUSB1", 115200, IO.Ports.Parity.None, 8, IO.Ports.StopBits.One, IO.Ports.Handshake.RequestToSend))
+            Assert.True(gsm.SendATcmdWaitResponse("AT", reply, 2000, True, "OK"), reply)
+        Finally
+            gsm.ClosePort()
         End Try
     End Sub
 End Class
