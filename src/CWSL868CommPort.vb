@@ -636,45 +636,52 @@ Public Class CWSL868CommPort
     End Property
 
     Private Function commMessageQueue_PutNewMsg(ByVal newATcommand As t_API_FRAME) As Boolean
-        m_ATCommand_MsgList.Add(newATcommand)
+        SyncLock m_ATCommand_MsgList.SyncRoot
+            m_ATCommand_MsgList.Add(newATcommand)
+        End SyncLock
     End Function
 
     Private Function commMessageQueue_SendMessage() As Boolean
         Dim RxPacket As New t_RxPacket
         Dim rxCurrentATcommand As t_API_FRAME
         Try
-            If m_ATCommand_MsgList.Count = 0 Then
-                Return False
-            End If
+            ' The DataReceived thread sends the next command after each response while the caller's
+            ' thread queues and sends its own, so the queue, m_CurrentATcommand and m_PortStatus
+            ' are used under the queue's lock.
+            SyncLock m_ATCommand_MsgList.SyncRoot
+                If m_ATCommand_MsgList.Count = 0 Then
+                    Return False
+                End If
 
-            ' When the port is busy or in break state nothing is dequeued. The command stays at
-            ' the head, and the caller gets PORT_IS_BUSY for the command currently in flight.
-            If m_PortStatus = t_PORT_STATUS.busy Or serialPort.BreakState = True Then
+                ' When the port is busy or in break state nothing is dequeued. The command stays at
+                ' the head, and the caller gets PORT_IS_BUSY for the command currently in flight.
+                If m_PortStatus = t_PORT_STATUS.busy Or serialPort.BreakState = True Then
 
-                'send back a response error
-                RaiseEvent WSL868Event(e_WSL868_EVENTS.RESPONSE_TIMEOUT, m_CurrentATcommand.ATCommandName, RxPacket, e_WSL868_ACTION_STATUS.PORT_IS_BUSY)
-                TraceLog(SEUTILS.CLogManager.e_MESSAGE_LEVEL.DEBUG_MID, SEUTILS.CLogManager.e_MESSAGE_TYPE.USER_MESSAGE, " Command Posponed. Port is still busy by command: " & [Enum].GetName(m_CurrentATcommand.ATCommandName.GetType(), m_CurrentATcommand.ATCommandName))
+                    'send back a response error
+                    RaiseEvent WSL868Event(e_WSL868_EVENTS.RESPONSE_TIMEOUT, m_CurrentATcommand.ATCommandName, RxPacket, e_WSL868_ACTION_STATUS.PORT_IS_BUSY)
+                    TraceLog(SEUTILS.CLogManager.e_MESSAGE_LEVEL.DEBUG_MID, SEUTILS.CLogManager.e_MESSAGE_TYPE.USER_MESSAGE, " Command Posponed. Port is still busy by command: " & [Enum].GetName(m_CurrentATcommand.ATCommandName.GetType(), m_CurrentATcommand.ATCommandName))
 
-                Return False
-            End If
+                    Return False
+                End If
 
-            ' m_PortStatus is busy only while the write below runs. rs232SendPacket pumps messages
-            ' between bytes, so a call reached through DoEvents during that write sees busy and is
-            ' turned away.
-            m_PortStatus = t_PORT_STATUS.busy
-            ' First in, first out. Only the head is sent. The rest wait until a response is
-            ' handled: ParseAPI_ReceiveResponse and the rejected-status path call this again. A
-            ' command whose response never arrives leaves the rest queued until another call here
-            ' or until WaitResponse times out and clears the queue.
-            m_CurrentATcommand = CType(m_ATCommand_MsgList(0), t_API_FRAME)
-            m_ATCommand_MsgList.RemoveAt(0)
-            Application.DoEvents()
-            ' Sending any command takes the receive handler out of RSSI logger mode.
-            m_Mode = CWSL868CommPort.e_Mode.AT_Commands
-            SendAPICommand(m_CurrentATcommand.API.API_msg, m_CurrentATcommand.API.API_NumOfByte, False)
-            Application.DoEvents()
-            m_PortStatus = t_PORT_STATUS.Idle
-            Return True
+                ' m_PortStatus is busy only while the write below runs. rs232SendPacket pumps messages
+                ' between bytes, so a call reached through DoEvents during that write sees busy and is
+                ' turned away.
+                m_PortStatus = t_PORT_STATUS.busy
+                ' First in, first out. Only the head is sent. The rest wait until a response is
+                ' handled: ParseAPI_ReceiveResponse and the rejected-status path call this again. A
+                ' command whose response never arrives leaves the rest queued until another call here
+                ' or until WaitResponse times out and clears the queue.
+                m_CurrentATcommand = CType(m_ATCommand_MsgList(0), t_API_FRAME)
+                m_ATCommand_MsgList.RemoveAt(0)
+                Application.DoEvents()
+                ' Sending any command takes the receive handler out of RSSI logger mode.
+                m_Mode = CWSL868CommPort.e_Mode.AT_Commands
+                SendAPICommand(m_CurrentATcommand.API.API_msg, m_CurrentATcommand.API.API_NumOfByte, False)
+                Application.DoEvents()
+                m_PortStatus = t_PORT_STATUS.Idle
+                Return True
+            End SyncLock
 
         Catch ex As Exception
             TraceException(m_MODULENAME, ex)
@@ -738,7 +745,7 @@ Public Class CWSL868CommPort
     End Function
 
     Private Function LogDebugRX(ByVal st As String) As Boolean
-        TraceLog(SEUTILS.CLogManager.e_MESSAGE_LEVEL.INFO, SEUTILS.CLogManager.e_MESSAGE_TYPE.TX, (serialPort.PortName & " RX: " & st))
+        TraceLog(SEUTILS.CLogManager.e_MESSAGE_LEVEL.INFO, SEUTILS.CLogManager.e_MESSAGE_TYPE.RX, (serialPort.PortName & " RX: " & st))
         Return True
     End Function
 
@@ -773,13 +780,17 @@ Public Class CWSL868CommPort
                 .PortName = PortName
                 .BaudRate = Baudrate
                 .Parity = Parity
-                ' Data bits are always DEFAULT_DATABIT (8), whatever the DataBits argument says.
-                .DataBits = DEFAULT_DATABIT
+                .DataBits = DataBits
                 .StopBits = StopBits
                 .Handshake = Handshake
                 ' DataReceived is raised as soon as one byte is pending.
                 ' Mono throws NotImplementedException on this setter; 1 is already its default there.
                 If Not MonoSerial.IsMono Then .ReceivedBytesThreshold = 1
+                ' Bounds each ReadByte of a frame, so a stray start byte or a frame cut short cannot
+                ' hold the receive handler. 0, what callers pass when no timeout was entered, keeps
+                ' the port's default of waiting for ever: as 0 ms it would cut every frame whose
+                ' bytes are still on the line.
+                If CommReadTimeout > 0 Then .ReadTimeout = CommReadTimeout
                 .WriteTimeout = 1500
             End With
 
@@ -1840,9 +1851,9 @@ Public Class CWSL868CommPort
             FrameData(4) = SendPacketOptions
 
             'RF data
-            If (txBuffer.GetUpperBound(0) > QUICK_TC_DELAY_BETWEEN_DEVICES) Then
-                ' A txBuffer whose upper bound exceeds 100 is rejected and logged; nothing is
-                ' queued.
+            If (5 + txBuffer.Length > FrameData.Length) Then
+                ' A txBuffer longer than the 92 bytes FrameData holds after the header is rejected
+                ' and logged; nothing is queued.
                 TraceLog(SEUTILS.CLogManager.e_MESSAGE_LEVEL.ERR, SEUTILS.CLogManager.e_MESSAGE_TYPE.USER_MESSAGE, "WSL868 TxBuffer exceeed maximun size")
                 Return False
             End If
@@ -2315,8 +2326,10 @@ Public Class CWSL868CommPort
         If stCurrentPacket.TimeoutIsExpired Then
             'Stop any waiting for a response
             'avoids a loop after a timeout was reached
-            m_ATCommand_MsgList.Clear()
-            m_PortStatus = t_PORT_STATUS.Idle
+            SyncLock m_ATCommand_MsgList.SyncRoot
+                m_ATCommand_MsgList.Clear()
+                m_PortStatus = t_PORT_STATUS.Idle
+            End SyncLock
             Return False
         End If
         Return True
@@ -2327,8 +2340,10 @@ Public Class CWSL868CommPort
     ''' </summary>
     Public Function ClearPendingCommands() As Boolean
         'Abort command and return
-        m_ATCommand_MsgList.Clear()
-        m_PortStatus = t_PORT_STATUS.Idle
+        SyncLock m_ATCommand_MsgList.SyncRoot
+            m_ATCommand_MsgList.Clear()
+            m_PortStatus = t_PORT_STATUS.Idle
+        End SyncLock
         Application.DoEvents()
 
     End Function

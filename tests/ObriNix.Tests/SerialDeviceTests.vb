@@ -26,7 +26,7 @@ Public Class SerialDeviceTests
     End Sub
 
     <Fact>
-    Public Sub Wsl868_OpenReadsTheDongle_ThenNetworkInfoWrittenIsReadBack()
+    Public Sub Wsl868_OpenReadsTheDongle_ThenNetworkInfoWrittenIsReadBackPastAStrayStartByte()
         Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
         Dim boxes As New List(Of String)
         Try
@@ -38,6 +38,10 @@ Public Class SerialDeviceTests
 
             Dim pan As UShort = 0, ch As Byte = 0, myAddr As UShort = 0
             Assert.True(ci.SET_NetworkInfo(&H21, 7, &H4321, 5000))
+            ' A stray start byte with nothing behind it: the frame it began is given up after the
+            ' read timeout, not completed from the next reply.
+            DeviceSends("/tmp/ttyUSB0.dev", &H7E)
+            Threading.Thread.Sleep(1000)
             Assert.True(ci.GET_NetworkInfo(pan, ch, myAddr, 5000))
             Assert.Equal({&H21US, 7US, &H4321US}, {pan, CUShort(ch), myAddr})
         Finally
