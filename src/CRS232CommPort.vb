@@ -246,7 +246,7 @@ Partial Public Class CRS232CommPort
                 .PortName = PortName
                 .BaudRate = Baudrate
                 .Parity = Parity
-                .DataBits = DEFAULT_DATABIT
+                .DataBits = DataBits
                 .StopBits = StopBits
                 .Handshake = Handshake
                 If .Handshake = System.IO.Ports.Handshake.RequestToSend Then
@@ -345,22 +345,19 @@ Partial Public Class CRS232CommPort
             ' send notification event. 
             If (Me.CallingActionCommandMode = t_CommandMode.MODE_AT) Then
 
-                ' This arms a fixed 200 ms collection window from the first DataReceived. The
-                ' window is not extended per byte, so bytes arriving after it ends are left for a
-                ' later DataReceived.
-                timer1_EnabledTimeout(200)
+                ' A fixed 200 ms collection window from the first DataReceived. The window is not
+                ' extended per byte, so bytes arriving after it ends are left for a later
+                ' DataReceived. It is timed by the clock: a WinForms timer ticks only on the thread
+                ' that first enabled it, and DataReceived runs on worker threads that need not be
+                ' that one.
+                Dim daCollectEnd As DateTime = Now.AddMilliseconds(200)
 
-                System.Windows.Forms.Application.DoEvents()
                 rxData = ""
                 Do
-                    ' The loop only ends once the Tick handler sets m_gTimeoutIsExpired, so
-                    ' DoEvents must keep pumping messages while waiting.
                     tempstr = serialPort.ReadExisting ' Read data 
                     rxData += tempstr
                     ' When AT command is first entered the RN4020 enters command mode. After a command is entered and the RN4020 returns a response, the RN4020 module remains in command mode until the “exit” command is entered
-
-                    System.Windows.Forms.Application.DoEvents()
-                Loop Until (m_gTimeoutIsExpired)
+                Loop Until Now >= daCollectEnd
                 m_gTimeoutIsExpired = False
 
                 LogDebugRX(rxData)
@@ -433,9 +430,9 @@ Partial Public Class CRS232CommPort
                     m_PortStatus = e_PORTSTATUS.IDLE
                     ProcessTMTCPacket(rxDataBytes)
                 Else
-                    timer1_EnabledTimeout(200) ' mette il TIMER 01 AD ATTENDERE NUOVI BYTES
-                    ' A SECONDA DEL TIMEOUT COMPLETO O MENO LA RISPOSTA AT
-                    System.Windows.Forms.Application.DoEvents()
+                    ' The text ends at a CR or 200 ms after its first byte, timed by the clock as on
+                    ' the AT path.
+                    Dim daCollectEnd As DateTime = Now.AddMilliseconds(200)
                     tempstring = ""
                     ' The first byte was already consumed by the frame test, so it is put back at
                     ' the head of the text.
@@ -443,6 +440,9 @@ Partial Public Class CRS232CommPort
                     ' If nothing follows the first byte, the reply is just that single character.
                     If serialPort.BytesToRead > 0 Then
                         Do
+                            ' ReadByte only with a byte waiting: with none it would wait ReadTimeout
+                            ' and throw, and the text read so far would be lost.
+                            If serialPort.BytesToRead = 0 Then Continue Do
                             rxData = Convert.ToChar(serialPort.ReadByte) ' Read data 
 
                             'determine if end of string is out, then exit loop
@@ -452,9 +452,7 @@ Partial Public Class CRS232CommPort
                             Else
                                 tempstring += rxData
                             End If
-
-                            System.Windows.Forms.Application.DoEvents()
-                        Loop Until (m_gTimeoutIsExpired)
+                        Loop Until Now >= daCollectEnd
                     End If
                     m_gTimeoutIsExpired = False
 
@@ -586,7 +584,7 @@ Partial Public Class CRS232CommPort
             Me.commMessageQueue_PutNewMsg(rs232Command)
 
             ' Send next message on RS232 Interface only if PORT STATUS is IDLE 
-            Me.commMessageQueue_SendMessage()
+            If Not Me.commMessageQueue_SendMessage() Then Return False
 
             Return True 'REQUEST Command submitted
 
@@ -636,8 +634,9 @@ Partial Public Class CRS232CommPort
                 ' BUSY is set and cleared inside this call. It only blocks a send that re-enters
                 ' through DoEvents while a byte-paced write is still waiting.
                 m_PortStatus = e_PORTSTATUS.BUSY
-                Me.rs232SendPacket(m_InterfaceCurrentMsg.DataPacket)
+                Dim boSent As Boolean = Me.rs232SendPacket(m_InterfaceCurrentMsg.DataPacket)
                 m_PortStatus = e_PORTSTATUS.IDLE
+                If Not boSent Then Return False
 
             End If
 
@@ -645,6 +644,8 @@ Partial Public Class CRS232CommPort
 
         Catch ex As System.Exception
             TraceException(m_MODULENAME, ex)
+            ' A failed write must not leave the port BUSY for every later send.
+            m_PortStatus = e_PORTSTATUS.IDLE
             Return False
         End Try
 
@@ -680,6 +681,7 @@ Partial Public Class CRS232CommPort
                     Me.WaitWithThreadMillisec(intervalMS)
                 Next
             End If
+            Return True
 
         Catch ex As Exception
             TraceException(m_MODULENAME, ex)

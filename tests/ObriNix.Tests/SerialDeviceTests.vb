@@ -1,7 +1,8 @@
 ''' <summary>
 ''' The serial jobs of the window and of CWSL868 against the device stand-ins on virtual cables
 ''' (stubs/start-devices.sh, started by DeviceFixture): ports /dev/ttyUSB0 WSL868, /dev/ttyUSB1 GSM,
-''' /dev/ttyS1 RS232 TM/TC, /dev/ttyS2 RS232 HDLC.
+''' /dev/ttyS1 RS232 TM/TC, /dev/ttyS2 RS232 HDLC; on /dev/ttyS3 nothing answers but what a test
+''' writes into its device end.
 ''' </summary>
 <Collection("Devices")>
 Public Class SerialDeviceTests
@@ -183,6 +184,25 @@ Public Class SerialDeviceTests
             Assert.True(gsm.SendATcmdWaitResponse("AT", reply, 2000, True, "OK"), reply)
         Finally
             gsm.ClosePort()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Rs232_PeerTextWithoutCR_IsRaisedAsAReply()
+        Dim rs232 As New CRS232CommPort(DeviceFixture.SilentPort, SEUTILS.CLogManager.m_aMessageLog, New SEUTILS.CLogManager)
+        Dim replies As New Concurrent.BlockingCollection(Of String)
+        AddHandler rs232.onRS232IFEvent, Sub(action As CRS232CommPort.t_RS232IFEvents, ByRef rxdata() As Byte, ByRef rxStr As String)
+                                             If action = CRS232CommPort.t_RS232IFEvents.Response_AT Then replies.Add(rxStr)
+                                         End Sub
+        Dim reply As String = Nothing
+        Try
+            Assert.True(rs232.OpenPort(DeviceFixture.SilentPort, 9600, IO.Ports.Parity.None, 8, IO.Ports.StopBits.One, IO.Ports.Handshake.None))
+            ' In data mode, as opened: a text the peer ends without a CR.
+            DeviceSends("/tmp/ttyS3.dev", AscW("O"c), AscW("K"c))
+            Assert.True(replies.TryTake(reply, 3000), "text raised")
+            Assert.Equal("OK", reply)
+        Finally
+            rs232.ClosePort()
         End Try
     End Sub
 End Class
