@@ -1055,7 +1055,8 @@ Partial Public Class frmConnection
 
         Cursor.Current = Cursors.WaitCursor
 
-        ' With no interface radio checked the selection is recorded as UNKNOWN.
+        ' With no interface radio checked the selection is recorded as UNKNOWN, and nothing is
+        ' saved or opened.
         If rdbInterfaceRS232.Checked Then
             m_CInterface.CurrentInterface = CInterfaces.t_INTERFACE_PORT.RS232
             m_CInterface.CurrentMode = CInterfaces.t_INTERFACE_MODE.MODE_TX
@@ -1074,6 +1075,7 @@ Partial Public Class frmConnection
         Else
             m_CInterface.CurrentInterface = CInterfaces.t_INTERFACE_PORT.UNKNOWN
             MessageBox.Show("Select a Valid Interface", sMyFunctionName)
+            Exit Sub
         End If
 
         ' If the port settings on the panel cannot be read, nothing is applied and no connection

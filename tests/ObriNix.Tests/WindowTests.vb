@@ -81,6 +81,22 @@ Public Class WindowTests
     End Sub
 
     <Fact>
+    Public Sub OpenWithNoInterfaceChecked_TriesNothingAndSavesNothing()
+        Using f = ShowWindow()
+            SEUTILS.CRegistry.SetValue(SEUTILS.CRegistry.ERegistry.DEFAULT_COM_PORT, "5")
+            Find(Of TextBox)(f, "txtCOMBaudRate").Text = "9600"
+            Find(Of ComboBox)(f, "cbbCOMPortsHandshake").Text = "None"
+            Dim toolStrip = Find(Of ToolStrip)(f, "ToolStrip1")
+            CType(toolStrip.Items("cboInterfaceList"), ToolStripComboBox).Text = "RS232 - /dev/ttyUSB0"
+            m_Messages.Clear()
+            toolStrip.Items("tsbuttOpenConnection").PerformClick()
+            Pump(200)
+            Assert.Equal({"Select a Valid Interface"}, m_Messages)
+            Assert.Equal("5", SEUTILS.CRegistry.GetValue(SEUTILS.CRegistry.ERegistry.DEFAULT_COM_PORT).ToString)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub WakeupDialog_StaysOpenOnABadValue_AndReturnsTheFieldsOnOK()
         Using d As New frmConfigureWorTelecommand(New CInterfaces(), Nothing)
             d.BuildingPassword = "1234"
