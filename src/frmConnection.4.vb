@@ -146,6 +146,8 @@ Partial Public Class frmConnection
 
         Dim nRFPowerLevel As Byte
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If (m_CInterface.BITxxRMInterface.Read_PowerLevel(nRFPowerLevel, False, 1000)) Then
             txtBITxxRMPowerLevel.Text = nRFPowerLevel.ToString
         Else
@@ -165,6 +167,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If m_CInterface.BITxxRMInterface.Write_PowerLevel(nNewRFPowerLevel, False, 1000) Then
             ' The box is updated only after the module accepts the write. A refused write shows
             ' "ERR" instead.
@@ -178,6 +182,8 @@ Partial Public Class frmConnection
                               ByVal e As System.EventArgs) Handles Button8.Click
 
         Dim nPktLen As Byte
+
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         If (m_CInterface.BITxxRMInterface.Read_PacketLength(nPktLen, False, 1000)) Then
             Me.TextBox6.Text = nPktLen.ToString
@@ -198,6 +204,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If m_CInterface.BITxxRMInterface.Write_PacketLength(nNewPacketlength, False, 1000) Then
             Me.TextBox6.Text = nNewPacketlength.ToString
         Else
@@ -211,6 +219,8 @@ Partial Public Class frmConnection
 
         Dim nRFConfig As Byte
 
+
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         If (m_CInterface.BITxxRMInterface.Read_RFConfig(nRFConfig, False, 1000)) Then
             Me.TextBox12.Text = nRFConfig.ToString
@@ -231,6 +241,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If m_CInterface.BITxxRMInterface.Write_RFConfig(nNewRFConfig, False, 1000) Then
             Me.TextBox12.Text = nNewRFConfig.ToString
         Else
@@ -244,6 +256,8 @@ Partial Public Class frmConnection
 
         Dim nTimeoutCode As Byte
 
+
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         If (m_CInterface.BITxxRMInterface.Read_Timeout(nTimeoutCode, False, 1000)) Then
             Me.TextBox13.Text = nTimeoutCode.ToString
@@ -264,6 +278,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If m_CInterface.BITxxRMInterface.Write_Timeout(nNewTimeoutCode, False, 1000) Then
             Me.TextBox13.Text = nNewTimeoutCode.ToString
         Else
@@ -278,6 +294,8 @@ Partial Public Class frmConnection
 
         Dim nCCACode As Byte
 
+
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         If (m_CInterface.BITxxRMInterface.Read_CCA(nCCACode, False, 1000)) Then
             Me.TextBox14.Text = nCCACode.ToString
@@ -298,6 +316,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If m_CInterface.BITxxRMInterface.Write_CCA(nNewCCACode, False, 1000) Then
             Me.TextBox14.Text = nNewCCACode.ToString
         Else
@@ -313,6 +333,8 @@ Partial Public Class frmConnection
 
 
         sConfiguration = ""
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If (m_CInterface.BITxxRMInterface.Read_Config(sConfiguration, False, 1000)) Then
             Me.TextBox5.Text = sConfiguration
         Else
@@ -329,6 +351,7 @@ Partial Public Class frmConnection
 
 
         sNewConfiguration = Me.TextBox15.Text
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         ' Only the exact, case-sensitive texts "SET" and "RST" are sent. Any other text in the box
         ' does nothing and shows no message.
@@ -417,6 +440,8 @@ Partial Public Class frmConnection
         Dim nDestinationAddress As UInt16
 
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If (m_CInterface.BITxxRMInterface.Read_DestinationAddress(nDestinationAddress, False, 1000)) Then
             Me.TextBox16.Text = "0x" + nDestinationAddress.ToString("X4")
         Else
@@ -435,6 +460,8 @@ Partial Public Class frmConnection
             MessageBox.Show("Bad Destination Address Value")
             Exit Sub
         End If
+
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         If m_CInterface.BITxxRMInterface.Write_DestinationAddress(nNewDestAddress, False, 1000) Then
             ' After a good write the box shows the value in decimal, while the read button shows
@@ -823,6 +850,16 @@ Partial Public Class frmConnection
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' True when the BITxxRM interface has been opened, so BITxxRMInterface exists; otherwise a
+    ''' message, and False.
+    ''' </summary>
+    Private Function BITxxRMIsOpen() As Boolean
+        If Not IsNothing(m_CInterface.BITxxRMInterface) Then Return True
+        MessageBox.Show("BITxxRMInterface is not open", m_strModuleInfo)
+        Return False
+    End Function
 
     ''' <summary>
     ''' True when a WSL868 dongle is open; otherwise a message, and False.

@@ -81,6 +81,16 @@ Public Class WindowTests
     End Sub
 
     <Fact>
+    Public Sub BITxxRMRead_NeedsTheInterfaceOpened()
+        Using f = ShowWindow()
+            Find(Of TabControl)(f, "TabControl1").SelectedTab = Find(Of TabPage)(f, "TabPage7")
+            m_Messages.Clear()
+            Find(Of Button)(f, "Button5").PerformClick()
+            Assert.Equal({"BITxxRMInterface is not open"}, m_Messages)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OpenWithNoInterfaceChecked_TriesNothingAndSavesNothing()
         Using f = ShowWindow()
             SEUTILS.CRegistry.SetValue(SEUTILS.CRegistry.ERegistry.DEFAULT_COM_PORT, "5")
