@@ -494,6 +494,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         ' FrameMode is forced to NORMAL before every send, whatever mode the WSL868 interface was
         ' left in.
         m_CInterface.WSL868Interface.FrameMode = CWSL868CommPort.e_WSL868_FRAME_MODE.NORMAL
@@ -510,6 +512,8 @@ Partial Public Class frmConnection
                                ByVal e As System.EventArgs) Handles Button38.Click
 
         Dim nPacketLen As Byte
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_GetPacketLength(nPacketLen, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -528,6 +532,8 @@ Partial Public Class frmConnection
         Dim nPanId As Byte
         Dim nChannel As Byte
         Dim nMyAddress As UInt16
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_GetNetworkInfo(nPanId, nChannel, nMyAddress, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Device network Infos")
@@ -553,6 +559,8 @@ Partial Public Class frmConnection
         Dim nDFT_Build As Byte
         Dim sModel As String
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         ' The version read gets 4000 ms, longer than the 1000 ms used for the other WSL868 reads.
         ' The out arguments come in the order version parts, build, then family, type, number.
         If Not (m_CInterface.WSL868Interface.WSL868_GetDeviceVersion(nDFT_Major, nDFT_Minor, nDFT_Review, nDFT_Build, _
@@ -576,6 +584,8 @@ Partial Public Class frmConnection
 
         Dim nPowerLevel As Byte
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_GetPowerLevel(nPowerLevel, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
             Exit Sub
@@ -595,6 +605,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_SetPowerLevel(nPowerLevel, 1000)) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Exit Sub
@@ -606,6 +618,8 @@ Partial Public Class frmConnection
                            ByVal e As System.EventArgs) Handles Button3.Click
 
         Dim u16WakeupTime As UInt16
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_GetWakeupFromWor(u16WakeupTime, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -627,6 +641,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_SetWakeupFromWor(u16WakeupTime, 1000)) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Exit Sub
@@ -644,6 +660,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_SetPacketLength(nPacketLen, 1000)) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Exit Sub
@@ -655,6 +673,8 @@ Partial Public Class frmConnection
                            ByVal e As System.EventArgs) Handles Button36.Click
 
         Dim nRFconfig As Byte
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_GetRadioConfig(nRFconfig, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -675,6 +695,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_SetRadioConfig(nRFconfig, 1000)) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Exit Sub
@@ -686,6 +708,8 @@ Partial Public Class frmConnection
                            ByVal e As System.EventArgs) Handles Button32.Click
 
         Dim nCCA_Criteria As Byte
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_GetCCACriteria(nCCA_Criteria, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -706,6 +730,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_SetCCACriteria(nCCA_Criteria, 1000)) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Exit Sub
@@ -716,6 +742,8 @@ Partial Public Class frmConnection
 
     Private Sub Button29_Click(ByVal sender As System.Object, _
                           ByVal e As System.EventArgs) Handles Button29.Click
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_WriteFlash(1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -732,6 +760,8 @@ Partial Public Class frmConnection
 
         Dim strSerialNumber As String = ""
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_GetDeviceSerialNumber(strSerialNumber, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
             Exit Sub
@@ -743,6 +773,8 @@ Partial Public Class frmConnection
 
     Private Sub Button33_Click(ByVal sender As System.Object, _
        ByVal e As System.EventArgs) Handles Button33.Click
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_ResetDevice(1000)) Then
             MessageBox.Show("Errors during Reset of WSL868 Info")
@@ -776,6 +808,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If (m_CInterface.WSL868Interface.WSL868_SetNetworkInfo(nPanID, nCHannel, nMyAddress, 1000)) Then
             ' This updates the shared network boxes (txtMyAddr, txtPanID, txtCH) from
             ' m_CInterface, not the WSL868 boxes that were just written.
@@ -802,6 +836,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         ' On success nothing is shown. Only a failure gives a message.
         If (m_CInterface.WSL868Interface.WSL868_SetDeviceSerialNumber(strSerialNumber, 1000)) Then
         Else
@@ -824,6 +860,8 @@ Partial Public Class frmConnection
             nCmDStatus = 0
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If m_CInterface.WSL868Interface.WSL868_SetSnifferStatus(nCmDStatus, 1000) Then
         Else
             MessageBox.Show("Errors during Writing of WSL868 Info")
@@ -836,6 +874,8 @@ Partial Public Class frmConnection
                            ByVal e As System.EventArgs) Handles Button41.Click
 
         Dim nCmDStatus As Byte
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If (m_CInterface.WSL868Interface.WSL868_GetSnifferStatus(nCmDStatus, 1000)) Then
             ' Any non-zero status read back counts as sniffer on.

@@ -73,7 +73,8 @@ Public Class WindowTests
             m_Messages.Clear()
             Find(Of Button)(f, "Button47").PerformClick()
             Find(Of Button)(f, "Button43").PerformClick()
-            Assert.Equal({"Selected an unsupported interface", "Selected an unsupported interface"}, m_Messages)
+            Find(Of Button)(f, "Button38").PerformClick()
+            Assert.Equal({"Selected an unsupported interface", "Selected an unsupported interface", "Selected an unsupported interface"}, m_Messages)
             Find(Of TextBox)(f, "txtWriteCntrIdx").Text = "256"
             Find(Of Button)(f, "buttWriteCounters").PerformClick()
             Assert.Equal("Invalid Counter Index", m_Messages.Last())
