@@ -135,12 +135,12 @@ Partial Public Class frmConnection
         CRegistry.SetValue(CRegistry.ERegistry.CURRENTSESSION, m_CurrentSession.ToString)
         ' The name joins the session number, padded to four digits, with the current time; session
         ' 7 gives "log_0007_" followed by the timestamp and ".log".
-        m_CurrentLogFile = GetArchiveDirectory() + "\log_" + m_CurrentSession.ToString("0000") + "_" + Now.ToString("yyyyMMdd_hhmss") + ".log"
+        m_CurrentLogFile = GetArchiveDirectory() + "\log_" + m_CurrentSession.ToString("0000") + "_" + Now.ToString("yyyyMMdd_HHmmss") + ".log"
 
         ' On a name clash the full existing name gets "2." plus a second timestamp and ".log"
         ' appended. Any file already at that new name is deleted, so the session log starts empty.
         If (System.IO.File.Exists(m_CurrentLogFile)) Then
-            m_CurrentLogFile = m_CurrentLogFile + Now.ToString("2.yyyyMMdd_hhmss") + ".log"
+            m_CurrentLogFile = m_CurrentLogFile + Now.ToString("2.yyyyMMdd_HHmmss") + ".log"
             System.IO.File.Delete(m_CurrentLogFile)
         End If
 
@@ -371,9 +371,11 @@ Partial Public Class frmConnection
         Try
             Cursor.Current = Cursors.WaitCursor
 
-            ' On a failed read the fields keep their old text and the function still returns True.
-            ' Only an exception gives False.
+            ' On a failed read GET_NetworkInfo shows the error, the fields keep their old text and
+            ' False is returned.
             If (Not m_CInterface.GET_NetworkInfo(PanID, Channel, Address16, 5000)) Then
+                Cursor.Current = Cursors.Default
+                Return False
             Else
                 ' Values are shown as hex with fixed width: address 4660 gives "0x1234", channel
                 ' 12 gives "0x0C".
