@@ -52,11 +52,11 @@ Partial Public Class frmConnection
 
         Try
 
-            If IsNumeric(Val(txtDestinationAddress.Text)) Then
+            If System.Text.RegularExpressions.Regex.IsMatch(txtDestinationAddress.Text, "^(0[xX])?[0-9A-Fa-f]+$") Then
                 ' Base 16 conversion accepts an optional "0x" prefix, so text written by the read
-                ' button can be written back unchanged. Text that is not hex, or does not fit in
-                ' 64 bits, makes Convert throw, and the Catch below sends the message to the
-                ' console.
+                ' button can be written back unchanged. Text that is not hex gets the format
+                ' message below; hex that does not fit in 64 bits makes Convert throw, and the
+                ' Catch below sends the message to the console.
                 nDestAddress = Convert.ToUInt64(txtDestinationAddress.Text, 16)
             Else
                 MessageBox.Show("Invalid 64bit Destination Address format", "Write Dest Address")
@@ -1076,11 +1076,14 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        ' Each tick makes a new bitmap, so the one it replaces is disposed.
+        Dim oOldImage As Image = ttssbConnectionStatus.Image
         If m_CInterface.IsConnetted Then
             ttssbConnectionStatus.Image = (My.Resources.connected).ToBitmap
         Else
             ttssbConnectionStatus.Image = (My.Resources.not_connected).ToBitmap
         End If
+        If Not IsNothing(oOldImage) Then oOldImage.Dispose()
         ttssbConnectionStatus.Text = m_CInterface.ConnectionStatus.ToString()
         ttssbCOMMport.Text = "COM: " & m_CInterface.CommPortName
 
