@@ -244,7 +244,12 @@ Partial Public Class frmConnection
     Private Sub butCSPROD_GSM_SendAT4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butCSPROD_GSM_SendAT4.Click
 
         ' Unlike the other AT send buttons, this one calls the GSM interface object directly
-        ' instead of going through m_CInterface.
+        ' instead of going through m_CInterface, so it needs GSMInterface, which exists only once
+        ' a GSM connection has been opened.
+        If IsNothing(m_CInterface.GSMInterface) Then
+            MessageBox.Show("GSMInterface is not open", m_strModuleInfo)
+            Exit Sub
+        End If
         m_CInterface.GSMInterface.SendATCommand(txtCSPROD_GSM_SendATcmd4.Text)
 
     End Sub

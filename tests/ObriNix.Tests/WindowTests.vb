@@ -82,12 +82,14 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub BITxxRMRead_NeedsTheInterfaceOpened()
+    Public Sub BITxxRMReadAndGsmDirectAT_NeedTheirInterfaceOpened()
         Using f = ShowWindow()
             Find(Of TabControl)(f, "TabControl1").SelectedTab = Find(Of TabPage)(f, "TabPage7")
             m_Messages.Clear()
             Find(Of Button)(f, "Button5").PerformClick()
-            Assert.Equal({"BITxxRMInterface is not open"}, m_Messages)
+            Find(Of TabControl)(f, "TabControl1").SelectedTab = Find(Of TabPage)(f, "TabPage3")
+            Find(Of Button)(f, "butCSPROD_GSM_SendAT4").PerformClick()
+            Assert.Equal({"BITxxRMInterface is not open", "GSMInterface is not open"}, m_Messages)
         End Using
     End Sub
 
