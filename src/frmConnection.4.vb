@@ -52,11 +52,11 @@ Partial Public Class frmConnection
 
         Try
 
-            If IsNumeric(Val(txtDestinationAddress.Text)) Then
+            If System.Text.RegularExpressions.Regex.IsMatch(txtDestinationAddress.Text, "^(0[xX])?[0-9A-Fa-f]+$") Then
                 ' Base 16 conversion accepts an optional "0x" prefix, so text written by the read
-                ' button can be written back unchanged. Text that is not hex, or does not fit in
-                ' 64 bits, makes Convert throw, and the Catch below sends the message to the
-                ' console.
+                ' button can be written back unchanged. Text that is not hex gets the format
+                ' message below; hex that does not fit in 64 bits makes Convert throw, and the
+                ' Catch below sends the message to the console.
                 nDestAddress = Convert.ToUInt64(txtDestinationAddress.Text, 16)
             Else
                 MessageBox.Show("Invalid 64bit Destination Address format", "Write Dest Address")
@@ -146,6 +146,8 @@ Partial Public Class frmConnection
 
         Dim nRFPowerLevel As Byte
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If (m_CInterface.BITxxRMInterface.Read_PowerLevel(nRFPowerLevel, False, 1000)) Then
             txtBITxxRMPowerLevel.Text = nRFPowerLevel.ToString
         Else
@@ -165,6 +167,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If m_CInterface.BITxxRMInterface.Write_PowerLevel(nNewRFPowerLevel, False, 1000) Then
             ' The box is updated only after the module accepts the write. A refused write shows
             ' "ERR" instead.
@@ -178,6 +182,8 @@ Partial Public Class frmConnection
                               ByVal e As System.EventArgs) Handles Button8.Click
 
         Dim nPktLen As Byte
+
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         If (m_CInterface.BITxxRMInterface.Read_PacketLength(nPktLen, False, 1000)) Then
             Me.TextBox6.Text = nPktLen.ToString
@@ -198,6 +204,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If m_CInterface.BITxxRMInterface.Write_PacketLength(nNewPacketlength, False, 1000) Then
             Me.TextBox6.Text = nNewPacketlength.ToString
         Else
@@ -211,6 +219,8 @@ Partial Public Class frmConnection
 
         Dim nRFConfig As Byte
 
+
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         If (m_CInterface.BITxxRMInterface.Read_RFConfig(nRFConfig, False, 1000)) Then
             Me.TextBox12.Text = nRFConfig.ToString
@@ -231,6 +241,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If m_CInterface.BITxxRMInterface.Write_RFConfig(nNewRFConfig, False, 1000) Then
             Me.TextBox12.Text = nNewRFConfig.ToString
         Else
@@ -244,6 +256,8 @@ Partial Public Class frmConnection
 
         Dim nTimeoutCode As Byte
 
+
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         If (m_CInterface.BITxxRMInterface.Read_Timeout(nTimeoutCode, False, 1000)) Then
             Me.TextBox13.Text = nTimeoutCode.ToString
@@ -264,6 +278,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If m_CInterface.BITxxRMInterface.Write_Timeout(nNewTimeoutCode, False, 1000) Then
             Me.TextBox13.Text = nNewTimeoutCode.ToString
         Else
@@ -278,6 +294,8 @@ Partial Public Class frmConnection
 
         Dim nCCACode As Byte
 
+
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         If (m_CInterface.BITxxRMInterface.Read_CCA(nCCACode, False, 1000)) Then
             Me.TextBox14.Text = nCCACode.ToString
@@ -298,6 +316,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If m_CInterface.BITxxRMInterface.Write_CCA(nNewCCACode, False, 1000) Then
             Me.TextBox14.Text = nNewCCACode.ToString
         Else
@@ -313,6 +333,8 @@ Partial Public Class frmConnection
 
 
         sConfiguration = ""
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If (m_CInterface.BITxxRMInterface.Read_Config(sConfiguration, False, 1000)) Then
             Me.TextBox5.Text = sConfiguration
         Else
@@ -329,6 +351,7 @@ Partial Public Class frmConnection
 
 
         sNewConfiguration = Me.TextBox15.Text
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         ' Only the exact, case-sensitive texts "SET" and "RST" are sent. Any other text in the box
         ' does nothing and shows no message.
@@ -417,6 +440,8 @@ Partial Public Class frmConnection
         Dim nDestinationAddress As UInt16
 
 
+        If Not BITxxRMIsOpen() Then Exit Sub
+
         If (m_CInterface.BITxxRMInterface.Read_DestinationAddress(nDestinationAddress, False, 1000)) Then
             Me.TextBox16.Text = "0x" + nDestinationAddress.ToString("X4")
         Else
@@ -435,6 +460,8 @@ Partial Public Class frmConnection
             MessageBox.Show("Bad Destination Address Value")
             Exit Sub
         End If
+
+        If Not BITxxRMIsOpen() Then Exit Sub
 
         If m_CInterface.BITxxRMInterface.Write_DestinationAddress(nNewDestAddress, False, 1000) Then
             ' After a good write the box shows the value in decimal, while the read button shows
@@ -467,6 +494,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         ' FrameMode is forced to NORMAL before every send, whatever mode the WSL868 interface was
         ' left in.
         m_CInterface.WSL868Interface.FrameMode = CWSL868CommPort.e_WSL868_FRAME_MODE.NORMAL
@@ -483,6 +512,8 @@ Partial Public Class frmConnection
                                ByVal e As System.EventArgs) Handles Button38.Click
 
         Dim nPacketLen As Byte
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_GetPacketLength(nPacketLen, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -501,6 +532,8 @@ Partial Public Class frmConnection
         Dim nPanId As Byte
         Dim nChannel As Byte
         Dim nMyAddress As UInt16
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_GetNetworkInfo(nPanId, nChannel, nMyAddress, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Device network Infos")
@@ -526,6 +559,8 @@ Partial Public Class frmConnection
         Dim nDFT_Build As Byte
         Dim sModel As String
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         ' The version read gets 4000 ms, longer than the 1000 ms used for the other WSL868 reads.
         ' The out arguments come in the order version parts, build, then family, type, number.
         If Not (m_CInterface.WSL868Interface.WSL868_GetDeviceVersion(nDFT_Major, nDFT_Minor, nDFT_Review, nDFT_Build, _
@@ -549,6 +584,8 @@ Partial Public Class frmConnection
 
         Dim nPowerLevel As Byte
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_GetPowerLevel(nPowerLevel, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
             Exit Sub
@@ -568,6 +605,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_SetPowerLevel(nPowerLevel, 1000)) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Exit Sub
@@ -579,6 +618,8 @@ Partial Public Class frmConnection
                            ByVal e As System.EventArgs) Handles Button3.Click
 
         Dim u16WakeupTime As UInt16
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_GetWakeupFromWor(u16WakeupTime, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -600,6 +641,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_SetWakeupFromWor(u16WakeupTime, 1000)) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Exit Sub
@@ -617,6 +660,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_SetPacketLength(nPacketLen, 1000)) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Exit Sub
@@ -628,6 +673,8 @@ Partial Public Class frmConnection
                            ByVal e As System.EventArgs) Handles Button36.Click
 
         Dim nRFconfig As Byte
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_GetRadioConfig(nRFconfig, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -648,6 +695,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_SetRadioConfig(nRFconfig, 1000)) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Exit Sub
@@ -659,6 +708,8 @@ Partial Public Class frmConnection
                            ByVal e As System.EventArgs) Handles Button32.Click
 
         Dim nCCA_Criteria As Byte
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_GetCCACriteria(nCCA_Criteria, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -679,6 +730,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_SetCCACriteria(nCCA_Criteria, 1000)) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Exit Sub
@@ -689,6 +742,8 @@ Partial Public Class frmConnection
 
     Private Sub Button29_Click(ByVal sender As System.Object, _
                           ByVal e As System.EventArgs) Handles Button29.Click
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_WriteFlash(1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -705,6 +760,8 @@ Partial Public Class frmConnection
 
         Dim strSerialNumber As String = ""
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If Not (m_CInterface.WSL868Interface.WSL868_GetDeviceSerialNumber(strSerialNumber, 1000)) Then
             MessageBox.Show("Errors during Reading of WSL868 Info")
             Exit Sub
@@ -716,6 +773,8 @@ Partial Public Class frmConnection
 
     Private Sub Button33_Click(ByVal sender As System.Object, _
        ByVal e As System.EventArgs) Handles Button33.Click
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If Not (m_CInterface.WSL868Interface.WSL868_ResetDevice(1000)) Then
             MessageBox.Show("Errors during Reset of WSL868 Info")
@@ -749,6 +808,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If (m_CInterface.WSL868Interface.WSL868_SetNetworkInfo(nPanID, nCHannel, nMyAddress, 1000)) Then
             ' This updates the shared network boxes (txtMyAddr, txtPanID, txtCH) from
             ' m_CInterface, not the WSL868 boxes that were just written.
@@ -775,6 +836,8 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         ' On success nothing is shown. Only a failure gives a message.
         If (m_CInterface.WSL868Interface.WSL868_SetDeviceSerialNumber(strSerialNumber, 1000)) Then
         Else
@@ -797,6 +860,8 @@ Partial Public Class frmConnection
             nCmDStatus = 0
         End If
 
+        If Not WSL868IsOpen() Then Exit Sub
+
         If m_CInterface.WSL868Interface.WSL868_SetSnifferStatus(nCmDStatus, 1000) Then
         Else
             MessageBox.Show("Errors during Writing of WSL868 Info")
@@ -809,6 +874,8 @@ Partial Public Class frmConnection
                            ByVal e As System.EventArgs) Handles Button41.Click
 
         Dim nCmDStatus As Byte
+
+        If Not WSL868IsOpen() Then Exit Sub
 
         If (m_CInterface.WSL868Interface.WSL868_GetSnifferStatus(nCmDStatus, 1000)) Then
             ' Any non-zero status read back counts as sniffer on.
@@ -823,6 +890,16 @@ Partial Public Class frmConnection
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' True when the BITxxRM interface has been opened, so BITxxRMInterface exists; otherwise a
+    ''' message, and False.
+    ''' </summary>
+    Private Function BITxxRMIsOpen() As Boolean
+        If Not IsNothing(m_CInterface.BITxxRMInterface) Then Return True
+        MessageBox.Show("BITxxRMInterface is not open", m_strModuleInfo)
+        Return False
+    End Function
 
     ''' <summary>
     ''' True when a WSL868 dongle is open; otherwise a message, and False.
@@ -999,11 +1076,14 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
+        ' Each tick makes a new bitmap, so the one it replaces is disposed.
+        Dim oOldImage As Image = ttssbConnectionStatus.Image
         If m_CInterface.IsConnetted Then
             ttssbConnectionStatus.Image = (My.Resources.connected).ToBitmap
         Else
             ttssbConnectionStatus.Image = (My.Resources.not_connected).ToBitmap
         End If
+        If Not IsNothing(oOldImage) Then oOldImage.Dispose()
         ttssbConnectionStatus.Text = m_CInterface.ConnectionStatus.ToString()
         ttssbCOMMport.Text = "COM: " & m_CInterface.CommPortName
 
@@ -1055,7 +1135,8 @@ Partial Public Class frmConnection
 
         Cursor.Current = Cursors.WaitCursor
 
-        ' With no interface radio checked the selection is recorded as UNKNOWN.
+        ' With no interface radio checked the selection is recorded as UNKNOWN, and nothing is
+        ' saved or opened.
         If rdbInterfaceRS232.Checked Then
             m_CInterface.CurrentInterface = CInterfaces.t_INTERFACE_PORT.RS232
             m_CInterface.CurrentMode = CInterfaces.t_INTERFACE_MODE.MODE_TX
@@ -1074,6 +1155,7 @@ Partial Public Class frmConnection
         Else
             m_CInterface.CurrentInterface = CInterfaces.t_INTERFACE_PORT.UNKNOWN
             MessageBox.Show("Select a Valid Interface", sMyFunctionName)
+            Exit Sub
         End If
 
         ' If the port settings on the panel cannot be read, nothing is applied and no connection

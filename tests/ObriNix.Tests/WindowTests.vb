@@ -73,10 +73,39 @@ Public Class WindowTests
             m_Messages.Clear()
             Find(Of Button)(f, "Button47").PerformClick()
             Find(Of Button)(f, "Button43").PerformClick()
-            Assert.Equal({"Selected an unsupported interface", "Selected an unsupported interface"}, m_Messages)
+            Find(Of Button)(f, "Button38").PerformClick()
+            Assert.Equal({"Selected an unsupported interface", "Selected an unsupported interface", "Selected an unsupported interface"}, m_Messages)
             Find(Of TextBox)(f, "txtWriteCntrIdx").Text = "256"
             Find(Of Button)(f, "buttWriteCounters").PerformClick()
             Assert.Equal("Invalid Counter Index", m_Messages.Last())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BITxxRMReadAndGsmDirectAT_NeedTheirInterfaceOpened()
+        Using f = ShowWindow()
+            Find(Of TabControl)(f, "TabControl1").SelectedTab = Find(Of TabPage)(f, "TabPage7")
+            m_Messages.Clear()
+            Find(Of Button)(f, "Button5").PerformClick()
+            Find(Of TabControl)(f, "TabControl1").SelectedTab = Find(Of TabPage)(f, "TabPage3")
+            Find(Of Button)(f, "butCSPROD_GSM_SendAT4").PerformClick()
+            Assert.Equal({"BITxxRMInterface is not open", "GSMInterface is not open"}, m_Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpenWithNoInterfaceChecked_TriesNothingAndSavesNothing()
+        Using f = ShowWindow()
+            SEUTILS.CRegistry.SetValue(SEUTILS.CRegistry.ERegistry.DEFAULT_COM_PORT, "5")
+            Find(Of TextBox)(f, "txtCOMBaudRate").Text = "9600"
+            Find(Of ComboBox)(f, "cbbCOMPortsHandshake").Text = "None"
+            Dim toolStrip = Find(Of ToolStrip)(f, "ToolStrip1")
+            CType(toolStrip.Items("cboInterfaceList"), ToolStripComboBox).Text = "RS232 - /dev/ttyUSB0"
+            m_Messages.Clear()
+            toolStrip.Items("tsbuttOpenConnection").PerformClick()
+            Pump(200)
+            Assert.Equal({"Select a Valid Interface"}, m_Messages)
+            Assert.Equal("5", SEUTILS.CRegistry.GetValue(SEUTILS.CRegistry.ERegistry.DEFAULT_COM_PORT).ToString)
         End Using
     End Sub
 
