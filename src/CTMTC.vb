@@ -338,7 +338,7 @@ Public Class CTMTC
         'u8mid1: 3rd most significan byte
         'u8lsb: Least significan byte (rightmost)
 
-        i32Ret = u8msb3 * 16777216 + u8mid2 * 65536 + u8mid1 * 256 + u8lsb
+        i32Ret = CInt(u8msb3) << 24 Or CInt(u8mid2) << 16 Or CInt(u8mid1) << 8 Or u8lsb
 
         ' The first argument is the highest byte. For example, bytes 1, 2, 3, 4 give 16909060.
         TMTC_BytesToInt32 = i32Ret
@@ -369,6 +369,7 @@ Public Class CTMTC
             au8ArrayByte(Index) = au8Buffer(au8Buffer.GetUpperBound(0) - Index)
         Next
 
+        Return True
     End Function
 
     Public Function TMTC_ConvertBytesToTimeStamp(ByVal Year As Byte,
@@ -441,10 +442,11 @@ Public Class CTMTC
 
         Try
 
-            ' An M-Bus telemetry is recognised by byte 1, not byte 0. Such a packet is accepted
-            ' before any XOR is done. A buffer shorter than 2 bytes, or a numOfByte larger than
-            ' the buffer, ends in the Catch and returns False.
-            If rxBuffer(1) = e_TMTC_COMMAND_ID.TM_MBUS_COMPLETE OrElse rxBuffer(1) = e_TMTC_COMMAND_ID.TM_MBUS_COMPLETE_2 Then Return True
+            ' An M-Bus telemetry is recognised by byte 1 when byte 0 is no TC or TM id. Such a
+            ' packet is accepted before any XOR is done. A buffer shorter than 2 bytes, or a
+            ' numOfByte larger than the buffer, ends in the Catch and returns False.
+            If (rxBuffer(1) = e_TMTC_COMMAND_ID.TM_MBUS_COMPLETE OrElse rxBuffer(1) = e_TMTC_COMMAND_ID.TM_MBUS_COMPLETE_2) AndAlso
+               rxBuffer(0) <> e_TMTC_COMMAND_ID.TC AndAlso (rxBuffer(0) < e_TMTC_COMMAND_ID.TM OrElse rxBuffer(0) > e_TMTC_COMMAND_ID.TM_MIDDLE) Then Return True
 
             u8CheckSum = 255
 
@@ -647,10 +649,10 @@ Public Class CTMTC
 
     ''' <summary>
     ''' The counter is shared by every instance and by both TM and TC building. It is incremented
-    ''' before it is returned, so the first number issued is 1.
+    ''' before it is returned, so the first number issued is 1; after 65535 it starts again at 0.
     ''' </summary>
     Public Shared Function TMTC_GetGlobalSeqCounter() As UShort
-        m_TMTC_GlobalSeqCounter += Convert.ToUInt16(1)
+        m_TMTC_GlobalSeqCounter = CUShort((m_TMTC_GlobalSeqCounter + 1) And &HFFFF)
         Return m_TMTC_GlobalSeqCounter
     End Function
 
@@ -759,7 +761,7 @@ Public Class CTMTC
             'TypeSubTC 17 OR > is the TypeSub of answer from a RTU
             'TypeSubTC < 17 is the TypeSub of answer from a WSL
             TypeSubtype = tmtcPacket(8)
-            u16SrcSeqCntr = CUtils.BytesToInt16(tmtcPacket(1), tmtcPacket(2))
+            u16SrcSeqCntr = CUtils.BytesToInt16(tmtcPacket(2), tmtcPacket(1))
 
             Return True
         Catch ex As Exception
@@ -895,11 +897,9 @@ Public Class CTMTC
 
             If IsNothing(WritePacket) Then Return False
 
-            ' The buffer is grown only up to RetSizeByte, not up to StartOffset + RetSizeByte. So
-            ' a nonzero offset past the end still fails below, yet the caller's array has already
-            ' been enlarged. A WritePacket shorter than RetSizeByte throws partway through the
-            ' loop, leaving the earlier bytes already written.
-            If DataPacket.Length < RetSizeByte Then ReDim Preserve DataPacket(RetSizeByte - 1)
+            ' The buffer is grown up to StartOffset + RetSizeByte. A WritePacket shorter than
+            ' RetSizeByte throws partway through the loop, leaving the earlier bytes already written.
+            If DataPacket.Length < StartOffset + RetSizeByte Then ReDim Preserve DataPacket(StartOffset + RetSizeByte - 1)
 
             ' verifica coerenza versus lunghezza del pacchetto
             If (StartOffset + RetSizeByte > DataPacket.Length) Then Return False
