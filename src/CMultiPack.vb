@@ -110,21 +110,24 @@ Public Class CMultiPack
 
                 If checkPkt(Content) = False Then
                     ' Error last message inconsistency
+                    m_Multipack = Nothing
                     m_Error = True
                     Exit Sub
                 End If
 
-                If Content.Length < 18 Then
+                If Content.Length < 19 Then
                     ' Error last message inconsistency
+                    m_Multipack = Nothing
                     m_Error = True
                     Exit Sub
                 End If
 
                 stPkt = New stPacket
-                ' Keeps everything after the 18-byte header. A 30-byte packet gives a 12-byte
-                ' part, and a packet of exactly 18 bytes gives an empty part.
-                ReDim stPkt.Content(Content.Length - 19)
-                Array.Copy(Content, 18, stPkt.Content, 0, Content.Length - 18)
+                ' Keeps the data between the 18-byte header and the checksum, which MakeTotalArray
+                ' writes anew. A 30-byte packet gives an 11-byte part, and a packet of exactly 19
+                ' bytes gives an empty part.
+                ReDim stPkt.Content(Content.Length - 20)
+                Array.Copy(Content, 18, stPkt.Content, 0, Content.Length - 19)
                 stPkt.Sequence = sequence
                 stPkt.Type = CTMTC.e_TMTC_COMMAND_ID.TM_END
 
@@ -181,8 +184,9 @@ Public Class CMultiPack
             totDim = m_Multipack(CByte(i)).Content.Length
             ReDim Preserve m_TotalRx(jumper + totDim - 1)
             Array.ConstrainedCopy(m_Multipack(CByte(i)).Content, 0, m_TotalRx, jumper, totDim)
-            ' The next part starts on the last byte copied so far and overwrites it. An INIT of 20
-            ' bytes plus a 10-byte part gives 29 bytes, not 30.
+            ' The next part starts on the last byte copied so far, the checksum that ends the INIT
+            ' and each MIDDLE part, and overwrites it. An INIT of 20 bytes plus a 10-byte part gives
+            ' 29 bytes, not 30.
             jumper = m_TotalRx.Length - 1
         Next
 
