@@ -154,6 +154,9 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
             Catch ex As Exception
                 Return READ_MEASURE_RESULT.EXCEPTION
             End Try
+        Else
+            ' CBC-PSK (mode 6): decryptBlock decrypts AES-128 (mode 5) only.
+            Return READ_MEASURE_RESULT.ERROR_DECRYPT
         End If
     End Function
     ''' <summary>
@@ -188,9 +191,8 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
                 Dim CurrentDatePacket As Date = GetCurrentDateTime(New Byte() {result(indexField), result(indexField + 1)})
                 indexField = indexField + 4
                 valueAsString = SEUTILS.CUtils.ByteArrayToHexString(New Byte() {result(indexField + 1), result(indexField)})
-                ' If CurrentDatePacket equals today's date, this Add throws and the whole read
-                ' fails.
-                If valueAsString <> "FFFF" Then ListOfConsumptions.Add(CurrentDatePacket, New CHCAMeasures(MeasureAsStringToUShort(valueAsString, estMeasure), READING_TYPE.LAST_MONTH_VALUE))
+                ' If CurrentDatePacket equals today's date, today's reading above is kept.
+                If valueAsString <> "FFFF" AndAlso ListOfConsumptions.ContainsKey(CurrentDatePacket) = False Then ListOfConsumptions.Add(CurrentDatePacket, New CHCAMeasures(MeasureAsStringToUShort(valueAsString, estMeasure), READING_TYPE.LAST_MONTH_VALUE))
                 indexField = indexField + 2
                 Dim NumberOfMeasuresSaved As Byte = result(indexField)
                 indexField = indexField + 1

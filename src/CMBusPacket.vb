@@ -102,7 +102,7 @@ Public Class CMBusPacket
         Get
             If m_Header_M_Field(1) = &H14 And m_Header_M_Field(0) = &HC5 Then Return MBUS_H_2_O_MODEL_TYPE.MBUS_FAW
             If m_Header_M_Field(1) = &H34 And m_Header_M_Field(0) = &H24 Then Return MBUS_H_2_O_MODEL_TYPE.MBUS_RADIOEVO
-            Return Nothing
+            Return MBUS_H_2_O_MODEL_TYPE.MBUS_UNKNOWN
         End Get
     End Property
 
@@ -181,6 +181,7 @@ Public Class CMBusPacket
     Public Enum MBUS_H_2_O_MODEL_TYPE As Integer
         MBUS_FAW = 0
         MBUS_RADIOEVO = 1
+        MBUS_UNKNOWN = -1
     End Enum
 
     Public Enum MBUS_VIF_EUM As Byte
@@ -507,7 +508,7 @@ Public Class CMBusPacket
                 If Not outData Is Nothing Then
                     If outData(0) = MADDALENA_CORRECT_DECRYPTION_CODE AndAlso outData(1) = MADDALENA_CORRECT_DECRYPTION_CODE Then
                         ListOfConsumptions = ConvertValueOfMeasureFromFAWorRadioEVO_FieldPacket(outData)
-                        If (ListOfConsumptions.Count > 0) AndAlso (ListOfConsumptions.Last.Value = -40) Then Return READ_MEASURE_RESULT.ERROR_FORMAT_TELEGRAM
+                        If (ListOfConsumptions.Count = 0) OrElse (ListOfConsumptions.Last.Value = -40) Then Return READ_MEASURE_RESULT.ERROR_FORMAT_TELEGRAM
                     Else
                         Return READ_MEASURE_RESULT.ERROR_DECRYPT
                     End If
@@ -518,6 +519,9 @@ Public Class CMBusPacket
                 Return READ_MEASURE_RESULT.EXCEPTION
             End Try
             Return READ_MEASURE_RESULT.OK
+        Else
+            ' CBC-PSK (mode 6): decryptBlock decrypts AES-128 (mode 5) only.
+            Return READ_MEASURE_RESULT.ERROR_DECRYPT
         End If
     End Function
 
@@ -572,6 +576,9 @@ Public Class CMBusPacket
                 Return READ_MEASURE_RESULT.EXCEPTION
             End Try
             Return READ_MEASURE_RESULT.OK
+        Else
+            ' CBC-PSK (mode 6): decryptBlock decrypts AES-128 (mode 5) only.
+            Return READ_MEASURE_RESULT.ERROR_DECRYPT
         End If
     End Function
 
@@ -733,8 +740,8 @@ Public Class CMBusPacket
                   m_Header_M_Field(1) = CWSL868CommPort.WSL868_MBUS_MAD_EVO_IDENTIFICATOR_BYTE(0)) Then
                 ExtractMeasuresFromMadRadioEVOLongTelegram(result, listOfConsumptions)
             Else
-                ExtractLastFifteenMonthsFromFAWLongTelegram(result, True, _
-                                                            listOfConsumptions)
+                If ExtractLastFifteenMonthsFromFAWLongTelegram(result, True, _
+                                                            listOfConsumptions) <> READ_MEASURE_RESULT.OK Then listOfConsumptions.Clear()
             End If
 
         ElseIf M_Field(0) = CWSL868CommPort.WSL868_MBUS_MAD_EVO_IDENTIFICATOR_BYTE(1) And _
@@ -854,7 +861,7 @@ Public Class CMBusPacket
                 Case 1, 3, 5, 7, 8, 10, 12
                     monthLastIndex = 31
                 Case 2
-                    monthLastIndex = 28
+                    monthLastIndex = Date.DaysInMonth(newdate.Year, 2)
                 Case 4, 6, 9, 11
                     monthLastIndex = 30
             End Select
@@ -906,7 +913,7 @@ Public Class CMBusPacket
             Case 1, 3, 5, 7, 8, 10, 12
                 monthLastIndex = 31
             Case 2
-                monthLastIndex = 28
+                monthLastIndex = Date.DaysInMonth(previousMonth.Year, 2)
             Case 4, 6, 9, 11
                 monthLastIndex = 30
         End Select
@@ -962,9 +969,12 @@ Public Class CMBusPacket
                 value = Convert.ToUInt32(valueOfMeasureAsString, 16) * 100 ' viene restituito in Mwh
             Case MBUS_VIF_EUM.KWH_0_1
                 value = Convert.ToUInt64(valueOfMeasureAsString, 16) * 0.1
-            Case MBUS_VIF_EUM.GJ_0_1, MBUS_VIF_EUM.GJ_0_001, _
-                    MBUS_VIF_EUM.GJ_0_01
-                value = Convert.ToDouble(valueOfMeasureAsString) * 277.7777
+            Case MBUS_VIF_EUM.GJ_0_1
+                value = Convert.ToUInt64(valueOfMeasureAsString, 16) * 277.7777 / 10
+            Case MBUS_VIF_EUM.GJ_0_01
+                value = Convert.ToUInt64(valueOfMeasureAsString, 16) * 277.7777 / 100
+            Case MBUS_VIF_EUM.GJ_0_001
+                value = Convert.ToUInt64(valueOfMeasureAsString, 16) * 277.7777 / 1000
             Case Else
                 value = Convert.ToUInt64(valueOfMeasureAsString, 16)
         End Select
@@ -999,13 +1009,15 @@ Public Class CMBusPacket
                 Dim index As Integer = &H79
 
 
-                currentMonth_periodLabel = GetCurrentDateTime(New Byte() {0, _
+                Dim readingDate As Date = GetCurrentDateTime(New Byte() {0, _
                                                                           result(&H79), _
                                                                           result(index + 1), _
                                                                           result(index + 2), _
                                                                           result(index + 3), _
                                                                           result(index + 4), _
                                                                           result(index + 5)})
+                ' Without its 04 6D marker no date is found, and the months count back from today.
+                If readingDate <> Nothing Then currentMonth_periodLabel = readingDate
 
             End If
 
@@ -1024,7 +1036,7 @@ Public Class CMBusPacket
                     Case 1, 3, 5, 7, 8, 10, 12
                         monthLastIndex = 31
                     Case 2
-                        monthLastIndex = 28
+                        monthLastIndex = Date.DaysInMonth(periodLabelYear, 2)
                     Case 4, 6, 9, 11
                         monthLastIndex = 30
                 End Select
@@ -1170,9 +1182,9 @@ Public Class CMBusPacket
             'm, 1 byte (Type G), calibration date: Month
             Dim calibrationMonth As Integer = result(6) And 15
             'y, 1 byte (Type G), calibration date: Year
-            Dim year1 As Integer = CType((result(4) And 224) / 31, Integer)
+            Dim year1 As Integer = CType((result(4) And 96) / 32, Integer)
             Dim year2 As Integer = CType((result(5) And 224) / 31, Integer)
-            Dim year3 As Integer = CType((result(6) And 224) / 15, Integer)
+            Dim year3 As Integer = CType((result(6) And 240) / 16, Integer)
             Dim year0 As Integer = 1900 + year1 * 100 + year3 * 8 + year2
 
             Return New Date(year0, calibrationMonth, calibrationDay)

@@ -7,23 +7,60 @@ Public Class WakeUpAndMBusTests
     Private Shared ReadOnly MadHeader() As Byte = {&H20, &H44, &HC5, &H14, &H78, &H56, &H34, &H12, &H1, &H7, &H7A, &H2A, &H20, &H0, &H0}
     Private Shared ReadOnly MadData() As Byte = {&H2F, &H2F, 0, 0, 0, 0, 0, 0, &H4, &H13, &HE8, &H3, 0, 0, 0, 0, 0, 0}
 
-    <Fact>
-    Public Sub HcaTelegram_PlainIsDecodedToItsReadings()
+    ' HCA telegram, plain: today 500, set day (type G date given) 400, 20.03.2024 10:30, day before 480.
+    Private Shared Function HcaTelegram(setDay() As Byte) As CHcaOmsWMbus
         Dim block(63) As Byte
         For i = 0 To 63 : block(i) = &HFF : Next
-        Dim fields As Byte()() = {New Byte() {&H2F, &H2F, &H2, &H6E, &HF4, &H1, 0, 0, &HF, &H33, 0, 0, &H90, &H1, 3},   ' today 500, 15.03.2024 400
-                                  New Byte() {&H60, &HE8, &HA7, &H80, &HE0, &H1}}                                      ' 20.03.2024 10:30, day before 480
+        Dim fields As Byte()() = {New Byte() {&H2F, &H2F, &H2, &H6E, &HF4, &H1, 0, 0, setDay(0), setDay(1), 0, 0, &H90, &H1, 3},
+                                  New Byte() {&H60, &HE8, &HA7, &H80, &HE0, &H1}}
         fields(0).CopyTo(block, 0) : fields(1).CopyTo(block, 15)
         block(58) = 0 : block(59) = 0 : block(60) = 87
         Dim header() As Byte = {&H4E, &H44, &HB2, &H40, &H11, &H22, &H33, &H44, &H1, &H8, &H7A, &H10, &H0, &H0, &H0}
-        Dim hca As New CHcaOmsWMbus(header.Concat(block).ToArray(), "")
+        Return New CHcaOmsWMbus(header.Concat(block).ToArray(), "")
+    End Function
+
+    <Fact>
+    Public Sub HcaTelegram_PlainIsDecodedToItsReadings()
         Dim values As New SortedList(Of Date, CHcaOmsWMbus.CHCAMeasures)
-        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.OK, hca.ReadMeasures(values))
+        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.OK, HcaTelegram({&HF, &H33}).ReadMeasures(values))      ' 15.03.2024
         Assert.Equal(3, values.Count)
         Assert.Equal(500US, values(Today).UR)
         Assert.Equal(400US, values(New Date(2024, 3, 15)).UR)
         Assert.Equal(480US, values(New Date(2024, 3, 19, 10, 30, 0)).UR)
         Assert.Equal(CByte(87), values.Last.Value.Battery)
+        ' A set day that is today: today's reading stays, the telegram is still read.
+        Dim year As Integer = Today.Year Mod 100
+        Dim setDay() As Byte = {CByte(Today.Day Or (year And 7) << 5), CByte(Today.Month Or (year >> 3) << 4)}
+        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.OK, HcaTelegram(setDay).ReadMeasures(values))
+        Assert.Equal(500US, values(Today).UR)
+    End Sub
+
+    <Fact>
+    Public Sub MadTelegram_IsFiledUnderItsTypeFDate_InWinterAndSummerTime_AndGJIsReadAsKWh()
+        ' 04 6D, type F: 10:30 (hundred year 1), 15.01.2024; then 15.06.2024 with the summer-time bit of the hour byte.
+        For Each record In {New Byte() {&H4, &H6D, &H1E, &H2A, &HF, &H31}, New Byte() {&H4, &H6D, &H1E, &HAA, &HF, &H36}}
+            Dim data() As Byte = MadData.Clone()
+            record.CopyTo(data, 2)
+            Dim values As New SortedList(Of Date, Double)
+            Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.OK, New CMBusPacket(MadHeader.Concat(data).ToArray(), "").ReadMeasures(values))
+            Assert.Equal(New Date(2024, record(5) And 15, 15), values.Keys.Single())
+        Next
+        Dim energy() As Byte = MadData.Clone()
+        energy(9) = &HE                                                 ' 1000 x 0.001 GJ = 277.7777 kWh
+        Dim readings As New SortedList(Of Date, Double)
+        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.OK, New CMBusPacket(MadHeader.Concat(energy).ToArray(), "").ReadMeasures(readings))
+        Assert.Equal(277.7777, readings(Today), 4)
+    End Sub
+
+    <Fact>
+    Public Sub EncryptedTelegram_InCbcPskMode_IsNotReportedAsRead()
+        Dim header() As Byte = MadHeader.Clone()
+        header(0) = 46 : header(13) = &H20 : header(14) = &H6        ' 2 blocks of 16, CBC-PSK mode 6
+        Dim telegram() As Byte = header.Concat(New Byte(31) {}).ToArray()
+        Const key As String = "000102030405060708090A0B0C0D0E0F"
+        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.ERROR_DECRYPT, New CMBusPacket(telegram, key).ReadMeasures(New SortedList(Of Date, Double)))
+        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.ERROR_DECRYPT, New CMBusPacket(telegram, key).ReadMeasures(New SortedList(Of Date, CMBusPacket.CMaddalenaSS2Measures)))
+        Assert.Equal(CMBusPacket.READ_MEASURE_RESULT.ERROR_DECRYPT, New CHcaOmsWMbus(telegram, key).ReadMeasures(New SortedList(Of Date, CHcaOmsWMbus.CHCAMeasures)))
     End Sub
 
     <Fact>
