@@ -553,7 +553,6 @@ Partial Public Class CInterfaces
                 cRegVal = "M"
             Case System.IO.Ports.Parity.Space
                 cRegVal = "S"
-                Return False
         End Select
         CRegistry.SetValue(CRegistry.ERegistry.cRegKeyValNamePARITY_BIT, cRegVal)
 
@@ -638,6 +637,8 @@ Partial Public Class CInterfaces
                                                        CommHandshake, CommReadTimeout)
 
                 If Not boOpResult Then
+                    ' A refusal because another connection is open leaves that connection alone.
+                    If isOneConnectionAlreadyOpened() Then Return False
                     wsl868Interface.ClosePort(True)
                     m_CurrentConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.WSL868_FAILED
                 Else
