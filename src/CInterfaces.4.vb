@@ -64,6 +64,7 @@ Partial Public Class CInterfaces
 
         Case CBITxxRMCommPort.t_BITxxRMEvents.RESPONSE_RxData
           stInterfaceInfo.stPackage.RFdata = rxdata
+          bOk = TMTC.TMTC_BuildSwitch(stInterfaceInfo.stPackage, t_INTERFACE_PORT.BITxxRM, t_INTERFACE_MODE.MODE_RX, RX_CHANNEL)
           If bOk = False Then
             strmessage = "BITxxRM Received Bad TMTC"
             TraceLogger.TraceLogMessage(Now, CommPortName, strmessage, Color.Black, False, Color.White, 0, False, Nothing)

@@ -1,11 +1,13 @@
 ''' <summary>
 ''' Opening, receiving and the TM/HDLC waits of CInterfaces, and CWSL868's dongle jobs, against the
-''' stand-ins (DeviceFixture).
+''' stand-ins (DeviceFixture) or, where a device must send what no stand-in sends, against this
+''' class playing the device at the far end of a cable of its own, /dev/ttyS4.
 ''' </summary>
 <Collection("Devices")>
 Public Class InterfaceTests
     Implements IDisposable
 
+    Private Const OwnPort As String = "/dev/ttyS4"
     Private Shared ReadOnly Rs232Channel As New CInterfaces.t_CHANNEL With {.Port = CInterfaces.t_INTERFACE_PORT.RS232,
         .Mode = CInterfaces.t_INTERFACE_MODE.MODE_TX, .SrcNodeId = 65533, .DestNodeId = 65534, .NextHopNodeId = 65534, .TimeoutMillisec = 2000, .NumOfRetry = 1}
     Private ReadOnly m_CI As New CInterfaces(False, False, "SAVE_ENERGY", False)
@@ -14,6 +16,34 @@ Public Class InterfaceTests
     Public Sub Dispose() Implements IDisposable.Dispose
         If m_CI.IsConnetted Then m_CI.CloseConnection()
     End Sub
+
+    ''' <summary>Plays the device on OwnPort: drops what earlier runs left on the cable, then on a
+    ''' background thread waits for the program's request (unless request is False) and writes reply.</summary>
+    Private Shared Sub Answer(reply() As Byte, request As Boolean)
+        DeviceFixture.Shell("stubs/cable.sh S4 && (timeout 0.3 cat /tmp/ttyS4.dev >/dev/null || true)")
+        Threading.Tasks.Task.Run(
+            Sub()
+                Using device As New IO.FileStream("/tmp/ttyS4.dev", IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite, 1)
+                    If request Then device.Read(New Byte(255) {}, 0, 256)
+                    Threading.Thread.Sleep(300)
+                    device.Write(reply, 0, reply.Length)
+                    Threading.Thread.Sleep(500)
+                End Using
+            End Sub)
+    End Sub
+
+    ''' <summary>A TM of the given length: type 0C, length in byte 3, checksum last.</summary>
+    Private Shared Function TmFrame(length As Integer) As Byte()
+        Dim frame(length - 1) As Byte
+        frame(0) = &HC : frame(1) = 1 : frame(3) = CByte(length)
+        frame(4) = &HFE : frame(5) = &HFF : frame(6) = &HFD : frame(7) = &HFF : frame(8) = &H13
+        Dim cs As Byte = &HFF
+        For i = 0 To length - 2
+            cs = cs Xor frame(i)
+        Next
+        frame(length - 1) = cs
+        Return frame
+    End Function
 
     <Fact>
     Public Sub Rs232_OpensWithSpaceParity_AndKeepsTheLinkWhenAWsl868OpenIsRefused()
@@ -35,5 +65,19 @@ Public Class InterfaceTests
         Assert.False(opened)
         Assert.Equal(CInterfaces.t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED, m_CI.ConnectionStatus)
         Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, m_CI.SendTCWaitTM(Rs232Channel, &H13, New Byte() {&H41}, tm))
+    End Sub
+
+    <Fact>
+    Public Sub Bitxxrm_ReceivedTM_IsDelivered()
+        Dim received As New List(Of Byte())
+        AddHandler m_CI.onRxDataPacket, Sub(channel, packet, msg) received.Add(packet.stPackage.RFdata)
+        Assert.True(DeviceFixture.OpenConnection(m_CI, CInterfaces.t_INTERFACE_PORT.BITxxRM, OwnPort, 9600, IO.Ports.Handshake.None, m_Boxes))
+        Answer(TmFrame(19), False)
+        Dim watch = Stopwatch.StartNew()
+        Do While received.Count = 0 AndAlso watch.ElapsedMilliseconds < 3000
+            Application.DoEvents()
+        Loop
+        Assert.Equal(TmFrame(19), Assert.Single(received))
+        Assert.Equal(0, m_CI.PacketCounterStatistic.NumPacketReceivedBadTMTC)
     End Sub
 End Class
