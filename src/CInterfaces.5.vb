@@ -177,7 +177,7 @@ Partial Public Class CInterfaces
                 stInterfaceInfo.Response = e_INTERFACE_REQUEST.RX64_QUEUED
                 bRunning = False
                 TraceLogger.TraceLogMessage(Now, "APPL ", " Received TC, Packet Discharged", Color.LemonChiffon, True, Color.DarkBlue, 1, False, Nothing)
-            ElseIf stInterfaceInfo.stPackage.RFdata.Length < 17 Then
+            ElseIf stInterfaceInfo.stPackage.RFdata.Length < 18 Then
                 ' Qui leggo un pacchetto piu corto. Lo rigetto
                 stInterfaceInfo.Response = e_INTERFACE_REQUEST.RX64_QUEUED
                 bRunning = False

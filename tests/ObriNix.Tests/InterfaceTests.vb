@@ -68,6 +68,14 @@ Public Class InterfaceTests
     End Sub
 
     <Fact>
+    Public Sub Rs232_TMOf17Bytes_IsSkippedAsTooShort()
+        Dim tm() As Byte = Nothing
+        Answer(TmFrame(17), True)
+        Assert.True(DeviceFixture.OpenConnection(m_CI, CInterfaces.t_INTERFACE_PORT.RS232, OwnPort, 9600, IO.Ports.Handshake.None, m_Boxes))
+        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.TMTC_TM_NOT_RECEIVED, m_CI.SendTCWaitTM(Rs232Channel, &H13, New Byte() {&H41}, tm))
+    End Sub
+
+    <Fact>
     Public Sub Bitxxrm_ReceivedTM_IsDelivered()
         Dim received As New List(Of Byte())
         AddHandler m_CI.onRxDataPacket, Sub(channel, packet, msg) received.Add(packet.stPackage.RFdata)
