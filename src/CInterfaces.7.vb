@@ -28,7 +28,7 @@ Partial Public Class CInterfaces
     ''' </summary>
     Private Sub HDLCSend1(ByVal p_byteInformation() As Byte, ByVal p_ushortLength As UInt16, ByRef tcPacket() As Byte)
 
-        Dim n As UInt16
+        Dim n As Integer
 
         If IsNothing(p_byteInformation) Then
             Exit Sub
@@ -226,7 +226,7 @@ Partial Public Class CInterfaces
                         ' bytes 4 to 7.
                         If HDLCResponse(0).ushortLenInfo = 4 Then
                             SerialNumber = CUtils.ConvertBytesToUint32(HDLCResponse(0).raw(7), HDLCResponse(0).raw(6), HDLCResponse(0).raw(5), HDLCResponse(0).raw(4))
-                            If SerialNumber > 0 AndAlso SerialNumber < 771 And SerialNumber > 921 Then
+                            If SerialNumber > 0 AndAlso (SerialNumber < 771 Or SerialNumber > 921) Then
                                 Return CTMTC.e_TMTC_ERRORCODES.GENERIC_ERROR
                             End If
 

@@ -88,4 +88,22 @@ Public Class InterfaceTests
         Assert.Equal(TmFrame(19), Assert.Single(received))
         Assert.Equal(0, m_CI.PacketCounterStatistic.NumPacketReceivedBadTMTC)
     End Sub
+
+    <Fact>
+    Public Sub Hdlc_EmptyInfoIsSent_AndAMultiReplyWithASerialOutOfRangeIsRejected()
+        Dim reply() As HDLC = Nothing
+        m_CI.ProtocolType = CInterfaces.e_PROTOCOL_TYPE.HDLC
+        ' The stand-in answers with its serial number 800 alone as info.
+        Assert.True(DeviceFixture.OpenConnection(m_CI, CInterfaces.t_INTERFACE_PORT.RS232, "/dev/ttyS2", 230400, IO.Ports.Handshake.None, m_Boxes))
+        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, m_CI.SendTCWaitTMHDLC(Rs232Channel, &H200US, New Byte() {}, reply, "", 0, True))
+        Assert.Equal(4, reply(0).ushortLenInfo)
+        m_CI.CloseConnection()
+
+        ' Serial numbers run from 771 to 921; 1000 is not one of them.
+        Dim frame() As Byte = Nothing
+        m_CI.HDLCSendPacket1(&H10US, frame, &H200US, BitConverter.GetBytes(1000UI))
+        Answer(frame, True)
+        Assert.True(DeviceFixture.OpenConnection(m_CI, CInterfaces.t_INTERFACE_PORT.RS232, OwnPort, 230400, IO.Ports.Handshake.None, m_Boxes))
+        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.GENERIC_ERROR, m_CI.SendTCWaitTMHDLC(Rs232Channel, &H200US, New Byte() {1}, reply, "", 0, True))
+    End Sub
 End Class
