@@ -93,6 +93,7 @@ Public Class CWSL868
                         ' a window of 150 and packets of 64 values, the first sample is emitted at the
                         ' 22nd value of the third packet.
                         If m_meanCnt >= m_FilterSize Then
+                            m_FilterSize = m_FilterSizeMax
                             AddNewData()
                         End If
                     Next
@@ -120,8 +121,8 @@ Public Class CWSL868
                             m_meanCnt += 1
                             m_meanRSSI += value
                             If m_meanCnt >= m_FilterSize Then
-                                ' m_FilterSize only picks up a changed FilterSizeMax here, once a
-                                ' window completes in this mode. MEAN mode never refreshes it.
+                                ' m_FilterSize picks up a changed FilterSizeMax once a window
+                                ' completes, in both modes.
                                 m_FilterSize = m_FilterSizeMax
                                 Dim sample As T_RSSI_SAMPLE
                                 sample.time = Now
@@ -270,7 +271,7 @@ Public Class CWSL868
             m_CommPort = CommPort
             If m_CInterface.Execute_OpenConnection(m_CommPort, Not boHideMsg, True) = False Then
                 m_Status = e_ConnectionStatus.BUSY
-                GoTo checkver
+                Return False
             End If
             Thread.Sleep(100)
             'disattiva 
@@ -284,10 +285,10 @@ Public Class CWSL868
             ' Or, unlike OrElse, always runs both queries, each with a 4000 ms timeout.
             If m_CInterface.WSL868Interface.WSL868_GetDeviceSerialNumber(serial, 4000) = False Or _
               m_CInterface.WSL868Interface.WSL868_GetDeviceVersion(major, minor, device_type_family, dev_type, model, serie, revision, 4000) = False Then
+                CloseConnection()
                 m_Status = e_ConnectionStatus.BUSY
                 Return False
             End If
-checkver:
             m_AllowConnection = True
             ' For example, bytes 1, 2, 3 and 4 give "1.2.3 (4)".
             m_Version = major.ToString & "." & minor.ToString & "." & device_type_family.ToString & " (" & dev_type.ToString & ")"
@@ -295,9 +296,10 @@ checkver:
             m_SerialNumber = serial
             m_Status = e_ConnectionStatus.CLOSED
             ' The port is left closed after the information is read, and the status reads CLOSED.
-            m_CInterface.Execute_CloseConnection(True, True)
+            CloseConnection()
             Return True
         Catch ex As Exception
+            CloseConnection()
             m_AllowConnection = False
             Return False
 

@@ -106,4 +106,36 @@ Public Class InterfaceTests
         Assert.True(DeviceFixture.OpenConnection(m_CI, CInterfaces.t_INTERFACE_PORT.RS232, OwnPort, 230400, IO.Ports.Handshake.None, m_Boxes))
         Assert.Equal(CTMTC.e_TMTC_ERRORCODES.GENERIC_ERROR, m_CI.SendTCWaitTMHDLC(Rs232Channel, &H200US, New Byte() {1}, reply, "", 0, True))
     End Sub
+
+    <Fact>
+    Public Sub Wsl868_InfoThenOpen_LogsEachSampleOnce_WithTheFilterSizeSet()
+        ' Eleven samples make one whole swing of the stand-in's levels, -65 to -75 dBm.
+        Dim dongle As New CWSL868 With {.AcquisitionMode = CWSL868.e_ACQUISITION_MODE.MEAN, .FilterSizeMax = 11}
+        Dim entry As New CInterfaces.t_PORT_LIST_ENTRY With {.Number = "/dev/ttyUSB0", .InterfaceType = CInterfaces.t_INTERFACE_PORT.WSL868}
+        Try
+            Assert.True(DeviceFixture.ClosingMessageBoxes(Function() dongle.GetConnectionInfo(entry, True) AndAlso dongle.OpenConnetion(entry), m_Boxes), String.Join("|", m_Boxes))
+            Dim start = Now
+            Assert.True(dongle.EnableForRSSI())
+            Dim watch = Stopwatch.StartNew()
+            Do Until dongle.GetDataUntilTime(start).Length >= 30 OrElse watch.ElapsedMilliseconds > 4000
+                Application.DoEvents()
+            Loop
+            Dim samples = dongle.GetDataUntilTime(start)
+            Assert.True(samples.Length >= 30, "samples: " & samples.Length)
+            ' The first window still has the size the logger started with.
+            Assert.All(samples.Skip(1), Sub(s) Assert.Equal(-70.0, s.value, 6))
+            Assert.True(dongle.StopForRSSI())
+        Finally
+            dongle.CloseConnection()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Wsl868_InfoOfAPortThatCannotOpen_SaysBusy()
+        Dim dongle As New CWSL868
+        Dim entry As New CInterfaces.t_PORT_LIST_ENTRY With {.Number = "/dev/ttyNONE", .InterfaceType = CInterfaces.t_INTERFACE_PORT.WSL868}
+        Assert.False(DeviceFixture.ClosingMessageBoxes(Function() dongle.GetConnectionInfo(entry, True), m_Boxes))
+        Assert.Equal(CWSL868.e_ConnectionStatus.BUSY, dongle.Status)
+        Assert.False(dongle.AllowConnection)
+    End Sub
 End Class
