@@ -92,11 +92,10 @@ Partial Public Class CInterfaces
             ' statistics do not separate HDLC failures.
             If shdlcPacket.ushortCRC16 <> shdlcPacket.ushortCRC16Calc Then
                 msgstring = msgstring & "RS232 Received Bad HDLC (CRC_Error)"
+                TraceLogger.TraceLogMessage(Now, Me.CommPortName, msgstring, Color.Black, False, Color.White, 0, False, Nothing)
                 m_stTMTCPacketCounter.NumPacketReceivedBadTMTC = m_stTMTCPacketCounter.NumPacketReceivedBadTMTC + 1
                 RaiseEvent onPacketStatisticEvent(m_stTMTCPacketCounter)
                 Exit Sub
-            Else
-                TraceLogger.TraceLogMessage(Now, Me.CommPortName, msgstring, Color.Black, False, Color.White, 0, False, Nothing)
             End If
 
             ' ReDim (0) creates a one-element array. ReDim Preserve (Length) adds one slot, for

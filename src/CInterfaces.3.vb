@@ -163,6 +163,7 @@ Partial Public Class CInterfaces
                     End If
                 Else
                     MessageBox.Show("Invalid WSL868 Super User Brand ")
+                    CloseConnection()
                     Return (False)
                 End If
             End If
@@ -170,8 +171,10 @@ Partial Public Class CInterfaces
             Return True
 
         Catch ex As Exception
-            ' Any exception is logged and the function falls through to return False.
+            ' Any exception is logged, the connection closed, and the function falls through to
+            ' return False.
             TraceLogger.TraceException(ex, True)
+            CloseConnection()
         End Try
 
         Return False
@@ -324,6 +327,8 @@ Partial Public Class CInterfaces
         Catch ex As Exception
             Cursor.Current = Cursors.Default
             TraceLogger.TraceException(ex, True)
+            Me.m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.GSM_FAILED
+            Me.GSMInterface.ClosePort()
         End Try
 
         Return False

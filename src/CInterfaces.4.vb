@@ -444,7 +444,11 @@ Partial Public Class CInterfaces
         End If
 
       Else
-        '
+        ' The port opened above is closed again, as when entering API mode fails.
+        If bOP Then
+          Me.XBEEInterface.ClosePort()
+          m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.XBEE_FAILED
+        End If
         Return (False)
         '
       End If

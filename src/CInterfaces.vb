@@ -663,13 +663,20 @@ Partial Public Class CInterfaces
     End Function
 
     ''' <summary>
-    ''' Only the GSM, XBEE and RS232 connected states block a new open. Any other status, including
-    ''' the CONNECTING states left by the open functions, lets a new open proceed.
+    ''' Every connected state that IsConnetted counts, and every CONNECTING state left by the open
+    ''' functions, blocks a new open. A closed or failed status lets a new open proceed.
     ''' </summary>
     Private Function isOneConnectionAlreadyOpened() As Boolean
         If m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED Or _
            m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTED Or _
-           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED Then
+           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED Or _
+           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.BITxxRM_CONNECTED Or _
+           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.WSL868_CONNECTED_IN_USE Or _
+           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTING Or _
+           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTING Or _
+           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTING Or _
+           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.BITxxRM_CONNECTING Or _
+           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.WSL868_CONNECTING Then
             Return True
         End If
         Return False
