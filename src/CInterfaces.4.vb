@@ -64,6 +64,7 @@ Partial Public Class CInterfaces
 
         Case CBITxxRMCommPort.t_BITxxRMEvents.RESPONSE_RxData
           stInterfaceInfo.stPackage.RFdata = rxdata
+          bOk = TMTC.TMTC_BuildSwitch(stInterfaceInfo.stPackage, t_INTERFACE_PORT.BITxxRM, t_INTERFACE_MODE.MODE_RX, RX_CHANNEL)
           If bOk = False Then
             strmessage = "BITxxRM Received Bad TMTC"
             TraceLogger.TraceLogMessage(Now, CommPortName, strmessage, Color.Black, False, Color.White, 0, False, Nothing)
@@ -443,7 +444,11 @@ Partial Public Class CInterfaces
         End If
 
       Else
-        '
+        ' The port opened above is closed again, as when entering API mode fails.
+        If bOP Then
+          Me.XBEEInterface.ClosePort()
+          m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.XBEE_FAILED
+        End If
         Return (False)
         '
       End If
