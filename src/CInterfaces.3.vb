@@ -606,6 +606,8 @@ Partial Public Class CInterfaces
 
                 i = i + 1
             Next info2
+            col2.Dispose()
+            search2.Dispose()
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
@@ -685,6 +687,8 @@ Partial Public Class CInterfaces
                     End If
                 End If
             Next info
+            col.Dispose()
+            search.Dispose()
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)

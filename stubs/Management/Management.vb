@@ -19,6 +19,10 @@ Namespace System.Management
             m_Query = queryString
         End Sub
 
+        ' Holds no handle: the answers are read from /sys when Get is called.
+        Public Sub Dispose()
+        End Sub
+
         Public Function [Get]() As ManagementObjectCollection
             Dim found As New List(Of ManagementObject)
             Dim m As Match = Regex.Match(m_Query, "^\s*select\s+\*\s+from\s+(\w+)(?:\s+where\s+(\w+)\s*=\s*'?([^']*?)'?\s*)?$", RegexOptions.IgnoreCase)
@@ -91,6 +95,10 @@ Namespace System.Management
         Inherits ObjectModel.ReadOnlyCollection(Of ManagementObject)
         Public Sub New(ByVal objects As IList(Of ManagementObject))
             MyBase.New(objects)
+        End Sub
+
+        ' Holds no handle: the objects are plain values.
+        Public Sub Dispose()
         End Sub
     End Class
 
