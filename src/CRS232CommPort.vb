@@ -11,7 +11,7 @@ Partial Public Class CRS232CommPort
 
     'CRC and HDLC stuff
     Private shdlcPacket As HDLC
-    Private ushortIdxBuffer As Integer = 0
+    Private iIdxBuffer As Integer = 0
     Private ushortCRC16 As System.UInt16 = 0
 
     'Flag for HDLC State Machine
@@ -171,41 +171,41 @@ Partial Public Class CRS232CommPort
     ''' </summary>
     Private Sub TraceLog_ByteArray(ByVal buff() As Byte, ByVal totbyte As Integer, ByVal msgType As e_MESSAGE_TYPE, Optional ByVal stOptional As String = "")
         Dim i As Integer
-        Dim tempstr As String
+        Dim strOutBuff As String
 
-        tempstr = "(" + totbyte.ToString() + " bytes) "
+        strOutBuff = "(" + totbyte.ToString() + " bytes) "
 
         For i = 0 To totbyte - 1
-            tempstr = tempstr + buff(i).ToString("X2") + " "
+            strOutBuff = strOutBuff + buff(i).ToString("X2") + " "
         Next
 
         If msgType = e_MESSAGE_TYPE.RX Then
             If stOptional <> "" Then
-                tempstr = "RS232 RX " + stOptional + ":  " + tempstr
+                strOutBuff = "RS232 RX " + stOptional + ":  " + strOutBuff
             Else
-                tempstr = "RS232 RX: " + tempstr
+                strOutBuff = "RS232 RX: " + strOutBuff
             End If
         ElseIf msgType = e_MESSAGE_TYPE.TX Then
-            tempstr = "RS232 TX: " + tempstr
+            strOutBuff = "RS232 TX: " + strOutBuff
         ElseIf msgType = e_MESSAGE_TYPE.USER Then
-            tempstr = "RS232 USER: " + tempstr
+            strOutBuff = "RS232 USER: " + strOutBuff
         Else
-            tempstr = "RS232 ???: " + tempstr
+            strOutBuff = "RS232 ???: " + strOutBuff
         End If
 
-        LogDebugUser(msgType, tempstr)
+        LogDebugUser(msgType, strOutBuff)
     End Sub
 
     Private Function LogDebugRX(ByVal st As String) As Boolean
         Dim i As Integer
 
         Dim char_st() As Char = st.ToCharArray
-        Dim temp As String = ""
+        Dim stHex As String = ""
 
         For i = 0 To char_st.Length - 1
             ' The hex dump is built before the control characters are replaced, so it shows the
             ' raw codes.
-            temp = temp + " " + Asc(char_st(i)).ToString("X2")
+            stHex = stHex + " " + Asc(char_st(i)).ToString("X2")
         Next
 
         st = st.Replace(ControlChars.Lf, "<Lf>")
@@ -213,9 +213,9 @@ Partial Public Class CRS232CommPort
         st = st.Replace(ControlChars.FormFeed, "<0x12>")
 
 
-        temp = "(hex): " + temp + " || (text):" + st
+        stHex = "(hex): " + stHex + " || (text):" + st
 
-        TraceLog(e_MESSAGE_LEVEL.USER, e_MESSAGE_TYPE.RX, serialPort.PortName + " RX: " + temp)
+        TraceLog(e_MESSAGE_LEVEL.USER, e_MESSAGE_TYPE.RX, serialPort.PortName + " RX: " + stHex)
         Return True
     End Function
 
@@ -332,13 +332,12 @@ Partial Public Class CRS232CommPort
 
     Public Sub commMessageQueue_onDataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles serialPort.DataReceived
         Dim rxData As String
-        Dim tempstr As String
         Dim b As Byte
 
         Dim rxbuff() As Byte
         Dim i As Integer
         Dim rxDataBytes() As Byte
-        Dim tempstring As String
+        Dim rxText As String
 
         Try
 
@@ -354,8 +353,7 @@ Partial Public Class CRS232CommPort
 
                 rxData = ""
                 Do
-                    tempstr = serialPort.ReadExisting ' Read data 
-                    rxData += tempstr
+                    rxData += serialPort.ReadExisting ' Read data 
                     ' When AT command is first entered the RN4020 enters command mode. After a command is entered and the RN4020 returns a response, the RN4020 module remains in command mode until the “exit” command is entered
                 Loop Until Now >= daCollectEnd
                 m_gTimeoutIsExpired = False
@@ -433,10 +431,10 @@ Partial Public Class CRS232CommPort
                     ' The text ends at a CR or 200 ms after its first byte, timed by the clock as on
                     ' the AT path.
                     Dim daCollectEnd As DateTime = Now.AddMilliseconds(200)
-                    tempstring = ""
+                    rxText = ""
                     ' The first byte was already consumed by the frame test, so it is put back at
                     ' the head of the text.
-                    tempstring = Convert.ToChar(rxDataBytes(0))
+                    rxText = Convert.ToChar(rxDataBytes(0))
                     ' If nothing follows the first byte, the reply is just that single character.
                     If serialPort.BytesToRead > 0 Then
                         Do
@@ -447,19 +445,19 @@ Partial Public Class CRS232CommPort
 
                             'determine if end of string is out, then exit loop
                             If (rxData = ControlChars.Cr) Then
-                                tempstring += "<cr>"
+                                rxText += "<cr>"
                                 Exit Do
                             Else
-                                tempstring += rxData
+                                rxText += rxData
                             End If
                         Loop Until Now >= daCollectEnd
                     End If
                     m_gTimeoutIsExpired = False
 
-                    LogDebugRX(tempstring)
+                    LogDebugRX(rxText)
 
                     m_PortStatus = e_PORTSTATUS.IDLE
-                    RaiseEvent onRS232IFEvent(t_RS232IFEvents.Response_AT, Nothing, tempstring)
+                    RaiseEvent onRS232IFEvent(t_RS232IFEvents.Response_AT, Nothing, rxText)
                 End If
 
             End If
@@ -479,7 +477,7 @@ Partial Public Class CRS232CommPort
     Private Sub HDLCReceive(ByVal b As Byte)
         If b = HDLC.HDLC_START_FLAG Then
             shdlcPacket = New HDLC(0)
-            ushortIdxBuffer = 0
+            iIdxBuffer = 0
             boolRXStartFrame = True
             boolCEO = False
         ElseIf Not boolRXStartFrame Then
@@ -487,10 +485,10 @@ Partial Public Class CRS232CommPort
         ElseIf b = HDLC.HDLC_STOP_FLAG Then
             boolRXStartFrame = False
             ' Address, control and CRC take six bytes; anything shorter is no frame.
-            If ushortIdxBuffer < 6 Then Exit Sub
-            shdlcPacket.ushortLenInfo = CUShort(ushortIdxBuffer - 6)
+            If iIdxBuffer < 6 Then Exit Sub
+            shdlcPacket.ushortLenInfo = CUShort(iIdxBuffer - 6)
             Dim uintCRC As UInt32 = uintCRC16Init
-            ushortCRC16 = CRC16.crc16(shdlcPacket.raw, CUInt(ushortIdxBuffer - 2), uintCRC)
+            ushortCRC16 = CRC16.crc16(shdlcPacket.raw, CUInt(iIdxBuffer - 2), uintCRC)
             shdlcPacket.ushortCRC16Calc = ushortCRC16
             ProcessHDLCPacket(shdlcPacket)
         ElseIf b = HDLC.HDLC_CEO Then
@@ -498,9 +496,9 @@ Partial Public Class CRS232CommPort
         Else
             If boolCEO Then b = b Xor CByte(&H20)
             boolCEO = False
-            ReDim Preserve shdlcPacket.raw(ushortIdxBuffer)
-            shdlcPacket.raw(ushortIdxBuffer) = b
-            ushortIdxBuffer += 1
+            ReDim Preserve shdlcPacket.raw(iIdxBuffer)
+            shdlcPacket.raw(iIdxBuffer) = b
+            iIdxBuffer += 1
         End If
     End Sub
 
