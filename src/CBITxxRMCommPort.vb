@@ -231,7 +231,7 @@ Public Class CBITxxRMCommPort
         Next i
         st = st.Replace(vbLf, "<Lf>")
         st = st.Replace(vbCr, "<Cr>")
-        st = st.Replace(Chr(&HC), "<0x12>")
+        st = st.Replace(vbFormFeed, "<0x12>")
         HexValue = "(hex): " & HexValue & " || (text):" & st
 
         TraceLog(CLogManager.e_MESSAGE_LEVEL.NOTICE, CLogManager.e_MESSAGE_TYPE.RECV, serialPort.PortName & " RX: " & HexValue)
@@ -250,7 +250,7 @@ Public Class CBITxxRMCommPort
 
         st = st.Replace(vbLf, "<Lf>")
         st = st.Replace(vbCr, "<Cr>")
-        st = st.Replace(Chr(&HC), "<0x12>")
+        st = st.Replace(vbFormFeed, "<0x12>")
         HexValue = "(hex): " & HexValue & " || (text):" & st
 
         TraceLog(CLogManager.e_MESSAGE_LEVEL.NOTICE, CLogManager.e_MESSAGE_TYPE.SEND, serialPort.PortName & " TX: " & HexValue)
@@ -373,7 +373,6 @@ Public Class CBITxxRMCommPort
         End Set
     End Property
     Sub commMessageQueue_onDataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles serialPort.DataReceived
-        Dim strRcv As String
         Dim strRcvAux As String
         Dim buff() As Byte
         Dim i As Integer
@@ -444,7 +443,7 @@ Public Class CBITxxRMCommPort
                     ReDim Preserve buff(buff(3) - 1)
                     For i = 0 To (buff.Length - TMTC_TC_HEADER_SIZE) - 1
                         ' The payload starts right after the 9-byte header.
-                        buff(9 + i) = CByte(serialPort.ReadByte)
+                        buff(TMTC_TC_HEADER_SIZE + i) = CByte(serialPort.ReadByte)
                     Next
 
                 Catch exp As Exception
@@ -466,8 +465,7 @@ Public Class CBITxxRMCommPort
                 ' only logged; no event is raised for it.
                 strRcvAux = Convert.ToChar(buff(0))
                 Do
-                    strRcv = serialPort.ReadExisting()
-                    strRcvAux &= strRcv
+                    strRcvAux &= serialPort.ReadExisting()
                 Loop Until (serialPort.BytesToRead = 0)
 
                 m_gTimeoutIsExpired = False
@@ -934,7 +932,7 @@ Public Class CBITxxRMCommPort
             u8NetworkAddress = CByte(0)
             Return False
         End If
-        u8NetworkAddress = CByte(u8tmp)
+        u8NetworkAddress = u8tmp
         Return True
 
     End Function
@@ -997,7 +995,7 @@ Public Class CBITxxRMCommPort
         Dim strRcmd As String = "AT+RCMA="
         Dim util As New SEUTILS.CUtils
         Dim strValue As String
-        Dim u16tmp As Byte = CByte(255)
+        Dim u8tmp As Byte = CByte(255)
 
         If boRemoteControl Then
             strCmd = strRcmd
@@ -1047,7 +1045,7 @@ Public Class CBITxxRMCommPort
         Dim strRcmd As String = "AT+RCDA="
         Dim util As New SEUTILS.CUtils
         Dim strValue As String
-        Dim u16tmp As Byte = CByte(255)
+        Dim u8tmp As Byte = CByte(255)
 
         If boRemoteControl Then
             strCmd = strRcmd
@@ -1085,7 +1083,7 @@ Public Class CBITxxRMCommPort
             u8Channel = CByte(0)
             Return False
         End If
-        u8Channel = CByte(u8tmp)
+        u8Channel = u8tmp
         Return True
 
     End Function
@@ -1208,7 +1206,7 @@ Public Class CBITxxRMCommPort
             u8PowerLevel = CByte(0)
             Return False
         End If
-        u8PowerLevel = CByte(u8tmp)
+        u8PowerLevel = u8tmp
         Return True
 
     End Function
@@ -1255,7 +1253,7 @@ Public Class CBITxxRMCommPort
             u8CCA = CByte(0)
             Return False
         End If
-        u8CCA = CByte(u8tmp)
+        u8CCA = u8tmp
         Return True
 
     End Function
@@ -1277,7 +1275,7 @@ Public Class CBITxxRMCommPort
             u8RFConfig = CByte(0)
             Return False
         End If
-        u8RFConfig = CByte(u8tmp)
+        u8RFConfig = u8tmp
         Return True
 
     End Function
@@ -1300,7 +1298,7 @@ Public Class CBITxxRMCommPort
             u8Timeout = CByte(0)
             Return False
         End If
-        u8Timeout = CByte(u8tmp)
+        u8Timeout = u8tmp
         Return True
 
     End Function
@@ -1323,7 +1321,7 @@ Public Class CBITxxRMCommPort
             u8PacketLength = CByte(0)
             Return False
         End If
-        u8PacketLength = CByte(u8tmp)
+        u8PacketLength = u8tmp
         Return True
 
     End Function
@@ -1386,8 +1384,8 @@ Public Class CBITxxRMCommPort
         If Not SendATcmdWaitResponse(strCmd, strATResponse, Timeout, False, "") Then Return False
         strATResponse = strATResponse.Replace(vbCr, " ")
         strATResponse = strATResponse.Replace(vbLf, " ")
-        ' Chr(&HC) is also blanked before the comparison with "Ok".
-        strATResponse = strATResponse.Replace(Chr(&HC), " ")
+        ' A form feed is also blanked before the comparison with "Ok".
+        strATResponse = strATResponse.Replace(vbFormFeed, " ")
         If Trim(strATResponse) = "Ok" Then
             Return True
         Else
