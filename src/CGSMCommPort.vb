@@ -30,7 +30,7 @@ Public Class CGSMCommPort
 	'Variables
 	Private m_strCommPortName As String
 	Private m_MessageLogListCallback As ArrayList
-	Private m_PortStatus As t_PORTSTATUS = 0
+	Private m_PortStatus As t_PORTSTATUS = t_PORTSTATUS.Idle
 	Private m_gTimeoutIsExpired As Boolean
 
 	Enum t_CommandMode
@@ -132,18 +132,18 @@ Public Class CGSMCommPort
 		' Nothing is logged unless g_LowLevelEnableLog is set and a log list was passed to the
 		' constructor.
 		If g_LowLevelEnableLog AndAlso m_MessageLogListCallback IsNot Nothing Then
-			Dim o As t_MESSAGE = New t_MESSAGE
+			Dim logMsg As t_MESSAGE = New t_MESSAGE
 			' The list is shared with its owner, so Add runs under SyncRoot. A reader locking the
 			' same root never sees a partial Add.
 			SyncLock m_MessageLogListCallback.SyncRoot
-				o.strComPort = serialPort.PortName
-				o.strMessage = msg
-				o.eLevel = msgLevel
-				o.eType = msgType
-				o.daTimestamp = Now
-				o.eForeColor = Color.Black
-				o.eBackColor = Color.LightGray
-				Me.m_MessageLogListCallback.Add(o)
+				logMsg.strComPort = serialPort.PortName
+				logMsg.strMessage = msg
+				logMsg.eLevel = msgLevel
+				logMsg.eType = msgType
+				logMsg.daTimestamp = Now
+				logMsg.eForeColor = Color.Black
+				logMsg.eBackColor = Color.LightGray
+				Me.m_MessageLogListCallback.Add(logMsg)
 			End SyncLock
 		End If
 
