@@ -239,7 +239,7 @@ Public Class CWSL868CommPort
                         'HCA MBUS meters data 0xB2 0x40
                         'MAD EVO MBUS data 0x34 0x24
 
-                        endByteNumber = CInt(CInt(rxBuffer(0))) + 1 'first byte is the length
+                        endByteNumber = CInt(rxBuffer(0)) + 1 'first byte is the length
 
                         rxBuffer(1) = CByte(serialPort.ReadByte)
                         rxBuffer(2) = CByte(serialPort.ReadByte)
@@ -284,7 +284,7 @@ Public Class CWSL868CommPort
                             ' Big-endian payload length. Example: 00 05 means five payload bytes.
                             ' The buffer is resized to indices 0..8, and the loop below reads six
                             ' bytes (payload and checksum) into 3..8.
-                            endByteNumber = CInt(CInt(rxBuffer(1)) * 256 + rxBuffer(2))
+                            endByteNumber = CInt(rxBuffer(1)) * 256 + rxBuffer(2)
                             ReDim Preserve rxBuffer(3 + endByteNumber)
 
                             'read the payload and the checksum
@@ -324,8 +324,7 @@ Public Class CWSL868CommPort
     'converts an Integer into a byte array
     '*************************************************************************
     Public Function Int2Bytes(ByVal data As Integer) As Byte()
-        Dim arrBytes As Byte() = BitConverter.GetBytes(data)
-        Return arrBytes
+        Return BitConverter.GetBytes(data)
     End Function
     '*************************************************************************
     'GetATcmdCodeFromATstring
@@ -1312,7 +1311,7 @@ Public Class CWSL868CommPort
             End If
 
             'WSL868_PACKET_STARTBYTE = &H7E 126
-            MSPnPacket(0) = &H7E
+            MSPnPacket(0) = WSL868_PACKET_STARTBYTE
             ' The length header is big-endian and counts only the payload, not the start byte, the
             ' two length bytes or the checksum. A 4-byte payload gives 00 04.
             MSPnPacket(1) = CByte(numOfByte \ 256)
@@ -1414,7 +1413,7 @@ Public Class CWSL868CommPort
 
             ' The length is taken again from the header, not from numOfByte. The loop adds
             ' frameLenght + 1 bytes from index 3: the whole payload plus the trailing checksum.
-            frameLenght = CInt(CInt(rxBuffer(1)) * 256 + rxBuffer(2))
+            frameLenght = CInt(rxBuffer(1)) * 256 + rxBuffer(2)
             chkSum = 0
             For j = 0 To frameLenght
 
@@ -1468,7 +1467,7 @@ Public Class CWSL868CommPort
                 Return False
             End If
 
-            If &H7E <> rxBuffer(0) Then
+            If WSL868_PACKET_STARTBYTE <> rxBuffer(0) Then
                 TraceLog(SEUTILS.CLogManager.e_MESSAGE_LEVEL.ERR, SEUTILS.CLogManager.e_MESSAGE_TYPE.RX, "Api StartByte Error")
 
                 Return False
@@ -1643,7 +1642,7 @@ Public Class CWSL868CommPort
         Dim numOfByte As Integer = 0
         Dim FrameData(64) As Byte
         Dim APIid As e_WSL868_APID = e_WSL868_APID.LOCAL_CMD_REQ
-        Dim strHex As String
+        Dim strCode As String
 
         Dim u16Value As UInt16
         Dim u32Value As UInt32
@@ -1653,7 +1652,7 @@ Public Class CWSL868CommPort
         Dim tUint16Bytes(1) As Byte
         Dim hiTblByte As Byte
         Dim loTblByte As Byte
-        Dim uintArray() As Byte
+        Dim u32Bytes() As Byte
         Dim il As Integer
         Dim u64ByteArray() As Byte
 
@@ -1670,11 +1669,11 @@ Public Class CWSL868CommPort
             FrameData(1) = m_CurrentFrameID
 
             'AT command string: AtcmdStr[0], AtcmdStr[1]
-            strHex = GetATcmdCode(atcmd:=ATcommandCode)
+            strCode = GetATcmdCode(atcmd:=ATcommandCode)
             ' The first two characters of the code go out as ASCII. Codes must stay at least two
             ' characters long, and unknown commands send the first two letters of "ERROR".
-            FrameData(2) = CByte(Asc(New String(strHex.ToCharArray(0, 1))))
-            FrameData(3) = CByte(Asc(New String(strHex.ToCharArray(1, 1))))
+            FrameData(2) = CByte(Asc(New String(strCode.ToCharArray(0, 1))))
+            FrameData(3) = CByte(Asc(New String(strCode.ToCharArray(1, 1))))
 
             numOfByte = 4
 
@@ -1712,11 +1711,11 @@ Public Class CWSL868CommPort
                         ' least significant first on x86/x64 Windows. Example: 70000 = &H11170
                         ' gives 70 11 01 00.
                         u32Value = Convert.ToInt32(removeCR(Hex(CInt(strParameter1))), 16)
-                        uintArray = Int2Bytes(u32Value)
-                        FrameData(7) = uintArray(3)
-                        FrameData(6) = uintArray(2)
-                        FrameData(5) = uintArray(1)
-                        FrameData(4) = uintArray(0)
+                        u32Bytes = Int2Bytes(u32Value)
+                        FrameData(7) = u32Bytes(3)
+                        FrameData(6) = u32Bytes(2)
+                        FrameData(5) = u32Bytes(1)
+                        FrameData(4) = u32Bytes(0)
                         numOfByte += 4
 
                     Case t_NUMERIC_TYPES.IS_UINT64
@@ -1891,7 +1890,7 @@ Public Class CWSL868CommPort
 
     End Function
     Private Function ConvertLittleEndianessByteArrayToNumber(ByVal DataArray() As Byte) As UInt64
-        Dim rAddr As UInt64 = 0
+        Dim rValue As UInt64 = 0
         Dim i As Integer
         Dim j As Integer
 
@@ -1901,9 +1900,9 @@ Public Class CWSL868CommPort
             ' makes the CByte/CUShort in the callers throw.
             j = DataArray.GetUpperBound(0) - DataArray.GetLowerBound(0)
             For i = DataArray.GetUpperBound(0) To DataArray.GetLowerBound(0) Step -1
-                rAddr = rAddr + (DataArray(i) * CULng(Math.Pow(256, i)))
+                rValue = rValue + (DataArray(i) * CULng(Math.Pow(256, i)))
             Next
-            Return rAddr
+            Return rValue
 
         Catch ex As Exception
             TraceException(m_MODULENAME, ex)
@@ -1968,7 +1967,6 @@ Public Class CWSL868CommPort
         Dim tKeyCounterList As Integer
         Dim NumOfcntrs As Integer
         Dim i As Integer
-        Dim u16CntrVlues As UInt16
         Dim TmpCntrList() As UInt16
         Dim tSnText As String
         Dim tPwdText As String
@@ -1976,7 +1974,7 @@ Public Class CWSL868CommPort
         Dim DeviceMsg As String
         Dim DeviceSpecificAction As t_RxPacket
 
-        callEventType = 0
+        callEventType = e_WSL868_EVENTS.LOCAL_AT_RESP
 
         Select Case rxATresponse.RxCmdOpcode
 
@@ -2113,8 +2111,7 @@ Public Class CWSL868CommPort
                     ' Two bytes per counter. Example: 6 data bytes give 3 counters.
                     ReDim TmpCntrList(NumOfcntrs - 1)
                     For i = 0 To NumOfcntrs - 1
-                        u16CntrVlues = CUShort(SEUTILS.CUtils.ConvertBytesToUint16(rxATresponse.HexResponse(2 * i + 1), rxATresponse.HexResponse(2 * i)))
-                        TmpCntrList(i) = u16CntrVlues
+                        TmpCntrList(i) = SEUTILS.CUtils.ConvertBytesToUint16(rxATresponse.HexResponse(2 * i + 1), rxATresponse.HexResponse(2 * i))
                     Next
                     ' The list is replaced, so its length follows the response, not the initial 11
                     ' elements.
@@ -2348,8 +2345,8 @@ Public Class CWSL868CommPort
 
     End Function
     Public Function WSL868_SetNetworkInfo(ByVal PanId As Byte, ByVal ch As Byte, ByVal MyAddr As UInt16, ByVal Timeout As Integer) As Boolean
-        Dim cannel, sniffer As Byte
-        Dim mt As UInt16
+        Dim readCh, readPanId As Byte
+        Dim readMyAddr As UInt16
         Try
             ' For channel &H63 only the channel command is sent. The existing comment marks this
             ' as the halt command.
@@ -2369,10 +2366,10 @@ Public Class CWSL868CommPort
             ' In the &H63 case nothing is read back and no response is awaited.
             If ch = &H63 Then
                 Return True
-            ElseIf WSL868_GetNetworkInfo(sniffer, cannel, mt, Timeout) Then
-                ' The value read back into sniffer is the PAN id. All three values must match what
-                ' was written. Worst case is six sequential waits of Timeout each.
-                If MyAddr = mt And cannel = ch And sniffer = PanId Then
+            ElseIf WSL868_GetNetworkInfo(readPanId, readCh, readMyAddr, Timeout) Then
+                ' All three values read back must match what was written. Worst case is six
+                ' sequential waits of Timeout each.
+                If MyAddr = readMyAddr And readCh = ch And readPanId = PanId Then
                     Return True
                 Else
                     Return False
