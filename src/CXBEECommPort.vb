@@ -603,7 +603,7 @@ Public Class CXBEECommPort
     ''' <summary>
     ''' The window always passes False as the first argument, which has no bit in A2.
     ''' </summary>
-    Public Function XBEE_Set_CoordinatorAssociationStatus(ByVal bo0 As Boolean, ByVal ReassignPanID As Boolean, ByVal ReassignChannel As Boolean, ByVal AllowAssociation As Boolean, ByVal Timeout As Integer) As Boolean
+    Public Function XBEE_Set_CoordinatorAssociationStatus(ByVal boUnused As Boolean, ByVal ReassignPanID As Boolean, ByVal ReassignChannel As Boolean, ByVal AllowAssociation As Boolean, ByVal Timeout As Integer) As Boolean
         Return XBEE_WriteParameter(t_XbeeCommands.AT_A2_CoordinatorAssociation, New Byte() {BitsToByte(ReassignPanID, ReassignChannel, AllowAssociation)}, Timeout)
     End Function
 
@@ -618,7 +618,7 @@ Public Class CXBEECommPort
     ''' <summary>
     ''' The window always passes False as the first argument, which has no bit in A1.
     ''' </summary>
-    Public Function XBEE_SET_EndDeviceNetworkAssociation(ByVal bo0 As Boolean, ByVal ReassignPanID As Boolean, ByVal ReassignChannel As Boolean, ByVal AutoAssociate As Boolean, ByVal PollCoordOnPinWake As Boolean, ByVal Timeout As Integer) As Boolean
+    Public Function XBEE_SET_EndDeviceNetworkAssociation(ByVal boUnused As Boolean, ByVal ReassignPanID As Boolean, ByVal ReassignChannel As Boolean, ByVal AutoAssociate As Boolean, ByVal PollCoordOnPinWake As Boolean, ByVal Timeout As Integer) As Boolean
         Return XBEE_WriteParameter(t_XbeeCommands.AT_A1_EndDeviceAssociation, New Byte() {BitsToByte(ReassignPanID, ReassignChannel, AutoAssociate, PollCoordOnPinWake)}, Timeout)
     End Function
 
