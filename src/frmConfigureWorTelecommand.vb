@@ -522,8 +522,8 @@ Public Class frmConfigureWorTelecommand
             Return
         End If
         Dim u16WakeupFromWorValue As UInt16
-        ' All four transceiver calls pass the same 4000 value.
-        If m_CInterface.WSL868Interface.WSL868_GetWakeupFromWor(u16WakeupFromWorValue, 4000) Then
+        ' All four transceiver calls pass the same WSL868 command timeout.
+        If m_CInterface.WSL868Interface.WSL868_GetWakeupFromWor(u16WakeupFromWorValue, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) Then
             txtWSL868_WakeupTime.Text = u16WakeupFromWorValue.ToString
         Else
             MessageBox.Show("Errors during Reading of WSL868 Info")
@@ -544,7 +544,7 @@ Public Class frmConfigureWorTelecommand
             Return
         End If
         ' A successful write gives no confirmation; only a failure shows a message.
-        If Not m_CInterface.WSL868Interface.WSL868_SetWakeupFromWor(u16WakeupFromWorValue, 4000) Then
+        If Not m_CInterface.WSL868Interface.WSL868_SetWakeupFromWor(u16WakeupFromWorValue, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Return
         End If
@@ -562,7 +562,7 @@ Public Class frmConfigureWorTelecommand
             Return
         End If
 
-        If Not m_CInterface.WSL868Interface.WSL868_SetPowerLevel(u8powerLevel, 4000) Then
+        If Not m_CInterface.WSL868Interface.WSL868_SetPowerLevel(u8powerLevel, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) Then
             MessageBox.Show("Errors during Writing of WSL868 Info")
             Return
         End If
@@ -576,7 +576,7 @@ Public Class frmConfigureWorTelecommand
         End If
         Dim u8powerLevel As Byte
         ' On failure the text box keeps its previous value.
-        If m_CInterface.WSL868Interface.WSL868_GetPowerLevel(u8powerLevel, 4000) Then
+        If m_CInterface.WSL868Interface.WSL868_GetPowerLevel(u8powerLevel, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) Then
             txtWSL868_PowerAmplitude.Text = u8powerLevel.ToString
         Else
             MessageBox.Show("Errors during Reading of WSL868 Info")

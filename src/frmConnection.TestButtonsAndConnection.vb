@@ -564,7 +564,7 @@ Partial Public Class frmConnection
         ' The version read gets 4000 ms, longer than the 1000 ms used for the other WSL868 reads.
         ' The out arguments come in the order version parts, build, then family, type, number.
         If Not (m_CInterface.WSL868Interface.WSL868_GetDeviceVersion(nDFT_Major, nDFT_Minor, nDFT_Review, nDFT_Build, _
-                                                                     nDFT_Model_Family, nDFT_Model_Type, nDFT_Model_Number, 4000)) Then
+                                                                     nDFT_Model_Family, nDFT_Model_Type, nDFT_Model_Number, CWSL868CommPort.COMMAND_TIMEOUT_MSEC)) Then
             MessageBox.Show("Errors during Reading of WSL868 Device Verbose Info ")
             Exit Sub
         End If
