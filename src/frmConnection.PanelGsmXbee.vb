@@ -413,23 +413,21 @@ Partial Public Class frmConnection
 
         Cursor.Current = Cursors.WaitCursor
         Dim rvalue As UInteger
-        Dim bytearray() As Byte
         Dim bArray As System.Collections.BitArray
 
         Try
 
             If (m_CInterface.XBEEInterface.XBEE_Get_ValidChannels(rvalue, 1000)) Then
 
-                Dim mybytearray(1) As Byte
+                Dim bytearray(1) As Byte
                 ' BitArray takes bit 0 of byte 0 as index 0, so index i is bit i of rvalue and
                 ' maps to channel 11 + i. For example, rvalue = &H1FFE gives byte 0 = &HFE and
                 ' byte 1 = &H1F, which checks channels 12 to 24 and leaves 11, 25 and 26 clear.
-                mybytearray(0) = rvalue Mod 256
+                bytearray(0) = rvalue Mod 256
                 ' Only the low 16 bits are meant to be used. If rvalue is above 65535, this
                 ' quotient exceeds 255, the narrowing to Byte throws OverflowException, and the
                 ' Catch below only logs it.
-                mybytearray(1) = rvalue \ 256
-                bytearray = mybytearray
+                bytearray(1) = rvalue \ 256
 
                 'Ora riempiamo l'array di Bit con i dati della risposta
                 bArray = New System.Collections.BitArray(bytearray)
@@ -541,7 +539,6 @@ Partial Public Class frmConnection
 
     Private Sub buttReadCoordinatorAssociation_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttReadCoordinatorAssociation.Click
         Dim rbyte As Byte
-        Dim bytearray() As Byte
         Dim bArray As System.Collections.BitArray
 
         Try
@@ -552,9 +549,8 @@ Partial Public Class frmConnection
             If (m_CInterface.XBEEInterface.XBEE_Get_CoordinatorAssociationStatus(rbyte, 1000)) Then
                 ' Only bits 0 to 2 of the status byte are shown; bits 3 to 7 are ignored. The
                 ' checkboxes are enabled only after a successful read.
-                Dim mybytearray(0) As Byte
-                mybytearray(0) = rbyte
-                bytearray = mybytearray
+                Dim bytearray(0) As Byte
+                bytearray(0) = rbyte
 
                 'Ora riempiamo l'array di Bit con i dati della risposta
                 bArray = New System.Collections.BitArray(bytearray)
@@ -606,7 +602,6 @@ Partial Public Class frmConnection
     Private Sub buttReadA1EDAssociation_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttReadA1EDAssociation.Click
         Cursor.Current = Cursors.WaitCursor
         Dim rbyte As Byte
-        Dim bytearray() As Byte
         Dim bArray As System.Collections.BitArray
 
         Try
@@ -614,9 +609,8 @@ Partial Public Class frmConnection
 
                 ' Bits 0 to 3 map to the four end-device options. A failed read leaves the boxes
                 ' unchanged and shows no message.
-                Dim mybytearray(0) As Byte
-                mybytearray(0) = rbyte
-                bytearray = mybytearray
+                Dim bytearray(0) As Byte
+                bytearray(0) = rbyte
 
                 'Ora riempiamo l'array di Bit con i dati della risposta
                 bArray = New System.Collections.BitArray(bytearray)

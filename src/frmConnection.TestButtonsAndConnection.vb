@@ -383,11 +383,8 @@ Partial Public Class frmConnection
 
         Dim nCHannel As Byte
         Dim nMyAddress As UInt16
-        Dim local_CUtils As CUtils
         Dim nPanID As UInt16
         Dim sMyFunctionName As String = "buttWriteBITNetInfo_Click"
-
-        local_CUtils = New CUtils
 
         ' The PAN ID is parsed with the same 16-bit node-id conversion as the MY address.
         If Not CUtils.ConvertString2NodeId(txtPanID.Text, nPanID) Then
@@ -480,7 +477,6 @@ Partial Public Class frmConnection
         Dim nNewGSMNodeID As UInt16
         Dim abDataBuffer() As Byte = Nothing
         Dim sMyFunctionName As String = "Send RAW Packet"
-        Dim nIdComando As CWSL868CommPort.e_WSL868_APID
 
         ' The hex text must convert to a byte array before anything is sent. A bad packet or a bad
         ' node id stops here without touching the port.
@@ -499,8 +495,7 @@ Partial Public Class frmConnection
         ' FrameMode is forced to NORMAL before every send, whatever mode the WSL868 interface was
         ' left in.
         m_CInterface.WSL868Interface.FrameMode = CWSL868CommPort.e_WSL868_FRAME_MODE.NORMAL
-        nIdComando = CWSL868CommPort.e_WSL868_APID.APPL_TX_FRAME
-        If Not m_CInterface.WSL868Interface.SendDataPacket(nIdComando, nNewGSMNodeID, abDataBuffer, False, False) Then
+        If Not m_CInterface.WSL868Interface.SendDataPacket(CWSL868CommPort.e_WSL868_APID.APPL_TX_FRAME, nNewGSMNodeID, abDataBuffer, False, False) Then
 
             MessageBox.Show("Errors during send Packet", sMyFunctionName)
             Exit Sub
@@ -851,7 +846,6 @@ Partial Public Class frmConnection
                            ByVal e As System.EventArgs) Handles Button34.Click
 
         Dim nCmDStatus As Byte
-        Dim oCutil As New CUtils
 
         ' The checkbox is sent as 1 for sniffer on and 0 for off.
         If Me.chkWSL868_IsSniffer.Checked Then
@@ -1108,9 +1102,8 @@ Partial Public Class frmConnection
         ' trimmed and followed by ';'. For example "OK\r\n+CSQ: 20\r\n" shows as "OK;+CSQ: 20;;".
         ' An empty status still gives one empty piece, so it shows as ";".
         sReply = Split(m_CInterface.GSMConnectionStatus, vbCr)
-        sRet = ""
         For i = 0 To sReply.Length - 1
-            sReply(i) = sReply(i).Replace(Convert.ToChar(10), "")
+            sReply(i) = sReply(i).Replace(vbLf, "")
             sRet += Trim(sReply(i)) & ";"
         Next
         ' The same status text is rebuilt from scratch on every tick, so no old GSM lines pile up.
