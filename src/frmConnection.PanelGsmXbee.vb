@@ -330,7 +330,7 @@ Partial Public Class frmConnection
     ''' </summary>
     Private Sub XBEE_AddNodesToListView(ByVal listofnode() As CWSL868CommPort.st_Node)
         Dim i As Integer
-        Dim HEX_NODE_LABEL As String
+        Dim sNodeLabel As String
         Try
 
             lwNodes.Items.Clear()
@@ -357,8 +357,8 @@ Partial Public Class frmConnection
             For i = 0 To listofnode.GetUpperBound(0)
                 'Create a new Node
                 If ((Not listofnode(i).SerialNumberHi = 0) And Not (listofnode(i).SerialNumberLow = 0)) Then
-                    HEX_NODE_LABEL = Hex(listofnode(i).SerialNumberHi) & "-" & Hex(listofnode(i).SerialNumberLow)
-                    Dim NewItem As New ListViewItem(HEX_NODE_LABEL, 1)
+                    sNodeLabel = Hex(listofnode(i).SerialNumberHi) & "-" & Hex(listofnode(i).SerialNumberLow)
+                    Dim NewItem As New ListViewItem(sNodeLabel, 1)
 
                     NewItem.SubItems.Add(Hex(listofnode(i).MySourceAddress))
                     NewItem.SubItems.Add(Hex(listofnode(i).SerialNumberHi))
@@ -464,7 +464,7 @@ Partial Public Class frmConnection
     End Sub
 
     Private Sub butAllowedChannelSet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butAllowedChannelSet.Click
-        Dim wvalueS As UInteger
+        Dim nChannelMask As UInteger
 
         Dim bytearray(1) As Byte
         ' Built from a zeroed 2-byte array, so all 16 bits start False before the checkboxes are
@@ -510,21 +510,21 @@ Partial Public Class frmConnection
             bArray(14) = xbeeChannelCh25.Checked
             bArray(15) = xbeeChannelCh26.Checked
 
-            Dim myint As Integer
+            Dim iBit As Integer
 
             ' This rebuilds the 16-bit mask with the same bit order the Get handler reads, so a
             ' Get followed by a Set round-trips. For example, only Ch11 and Ch26 checked gives 1 +
             ' 32768 = 32769 (&H8001).
-            For myint = 0 To 15
-                If (bArray(myint)) Then
-                    ' 2 ^ myint is a Double, so CUInt converts the sum back. wvalueS starts at 0,
+            For iBit = 0 To 15
+                If (bArray(iBit)) Then
+                    ' 2 ^ iBit is a Double, so CUInt converts the sum back. nChannelMask starts at 0,
                     ' so an all-clear form sends 0.
-                    wvalueS = CUInt(wvalueS + 2 ^ myint)
+                    nChannelMask = CUInt(nChannelMask + 2 ^ iBit)
                 End If
             Next
 
             ' Success is silent; only a failure shows a message.
-            If (m_CInterface.XBEEInterface.XBEE_Set_ValidChannels(wvalueS, 1000)) Then
+            If (m_CInterface.XBEEInterface.XBEE_Set_ValidChannels(nChannelMask, 1000)) Then
 
             Else
                 MessageBox.Show("Error during XBEE_Set_ValidChannels  Request", "XBEE Comunication")

@@ -349,7 +349,7 @@ Partial Public Class frmConnection
         End Try
     End Function
 
-    Private Sub OpenTraToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton1.Click
+    Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton1.Click
         m_CInterface.TraceLogger.OpenFormTraceLog(m_Caller)
     End Sub
 

@@ -111,13 +111,13 @@ Partial Public Class frmConnection
     Private Sub Button4_Click(ByVal sender As System.Object, _
                               ByVal e As System.EventArgs) Handles Button4.Click
 
-        Dim sGenericString As String
+        Dim sATReply As String
 
-        sGenericString = ""
+        sATReply = ""
         ' The reply is shown only when the command succeeds. On failure TextBox5 keeps its old
         ' text.
-        If m_CInterface.SendATcmdWaitResponse(Me.TextBox4.Text, sGenericString, 1000, False, "") Then
-            Me.TextBox5.Text = sGenericString
+        If m_CInterface.SendATcmdWaitResponse(Me.TextBox4.Text, sATReply, 1000, False, "") Then
+            Me.TextBox5.Text = sATReply
             Me.TextBox5.Text += vbCrLf
         End If
 
@@ -474,7 +474,7 @@ Partial Public Class frmConnection
                                 ByVal e As System.EventArgs) Handles Button26.Click
 
 
-        Dim nNewGSMNodeID As UInt16
+        Dim nDestNodeID As UInt16
         Dim abDataBuffer() As Byte = Nothing
         Dim sMyFunctionName As String = "Send RAW Packet"
 
@@ -485,7 +485,7 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
-        If Not CUtils.ConvertString2NodeId(txtDestNodeID.Text, nNewGSMNodeID) Then
+        If Not CUtils.ConvertString2NodeId(txtDestNodeID.Text, nDestNodeID) Then
             MessageBox.Show("Invalid Destination NodeID", sMyFunctionName)
             Exit Sub
         End If
@@ -495,7 +495,7 @@ Partial Public Class frmConnection
         ' FrameMode is forced to NORMAL before every send, whatever mode the WSL868 interface was
         ' left in.
         m_CInterface.WSL868Interface.FrameMode = CWSL868CommPort.e_WSL868_FRAME_MODE.NORMAL
-        If Not m_CInterface.WSL868Interface.SendDataPacket(CWSL868CommPort.e_WSL868_APID.APPL_TX_FRAME, nNewGSMNodeID, abDataBuffer, False, False) Then
+        If Not m_CInterface.WSL868Interface.SendDataPacket(CWSL868CommPort.e_WSL868_APID.APPL_TX_FRAME, nDestNodeID, abDataBuffer, False, False) Then
 
             MessageBox.Show("Errors during send Packet", sMyFunctionName)
             Exit Sub
@@ -818,7 +818,7 @@ Partial Public Class frmConnection
 
     End Sub
 
-    Private Sub Button45_Click(ByVal sender As System.Object, _
+    Private Sub buttWriteSerialNumber_Click(ByVal sender As System.Object, _
                       ByVal e As System.EventArgs) Handles buttWriteSerialNumber.Click
 
         Dim strSerialNumber As String
