@@ -146,7 +146,7 @@ Partial Public Class frmConnection
 
         Call m_CInterface.TraceLogConfiguration(m_CurrentLogFile, True, True)
 
-        Me.Text = "TorlaTra Device Connection Pannel - Ver:" & Me.ProductVersion.ToString
+        Me.Text = "TorlaTra Device Connection Pannel - Ver:" & Me.ProductVersion
 
         If (g_MODE_DEBUG) Then
             Me.Text = Me.Text + " DEBUG VERSION"
