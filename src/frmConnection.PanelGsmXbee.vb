@@ -330,7 +330,7 @@ Partial Public Class frmConnection
     ''' </summary>
     Private Sub XBEE_AddNodesToListView(ByVal listofnode() As CWSL868CommPort.st_Node)
         Dim i As Integer
-        Dim HEX_NODE_LABEL As String
+        Dim sNodeLabel As String
         Try
 
             lwNodes.Items.Clear()
@@ -357,8 +357,8 @@ Partial Public Class frmConnection
             For i = 0 To listofnode.GetUpperBound(0)
                 'Create a new Node
                 If ((Not listofnode(i).SerialNumberHi = 0) And Not (listofnode(i).SerialNumberLow = 0)) Then
-                    HEX_NODE_LABEL = Hex(listofnode(i).SerialNumberHi) & "-" & Hex(listofnode(i).SerialNumberLow)
-                    Dim NewItem As New ListViewItem(HEX_NODE_LABEL, 1)
+                    sNodeLabel = Hex(listofnode(i).SerialNumberHi) & "-" & Hex(listofnode(i).SerialNumberLow)
+                    Dim NewItem As New ListViewItem(sNodeLabel, 1)
 
                     NewItem.SubItems.Add(Hex(listofnode(i).MySourceAddress))
                     NewItem.SubItems.Add(Hex(listofnode(i).SerialNumberHi))
@@ -413,23 +413,21 @@ Partial Public Class frmConnection
 
         Cursor.Current = Cursors.WaitCursor
         Dim rvalue As UInteger
-        Dim bytearray() As Byte
         Dim bArray As System.Collections.BitArray
 
         Try
 
             If (m_CInterface.XBEEInterface.XBEE_Get_ValidChannels(rvalue, 1000)) Then
 
-                Dim mybytearray(1) As Byte
+                Dim bytearray(1) As Byte
                 ' BitArray takes bit 0 of byte 0 as index 0, so index i is bit i of rvalue and
                 ' maps to channel 11 + i. For example, rvalue = &H1FFE gives byte 0 = &HFE and
                 ' byte 1 = &H1F, which checks channels 12 to 24 and leaves 11, 25 and 26 clear.
-                mybytearray(0) = rvalue Mod 256
+                bytearray(0) = rvalue Mod 256
                 ' Only the low 16 bits are meant to be used. If rvalue is above 65535, this
                 ' quotient exceeds 255, the narrowing to Byte throws OverflowException, and the
                 ' Catch below only logs it.
-                mybytearray(1) = rvalue \ 256
-                bytearray = mybytearray
+                bytearray(1) = rvalue \ 256
 
                 'Ora riempiamo l'array di Bit con i dati della risposta
                 bArray = New System.Collections.BitArray(bytearray)
@@ -466,7 +464,7 @@ Partial Public Class frmConnection
     End Sub
 
     Private Sub butAllowedChannelSet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butAllowedChannelSet.Click
-        Dim wvalueS As UInteger
+        Dim nChannelMask As UInteger
 
         Dim bytearray(1) As Byte
         ' Built from a zeroed 2-byte array, so all 16 bits start False before the checkboxes are
@@ -512,21 +510,21 @@ Partial Public Class frmConnection
             bArray(14) = xbeeChannelCh25.Checked
             bArray(15) = xbeeChannelCh26.Checked
 
-            Dim myint As Integer
+            Dim iBit As Integer
 
             ' This rebuilds the 16-bit mask with the same bit order the Get handler reads, so a
             ' Get followed by a Set round-trips. For example, only Ch11 and Ch26 checked gives 1 +
             ' 32768 = 32769 (&H8001).
-            For myint = 0 To 15
-                If (bArray(myint)) Then
-                    ' 2 ^ myint is a Double, so CUInt converts the sum back. wvalueS starts at 0,
+            For iBit = 0 To 15
+                If (bArray(iBit)) Then
+                    ' 2 ^ iBit is a Double, so CUInt converts the sum back. nChannelMask starts at 0,
                     ' so an all-clear form sends 0.
-                    wvalueS = CUInt(wvalueS + 2 ^ myint)
+                    nChannelMask = CUInt(nChannelMask + 2 ^ iBit)
                 End If
             Next
 
             ' Success is silent; only a failure shows a message.
-            If (m_CInterface.XBEEInterface.XBEE_Set_ValidChannels(wvalueS, 1000)) Then
+            If (m_CInterface.XBEEInterface.XBEE_Set_ValidChannels(nChannelMask, 1000)) Then
 
             Else
                 MessageBox.Show("Error during XBEE_Set_ValidChannels  Request", "XBEE Comunication")
@@ -541,7 +539,6 @@ Partial Public Class frmConnection
 
     Private Sub buttReadCoordinatorAssociation_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttReadCoordinatorAssociation.Click
         Dim rbyte As Byte
-        Dim bytearray() As Byte
         Dim bArray As System.Collections.BitArray
 
         Try
@@ -552,9 +549,8 @@ Partial Public Class frmConnection
             If (m_CInterface.XBEEInterface.XBEE_Get_CoordinatorAssociationStatus(rbyte, 1000)) Then
                 ' Only bits 0 to 2 of the status byte are shown; bits 3 to 7 are ignored. The
                 ' checkboxes are enabled only after a successful read.
-                Dim mybytearray(0) As Byte
-                mybytearray(0) = rbyte
-                bytearray = mybytearray
+                Dim bytearray(0) As Byte
+                bytearray(0) = rbyte
 
                 'Ora riempiamo l'array di Bit con i dati della risposta
                 bArray = New System.Collections.BitArray(bytearray)
@@ -606,7 +602,6 @@ Partial Public Class frmConnection
     Private Sub buttReadA1EDAssociation_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttReadA1EDAssociation.Click
         Cursor.Current = Cursors.WaitCursor
         Dim rbyte As Byte
-        Dim bytearray() As Byte
         Dim bArray As System.Collections.BitArray
 
         Try
@@ -614,9 +609,8 @@ Partial Public Class frmConnection
 
                 ' Bits 0 to 3 map to the four end-device options. A failed read leaves the boxes
                 ' unchanged and shows no message.
-                Dim mybytearray(0) As Byte
-                mybytearray(0) = rbyte
-                bytearray = mybytearray
+                Dim bytearray(0) As Byte
+                bytearray(0) = rbyte
 
                 'Ora riempiamo l'array di Bit con i dati della risposta
                 bArray = New System.Collections.BitArray(bytearray)

@@ -111,13 +111,13 @@ Partial Public Class frmConnection
     Private Sub Button4_Click(ByVal sender As System.Object, _
                               ByVal e As System.EventArgs) Handles Button4.Click
 
-        Dim sGenericString As String
+        Dim sATReply As String
 
-        sGenericString = ""
+        sATReply = ""
         ' The reply is shown only when the command succeeds. On failure TextBox5 keeps its old
         ' text.
-        If m_CInterface.SendATcmdWaitResponse(Me.TextBox4.Text, sGenericString, 1000, False, "") Then
-            Me.TextBox5.Text = sGenericString
+        If m_CInterface.SendATcmdWaitResponse(Me.TextBox4.Text, sATReply, 1000, False, "") Then
+            Me.TextBox5.Text = sATReply
             Me.TextBox5.Text += vbCrLf
         End If
 
@@ -383,11 +383,8 @@ Partial Public Class frmConnection
 
         Dim nCHannel As Byte
         Dim nMyAddress As UInt16
-        Dim local_CUtils As CUtils
         Dim nPanID As UInt16
         Dim sMyFunctionName As String = "buttWriteBITNetInfo_Click"
-
-        local_CUtils = New CUtils
 
         ' The PAN ID is parsed with the same 16-bit node-id conversion as the MY address.
         If Not CUtils.ConvertString2NodeId(txtPanID.Text, nPanID) Then
@@ -477,10 +474,9 @@ Partial Public Class frmConnection
                                 ByVal e As System.EventArgs) Handles Button26.Click
 
 
-        Dim nNewGSMNodeID As UInt16
+        Dim nDestNodeID As UInt16
         Dim abDataBuffer() As Byte = Nothing
         Dim sMyFunctionName As String = "Send RAW Packet"
-        Dim nIdComando As CWSL868CommPort.e_WSL868_APID
 
         ' The hex text must convert to a byte array before anything is sent. A bad packet or a bad
         ' node id stops here without touching the port.
@@ -489,7 +485,7 @@ Partial Public Class frmConnection
             Exit Sub
         End If
 
-        If Not CUtils.ConvertString2NodeId(txtDestNodeID.Text, nNewGSMNodeID) Then
+        If Not CUtils.ConvertString2NodeId(txtDestNodeID.Text, nDestNodeID) Then
             MessageBox.Show("Invalid Destination NodeID", sMyFunctionName)
             Exit Sub
         End If
@@ -499,8 +495,7 @@ Partial Public Class frmConnection
         ' FrameMode is forced to NORMAL before every send, whatever mode the WSL868 interface was
         ' left in.
         m_CInterface.WSL868Interface.FrameMode = CWSL868CommPort.e_WSL868_FRAME_MODE.NORMAL
-        nIdComando = CWSL868CommPort.e_WSL868_APID.APPL_TX_FRAME
-        If Not m_CInterface.WSL868Interface.SendDataPacket(nIdComando, nNewGSMNodeID, abDataBuffer, False, False) Then
+        If Not m_CInterface.WSL868Interface.SendDataPacket(CWSL868CommPort.e_WSL868_APID.APPL_TX_FRAME, nDestNodeID, abDataBuffer, False, False) Then
 
             MessageBox.Show("Errors during send Packet", sMyFunctionName)
             Exit Sub
@@ -564,7 +559,7 @@ Partial Public Class frmConnection
         ' The version read gets 4000 ms, longer than the 1000 ms used for the other WSL868 reads.
         ' The out arguments come in the order version parts, build, then family, type, number.
         If Not (m_CInterface.WSL868Interface.WSL868_GetDeviceVersion(nDFT_Major, nDFT_Minor, nDFT_Review, nDFT_Build, _
-                                                                     nDFT_Model_Family, nDFT_Model_Type, nDFT_Model_Number, 4000)) Then
+                                                                     nDFT_Model_Family, nDFT_Model_Type, nDFT_Model_Number, CWSL868CommPort.COMMAND_TIMEOUT_MSEC)) Then
             MessageBox.Show("Errors during Reading of WSL868 Device Verbose Info ")
             Exit Sub
         End If
@@ -823,7 +818,7 @@ Partial Public Class frmConnection
 
     End Sub
 
-    Private Sub Button45_Click(ByVal sender As System.Object, _
+    Private Sub buttWriteSerialNumber_Click(ByVal sender As System.Object, _
                       ByVal e As System.EventArgs) Handles buttWriteSerialNumber.Click
 
         Dim strSerialNumber As String
@@ -851,7 +846,6 @@ Partial Public Class frmConnection
                            ByVal e As System.EventArgs) Handles Button34.Click
 
         Dim nCmDStatus As Byte
-        Dim oCutil As New CUtils
 
         ' The checkbox is sent as 1 for sniffer on and 0 for off.
         If Me.chkWSL868_IsSniffer.Checked Then
@@ -1108,9 +1102,8 @@ Partial Public Class frmConnection
         ' trimmed and followed by ';'. For example "OK\r\n+CSQ: 20\r\n" shows as "OK;+CSQ: 20;;".
         ' An empty status still gives one empty piece, so it shows as ";".
         sReply = Split(m_CInterface.GSMConnectionStatus, vbCr)
-        sRet = ""
         For i = 0 To sReply.Length - 1
-            sReply(i) = sReply(i).Replace(Convert.ToChar(10), "")
+            sReply(i) = sReply(i).Replace(vbLf, "")
             sRet += Trim(sReply(i)) & ";"
         Next
         ' The same status text is rebuilt from scratch on every tick, so no old GSM lines pile up.

@@ -146,7 +146,7 @@ Partial Public Class frmConnection
 
         Call m_CInterface.TraceLogConfiguration(m_CurrentLogFile, True, True)
 
-        Me.Text = "TorlaTra Device Connection Pannel - Ver:" & Me.ProductVersion.ToString
+        Me.Text = "TorlaTra Device Connection Pannel - Ver:" & Me.ProductVersion
 
         If (g_MODE_DEBUG) Then
             Me.Text = Me.Text + " DEBUG VERSION"
@@ -349,7 +349,7 @@ Partial Public Class frmConnection
         End Try
     End Function
 
-    Private Sub OpenTraToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton1.Click
+    Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton1.Click
         m_CInterface.TraceLogger.OpenFormTraceLog(m_Caller)
     End Sub
 
