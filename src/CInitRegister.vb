@@ -33,14 +33,13 @@ Public Class CInitRegister : Inherits CRegistry
             CRegistry.SetValue(CRegistry.ERegistry.EXCEL_MAP, "JUSTMemoryMapModel_FB_FullRegistration.xls")
         End If
         If CRegistry.GetValue(CRegistry.ERegistry.GPRS_IP_PORT_REMOTE_SERVER) Is Nothing Then
-            ' The byte round trip still stores plain decimal text, here "5".
-            CRegistry.SetValue(CRegistry.ERegistry.GPRS_IP_PORT_REMOTE_SERVER, Convert.ToByte(CByte(5)).ToString())
+            CRegistry.SetValue(CRegistry.ERegistry.GPRS_IP_PORT_REMOTE_SERVER, "5")
         End If
         If CRegistry.GetValue(CRegistry.ERegistry.GPRS_GSM_TIMEOUT_RETRY) Is Nothing Then
-            CRegistry.SetValue(CRegistry.ERegistry.GPRS_GSM_TIMEOUT_RETRY, Convert.ToByte(CByte(10)).ToString())
+            CRegistry.SetValue(CRegistry.ERegistry.GPRS_GSM_TIMEOUT_RETRY, "10")
         End If
         If CRegistry.GetValue(CRegistry.ERegistry.GPRS_IP_Server_Selection) Is Nothing Then
-            CRegistry.SetValue(CRegistry.ERegistry.GPRS_IP_Server_Selection, Convert.ToByte(CByte(0)).ToString())
+            CRegistry.SetValue(CRegistry.ERegistry.GPRS_IP_Server_Selection, "0")
         End If
         If CRegistry.GetValue(CRegistry.ERegistry.GPRS_ADVANCED_CONFIGURE) Is Nothing Then
             CRegistry.SetValue(CRegistry.ERegistry.GPRS_ADVANCED_CONFIGURE, "0")
