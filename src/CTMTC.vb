@@ -331,18 +331,13 @@ Public Class CTMTC
     End Function
 
     Public Function TMTC_BytesToInt32(ByVal u8msb3 As Byte, ByVal u8mid2 As Byte, ByVal u8mid1 As Byte, ByVal u8lsb As Byte) As Int32
-        Dim i32Ret As Int32
-
         'u8msb3: Most significant byte (leftmost)
         'u8mid2: 2nd most significan byte
         'u8mid1: 3rd most significan byte
         'u8lsb: Least significan byte (rightmost)
 
-        i32Ret = CInt(u8msb3) << 24 Or CInt(u8mid2) << 16 Or CInt(u8mid1) << 8 Or u8lsb
-
         ' The first argument is the highest byte. For example, bytes 1, 2, 3, 4 give 16909060.
-        TMTC_BytesToInt32 = i32Ret
-        Return TMTC_BytesToInt32
+        Return CInt(u8msb3) << 24 Or CInt(u8mid2) << 16 Or CInt(u8mid1) << 8 Or u8lsb
     End Function
 
     ''' <summary>
@@ -379,21 +374,20 @@ Public Class CTMTC
                                                    ByVal Minute As Byte,
                                                    ByVal Second As Byte) As t_TIMESTAMP
 
-        Dim TMTC_Ret As t_TIMESTAMP
+        Dim stTimeStamp As t_TIMESTAMP
 
         Try
-            TMTC_Ret.Year = Year
-            TMTC_Ret.Month = Month
-            TMTC_Ret.Day = Day
-            TMTC_Ret.Hour = Hour
-            TMTC_Ret.Minute = Minute
-            TMTC_Ret.Second = Second
+            stTimeStamp.Year = Year
+            stTimeStamp.Month = Month
+            stTimeStamp.Day = Day
+            stTimeStamp.Hour = Hour
+            stTimeStamp.Minute = Minute
+            stTimeStamp.Second = Second
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
 
-        TMTC_ConvertBytesToTimeStamp = TMTC_Ret
-        Return TMTC_ConvertBytesToTimeStamp
+        Return stTimeStamp
 
     End Function
 
@@ -825,8 +819,8 @@ Public Class CTMTC
         If TMTC_ValidatePacket(TMTCswicth.RFdata) = False Then Return False
 
         ' The high index goes first, mirroring how CreateTM and TMTC_CreateTC write the node IDs.
-        TMTC_Channel.SrcNodeId = Convert.ToUInt16(CUtils.BytesToInt16(TMTCswicth.RFdata(5), TMTCswicth.RFdata(4)))
-        TMTC_Channel.DestNodeId = Convert.ToUInt16(CUtils.BytesToInt16(TMTCswicth.RFdata(7), TMTCswicth.RFdata(6)))
+        TMTC_Channel.SrcNodeId = CUtils.BytesToInt16(TMTCswicth.RFdata(5), TMTCswicth.RFdata(4))
+        TMTC_Channel.DestNodeId = CUtils.BytesToInt16(TMTCswicth.RFdata(7), TMTCswicth.RFdata(6))
 
         'copy of the API frame
         TMTC_Channel.stAPIframe = TMTCswicth
@@ -940,8 +934,8 @@ Public Class CTMTC
                 .u16SeqCntr = CUtils.ConvertBytesToUint16(au8RxBuffer(2), au8RxBuffer(1))
                 .u8PktLen = au8RxBuffer(3) 'Byte 3
 
-                .u16SrcNodeId = Convert.ToUInt16(CUtils.ConvertBytesToUint16(au8RxBuffer(5), au8RxBuffer(4)))
-                .u16DestNodeId = Convert.ToUInt16(CUtils.ConvertBytesToUint16(au8RxBuffer(7), au8RxBuffer(6)))
+                .u16SrcNodeId = CUtils.ConvertBytesToUint16(au8RxBuffer(5), au8RxBuffer(4))
+                .u16DestNodeId = CUtils.ConvertBytesToUint16(au8RxBuffer(7), au8RxBuffer(6))
                 .u8TmType = au8RxBuffer(8)
 
             End With
