@@ -55,7 +55,7 @@ Public Class CMultiPack
         Dim stPkt As stPacket
 
         ' Stays 0 when Content has fewer than two bytes.
-        Dim sequence As New Byte
+        Dim sequence As Byte
 
         If Content IsNot Nothing AndAlso Content.Length > 1 Then
             sequence = Content(1)
@@ -115,7 +115,7 @@ Public Class CMultiPack
                     Exit Sub
                 End If
 
-                If Content.Length < 19 Then
+                If Content.Length < CTMTC.TM_HEADERSIZE Then
                     ' Error last message inconsistency
                     m_Multipack = Nothing
                     m_Error = True
@@ -127,7 +127,7 @@ Public Class CMultiPack
                 ' writes anew. A 30-byte packet gives an 11-byte part, and a packet of exactly 19
                 ' bytes gives an empty part.
                 ReDim stPkt.Content(Content.Length - 20)
-                Array.Copy(Content, 18, stPkt.Content, 0, Content.Length - 19)
+                Array.Copy(Content, 18, stPkt.Content, 0, Content.Length - CTMTC.TM_HEADERSIZE)
                 stPkt.Sequence = sequence
                 stPkt.Type = CTMTC.e_TMTC_COMMAND_ID.TM_END
 
@@ -175,19 +175,19 @@ Public Class CMultiPack
 
     Private Sub MakeTotalArray()
         ' make checksum controls
-        Dim i, totDim As Integer
-        Dim jumper As Integer = 0
+        Dim i, partLength As Integer
+        Dim offset As Integer = 0
 
         m_TotalRx = Nothing
 
         For i = 1 To m_Multipack.Count Step 1
-            totDim = m_Multipack(CByte(i)).Content.Length
-            ReDim Preserve m_TotalRx(jumper + totDim - 1)
-            Array.ConstrainedCopy(m_Multipack(CByte(i)).Content, 0, m_TotalRx, jumper, totDim)
+            partLength = m_Multipack(CByte(i)).Content.Length
+            ReDim Preserve m_TotalRx(offset + partLength - 1)
+            Array.ConstrainedCopy(m_Multipack(CByte(i)).Content, 0, m_TotalRx, offset, partLength)
             ' The next part starts on the last byte copied so far, the checksum that ends the INIT
             ' and each MIDDLE part, and overwrites it. An INIT of 20 bytes plus a 10-byte part gives
             ' 29 bytes, not 30.
-            jumper = m_TotalRx.Length - 1
+            offset = m_TotalRx.Length - 1
         Next
 
         ' Byte 3 must later hold Length + 1, counting the CRC byte still to be added, so the
@@ -198,9 +198,9 @@ Public Class CMultiPack
             Exit Sub
         End If
 
-        ' Header byte 0 is overwritten with a fixed value. Byte 3 becomes the final length, one
+        ' Header byte 0 is overwritten with the TM id. Byte 3 becomes the final length, one
         ' more than now, which matches the rule checkPkt enforces.
-        m_TotalRx(0) = 12
+        m_TotalRx(0) = CTMTC.e_TMTC_COMMAND_ID.TM
         ' aggiungo la lunghezza dopo
         m_TotalRx(3) = CType(m_TotalRx.Length + 1, Byte)
         ' Grows the array by one byte to hold the CRC.
