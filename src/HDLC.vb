@@ -38,9 +38,9 @@ Public Structure HDLC
             Return (BitConverter.ToUInt16(Me.raw, 0))
         End Get
         Set(ByVal Value As UInt16)
-            Dim bytearTemp As Byte() = BitConverter.GetBytes(Value)
-            Me.raw(0) = bytearTemp(0)
-            Me.raw(1) = bytearTemp(1)
+            Dim bytearValue As Byte() = BitConverter.GetBytes(Value)
+            Me.raw(0) = bytearValue(0)
+            Me.raw(1) = bytearValue(1)
         End Set
     End Property
 
@@ -49,9 +49,9 @@ Public Structure HDLC
             Return (BitConverter.ToUInt16(Me.raw, 2))
         End Get
         Set(ByVal Value As UInt16)
-            Dim bytearTemp As Byte() = BitConverter.GetBytes(Value)
-            Me.raw(2) = bytearTemp(0)
-            Me.raw(3) = bytearTemp(1)
+            Dim bytearValue As Byte() = BitConverter.GetBytes(Value)
+            Me.raw(2) = bytearValue(0)
+            Me.raw(3) = bytearValue(1)
         End Set
     End Property
 
