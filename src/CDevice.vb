@@ -320,7 +320,7 @@ Public Class CDevice
             If (brand = CDevice.brand.PELREVAN) Then
                 string_model = CDevice.CONTO100R_DEVICE_STRING
             Else
-                string_model = CType(CDevice.GIUSTO100R_DEVICE_STRING, String)
+                string_model = CDevice.GIUSTO100R_DEVICE_STRING
             End If
 
         ElseIf (DeviceFamily = 1 And DeviceType = 1 And DeviceModel = 7) Then
@@ -328,14 +328,14 @@ Public Class CDevice
             If (brand = CDevice.brand.PELREVAN) Then
                 string_model = CDevice.CONTO100N_DEVICE_STRING
             Else
-                string_model = CType(CDevice.GIUSTO100N_DEVICE_STRING, String)
+                string_model = CDevice.GIUSTO100N_DEVICE_STRING
             End If
         ElseIf (DeviceFamily = 1 And DeviceType = 1 And DeviceModel = 4) Then
             'GIUSTO-100RE
             If (brand = CDevice.brand.PELREVAN) Then
                 string_model = CDevice.CONTO100RE_DEVICE_STRING
             Else
-                string_model = CType(CDevice.GIUSTO100RE_DEVICE_STRING, String)
+                string_model = CDevice.GIUSTO100RE_DEVICE_STRING
             End If
 
         ElseIf (DeviceFamily = 1 And DeviceType = 1 And DeviceModel = 8) Then
@@ -343,7 +343,7 @@ Public Class CDevice
             If (brand = CDevice.brand.PELREVAN) Then
                 string_model = CDevice.CONTO100NE_DEVICE_STRING
             Else
-                string_model = CType(CDevice.GIUSTO100NE_DEVICE_STRING, String)
+                string_model = CDevice.GIUSTO100NE_DEVICE_STRING
             End If
         ElseIf (DeviceFamily = 1 And DeviceType = 2 And DeviceModel = 7) Then
             string_model = MBUS_BMT_DEVICE_STRING 'CONTA e DIRETTO M-BUS
@@ -379,14 +379,14 @@ Public Class CDevice
             If (brand = CDevice.brand.PELREVAN) Then
                 string_model = CDevice.RETE_1000RG_DEVICE_STRING
             Else
-                string_model = CType(CDevice.NODO_1000RG_DEVICE_STRING, String)
+                string_model = CDevice.NODO_1000RG_DEVICE_STRING
             End If
             'NODO-1000R/RETE-1000R
         ElseIf (DeviceFamily = 5 And DeviceType = 6 And DeviceModel = 3) Then
             If (brand = CDevice.brand.PELREVAN) Then
                 string_model = CDevice.RETE_1000R_DEVICE_STRING
             Else
-                string_model = CType(CDevice.NODO_1000R_DEVICE_STRING, String)
+                string_model = CDevice.NODO_1000R_DEVICE_STRING
             End If
         ElseIf (DeviceFamily = 5 And DeviceType = 6 And DeviceModel = 1) Then
             string_model = CDevice.OPENWSL_DEVICE_STRING
@@ -422,22 +422,9 @@ Public Class CDevice
                                                                ByVal stDeviceDescription As t_PRODUCT_DESCRIPTOR, _
                                                                Optional ByVal brand As CDevice.brand = CDevice.brand.TORLATRA _
                                                           ) As String
-        Dim df As Byte
-        Dim dt As Byte
-        Dim dm As Byte
-        Dim modelname As String
-
         ' Only family, type and model are read; the firmware, serial and address fields do not
         ' affect the name.
-        df = stDeviceDescription.DeviceFamily
-        dt = stDeviceDescription.DeviceType
-        dm = stDeviceDescription.DeviceModel
-
-
-        modelname = GetModelNameFromDTF(df, dt, dm, brand)
-
-
-        Return modelname
+        Return GetModelNameFromDTF(stDeviceDescription.DeviceFamily, stDeviceDescription.DeviceType, stDeviceDescription.DeviceModel, brand)
 
     End Function
 
@@ -454,8 +441,7 @@ Public Class CDevice
         ' surrounding spaces, so "AWARE ", "OFFSTAGE ", "AWARE+ ", "OFFSTAGE+ " and "REPEATER " as
         ' returned by GetModelNameFromDTF reach Case Else unless trimmed first. A Nothing name
         ' throws here.
-        Dim mn = modelName.ToUpper
-        Select Case mn
+        Select Case modelName.ToUpper
             Case "OFFSTAGE+"
                 ret(0) = 2
                 ret(1) = 6
@@ -567,13 +553,9 @@ Public Class CDevice
 
         Try
             'V 3.30.1
-            Dim verString As String = ""
-
             ' Example: FW_Ver 3, FW_Rev 30, FW_Pacth 1 and BoardVersion 2 give "3.30.1 (2)".
             ' Unlike the config table file name, the parts are not zero-padded.
-            verString = stDeviceDescriptor.FW_Ver.ToString & "." & stDeviceDescriptor.FW_Rev.ToString & "." & stDeviceDescriptor.FW_Pacth.ToString & " (" & stDeviceDescriptor.BoardVersion.ToString & ")"
-
-            Return verString
+            Return stDeviceDescriptor.FW_Ver.ToString & "." & stDeviceDescriptor.FW_Rev.ToString & "." & stDeviceDescriptor.FW_Pacth.ToString & " (" & stDeviceDescriptor.BoardVersion.ToString & ")"
         Catch ex As Exception
             Return ""
         End Try
@@ -585,22 +567,22 @@ Public Class CDevice
     ''' checks, so a month of 13 is kept as given.
     ''' </summary>
     Public Function ConvertBytesToTimeStamp(ByVal Year As Byte, ByVal Month As Byte, ByVal Day As Byte, ByVal Hour As Byte, ByVal Minute As Byte, ByVal Second As Byte) As t_TIMESTAMP
-        Dim outStep As t_TIMESTAMP
+        Dim stTime As t_TIMESTAMP
 
 
         Try
-            outStep.Year = Year
-            outStep.Month = Month
-            outStep.Day = Day
-            outStep.Hour = Hour
-            outStep.Minute = Minute
-            outStep.Second = Second
+            stTime.Year = Year
+            stTime.Month = Month
+            stTime.Day = Day
+            stTime.Hour = Hour
+            stTime.Minute = Minute
+            stTime.Second = Second
 
         Catch Ex As Exception
             MessageBox.Show(Ex.Message)
         End Try
 
-        Return outStep
+        Return stTime
 
     End Function
 
@@ -638,28 +620,27 @@ Public Class CDevice
                                           ByVal txtFirmwareVersion As String, ByVal txtFirmwareChecksum As String, _
                                           ByVal txtBoardVersion As String, ByVal txtSerialNumber As String, ByVal txtXbee64BitAddr As String) As Boolean
 
-        Dim CU_ As New CUtils
-        Dim ustep_ As UInt16
+        Dim u16Checksum As UInt16
         Dim addr64 As UInt64
         Dim verArray() As Byte
         Dim verStringArray() As String
-        Dim temp8 As Byte
+        Dim u8Value As Byte
 
         Try
 
             'DEVICE FAMILY
-            CU_.ConvertStringToByteValue(Trim(txtDeviceFamily), temp8)
-            ' temp8 is shared by family, type and model, and the conversion result is not checked.
-            ' Each field takes whatever temp8 holds after its own call.
-            stDeviceDescriptor.DeviceFamily = temp8
+            CUtils.ConvertStringToByteValue(Trim(txtDeviceFamily), u8Value)
+            ' u8Value is shared by family, type and model, and the conversion result is not checked.
+            ' Each field takes whatever u8Value holds after its own call.
+            stDeviceDescriptor.DeviceFamily = u8Value
 
             'DEVICE TYPE
-            CU_.ConvertStringToByteValue(Trim(txtDeviceType), temp8)
-            stDeviceDescriptor.DeviceType = temp8
+            CUtils.ConvertStringToByteValue(Trim(txtDeviceType), u8Value)
+            stDeviceDescriptor.DeviceType = u8Value
 
             'DEVICE MODEL
-            CU_.ConvertStringToByteValue(Trim(txtDeviceModel), temp8)
-            stDeviceDescriptor.DeviceModel = temp8
+            CUtils.ConvertStringToByteValue(Trim(txtDeviceModel), u8Value)
+            stDeviceDescriptor.DeviceModel = u8Value
 
             stDeviceDescriptor.FirmwareCode = txtFirmwareCode
 
@@ -669,23 +650,23 @@ Public Class CDevice
             ' The Catch turns that into a reset descriptor and False. Parts after the third are
             ' ignored, and the parts are not trimmed.
             verStringArray = Split(txtFirmwareVersion, ".")
-            CU_.ConvertStringToByteValue(verStringArray(0), verArray(0))
-            CU_.ConvertStringToByteValue(verStringArray(1), verArray(1))
-            CU_.ConvertStringToByteValue(verStringArray(2), verArray(2))
+            CUtils.ConvertStringToByteValue(verStringArray(0), verArray(0))
+            CUtils.ConvertStringToByteValue(verStringArray(1), verArray(1))
+            CUtils.ConvertStringToByteValue(verStringArray(2), verArray(2))
             stDeviceDescriptor.FW_Pacth = verArray(2)
             stDeviceDescriptor.FW_Rev = verArray(1)
             stDeviceDescriptor.FW_Ver = verArray(0)
 
             'CHECK SUM
-            If CU_.ConvertString2Uint16("0x" + Trim(txtFirmwareChecksum), ustep_) Then
-                stDeviceDescriptor.FWCheckSum = ustep_
+            If CUtils.ConvertString2Uint16("0x" + Trim(txtFirmwareChecksum), u16Checksum) Then
+                stDeviceDescriptor.FWCheckSum = u16Checksum
             Else
                 stDeviceDescriptor.FWCheckSum = &HFFFF
             End If
 
             'BOARD VERSION
-            If CU_.ConvertStringToByteValue(Trim(txtBoardVersion), temp8) Then
-                stDeviceDescriptor.BoardVersion = temp8
+            If CUtils.ConvertStringToByteValue(Trim(txtBoardVersion), u8Value) Then
+                stDeviceDescriptor.BoardVersion = u8Value
             Else
                 stDeviceDescriptor.BoardVersion = 0
             End If
@@ -694,7 +675,7 @@ Public Class CDevice
             stDeviceDescriptor.SerialNumber = Trim(txtSerialNumber)
 
             'XBEE64BITADDRESS
-            If CU_.ConvertString2DestAddr(Trim(txtXbee64BitAddr), addr64) Then
+            If CUtils.ConvertString2DestAddr(Trim(txtXbee64BitAddr), addr64) Then
                 stDeviceDescriptor.Xbee64BitAddr = addr64
             Else
                 stDeviceDescriptor.Xbee64BitAddr = &H0
