@@ -100,8 +100,8 @@ Public Class CMBusPacket
 
     Public ReadOnly Property GetMBusH_2_O_ModelType As MBUS_H_2_O_MODEL_TYPE
         Get
-            If m_Header_M_Field(1) = &H14 And m_Header_M_Field(0) = &HC5 Then Return MBUS_H_2_O_MODEL_TYPE.MBUS_FAW
-            If m_Header_M_Field(1) = &H34 And m_Header_M_Field(0) = &H24 Then Return MBUS_H_2_O_MODEL_TYPE.MBUS_RADIOEVO
+            If m_Header_M_Field(1) = MBUS_MAD_IDENTIFICATOR_BYTES(1) And m_Header_M_Field(0) = MBUS_MAD_IDENTIFICATOR_BYTES(0) Then Return MBUS_H_2_O_MODEL_TYPE.MBUS_FAW
+            If m_Header_M_Field(1) = MBUS_MAD_EVO_IDENTIFICATOR_BYTE(0) And m_Header_M_Field(0) = MBUS_MAD_EVO_IDENTIFICATOR_BYTE(1) Then Return MBUS_H_2_O_MODEL_TYPE.MBUS_RADIOEVO
             Return MBUS_H_2_O_MODEL_TYPE.MBUS_UNKNOWN
         End Get
     End Property
@@ -392,7 +392,7 @@ Public Class CMBusPacket
                 m_GenerationField = ss_rr_s3_specific_block(5)
 
                 m_SS_RR_S3_TelegramTypology = CType(ss_rr_s3_specific_block(10) And &HF, SS_RR_S3_TELEGRAM_TYPOLOGY)
-                m_SS_RR_S3_TotalAmountOfTelegrams = CType(ss_rr_s3_specific_block(10) >> 4, Byte)
+                m_SS_RR_S3_TotalAmountOfTelegrams = ss_rr_s3_specific_block(10) >> 4
             End If
         End If
 
@@ -427,7 +427,7 @@ Public Class CMBusPacket
     End Function
 
     Protected Function GetNumberOfBlockOfBytesToDecrypt(ByVal index As UInt16) As UInt16
-        If (m_Signature = ENCRIPTION_TYPE.NO_ENCRIPTION) Then Return Nothing
+        If (m_Signature = ENCRIPTION_TYPE.NO_ENCRIPTION) Then Return 0
         Return m_PacketMBUSAsByteArray(index) And &HF0
     End Function
 
@@ -589,7 +589,7 @@ Public Class CMBusPacket
         Dim unitMeasure As MBUS_VIF_EUM
         Dim measureAsString As String = ""
         Dim value As Double = 0.0
-        Dim heatEnergy As Double = 0.0
+        Dim coldEnergy As Double = 0.0
 
         If Not m_ShortTelegram Then
             ' Estrae gli ultimi 15 mesi
@@ -600,7 +600,7 @@ Public Class CMBusPacket
             ' Estrae il mese corrente!
 
             Dim periodLabel As Date = Today
-            Dim MaddalenaSS2Measures As New CMaddalenaSS2Measures
+            Dim currentMeasures As New CMaddalenaSS2Measures
 
             If (CI_Field = CI_FIELD_TYPE.CI_7A) Then
 
@@ -660,8 +660,8 @@ Public Class CMBusPacket
                                                                            result(index + 3), _
                                                                            result(index + 2), _
                                                                            result(index + 1)})
-                        heatEnergy = MeasureAsStringToDouble(measureAsString, unitMeasure)
-                        MaddalenaSS2Measures.ColdEnergy = heatEnergy
+                        coldEnergy = MeasureAsStringToDouble(measureAsString, unitMeasure)
+                        currentMeasures.ColdEnergy = coldEnergy
 
                         index += 5
 
@@ -692,7 +692,7 @@ Public Class CMBusPacket
 
                     End If
 
-                    MaddalenaSS2Measures.HeatEnergy = value
+                    currentMeasures.HeatEnergy = value
 
                 End If
 
@@ -709,11 +709,11 @@ Public Class CMBusPacket
                                                                       result(index + 1)})
 
                     m_TotalVolume = MeasureAsStringToDouble(measureAsString, unitMeasure)
-                    MaddalenaSS2Measures.TotalVolume = m_TotalVolume
+                    currentMeasures.TotalVolume = m_TotalVolume
 
                 End If
 
-                listOfConsumptions.Add(periodLabel, MaddalenaSS2Measures)
+                listOfConsumptions.Add(periodLabel, currentMeasures)
 
             End If
 
@@ -729,7 +729,6 @@ Public Class CMBusPacket
         Dim unitMeasure As MBUS_VIF_EUM
         Dim measureAsString As String = ""
         Dim value As Double = 0.0
-        Dim heatEnergy As Double = 0.0
 
         ' Test del nuovo campo apparso con l'MBUS MADDALENA
         If Not m_ShortTelegram Then
@@ -756,7 +755,6 @@ Public Class CMBusPacket
             ' Estrae il mese corrente!
 
             Dim periodLabel As Date = Today
-            periodLabel = Today
             Dim currentDate As Date = GetCurrentDateTime(New Byte() {0, result(2), _
                                                     result(3), result(4), _
                                                     result(5), result(6), _
@@ -795,7 +793,7 @@ Public Class CMBusPacket
     Private Function ExtractMeasuresFromMadRadioEVOLongTelegram( _
                 ByRef result() As Byte, _
                 ByRef LastPeriodConsumptions As SortedList(Of Date, Double)) As Boolean
-        If Not (result(0) = &H2F) Then Return False
+        If Not (result(0) = MADDALENA_CORRECT_DECRYPTION_CODE) Then Return False
 
         Dim measureAsString As String = ""
         Dim i As Integer
@@ -879,7 +877,7 @@ Public Class CMBusPacket
     Private Function ExtractMeasureFromMadRadioEVOShortTelegram( _
                ByRef result() As Byte, _
                ByRef LastPeriodConsumptions As SortedList(Of Date, Double)) As Boolean
-        If Not (result(0) = &H2F) Then Return False
+        If Not (result(0) = MADDALENA_CORRECT_DECRYPTION_CODE) Then Return False
 
         Dim measureAsString As String = ""
         Dim value As Double = 0
@@ -1010,7 +1008,7 @@ Public Class CMBusPacket
 
 
                 Dim readingDate As Date = GetCurrentDateTime(New Byte() {0, _
-                                                                          result(&H79), _
+                                                                          result(index), _
                                                                           result(index + 1), _
                                                                           result(index + 2), _
                                                                           result(index + 3), _
@@ -1114,77 +1112,72 @@ Public Class CMBusPacket
 
     End Function
 
-    Protected Function GetCurrentDateTime(ByRef result() As Byte) As Date
+    Protected Function GetCurrentDateTime(ByRef dateBytes() As Byte) As Date
 
         Dim Day As UInt16
-        Dim Year As Integer
         Dim YearPart1, YearPart2, YearPart3 As UInt16
         Dim minutes As Integer
         Dim hours As Integer
-        Dim minutes_day_array As Integer
         Dim month As Integer
-        Dim seconds As UInt32
-        Dim secondsMonth As Integer
-        Dim monthHour As Integer
-        Dim minutesMonth As Integer
-        Dim minutesSecond As Integer
-        Dim year_byte_extended As Integer
-        Dim month_hour_byte_extended As Integer
-        Dim minuti_day_array_byte_extended As Integer
+        Dim packedDateTime As UInt32
+        Dim seconds As Integer
+        Dim yearSince2000 As Integer
+        Dim monthOfYear As Integer
+        Dim dayOfMonth As Integer
 
-        If (result.Length = 2) Then ' Mbus DMS
+        If (dateBytes.Length = 2) Then ' Mbus DMS
 
             'd, 2 byte (Type G), calibration date: Day
-            Day = result(0) And 31
+            Day = dateBytes(0) And 31
             'm, 2 byte (Type G), calibration date: Month
-            month = result(1) And 15
+            month = dateBytes(1) And 15
             'y, 2 byte (Type G), calibration date: Year
-            YearPart1 = result(0) And 224
+            YearPart1 = dateBytes(0) And 224
             YearPart1 >>= 5
-            YearPart2 = result(1) And 240
+            YearPart2 = dateBytes(1) And 240
             YearPart2 >>= 1
-            YearPart3 = CType(YearPart2 Or YearPart1, UInt16)
+            YearPart3 = YearPart2 Or YearPart1
 
             Return New Date(2000 + YearPart3, month, Day)
 
         End If
 
-        If (result.Length = 4) Then ' M-BUS FAW
+        If (dateBytes.Length = 4) Then ' M-BUS FAW
 
             'unsigned int year:6, month:4, day:5, hour:5, minutes:6, seconds:6;
-            seconds = CType(result(0), UInt32)
-            seconds <<= &H8
-            seconds = CType(seconds Or CType(result(1), UInt32), UInt32)
-            seconds <<= &H8
-            seconds = CType(seconds Or CType(result(2), UInt32), UInt32)
-            seconds <<= &H8
-            seconds = CType(seconds Or CType(result(3), UInt32), UInt32)
+            packedDateTime = dateBytes(0)
+            packedDateTime <<= &H8
+            packedDateTime = packedDateTime Or dateBytes(1)
+            packedDateTime <<= &H8
+            packedDateTime = packedDateTime Or dateBytes(2)
+            packedDateTime <<= &H8
+            packedDateTime = packedDateTime Or dateBytes(3)
 
-            year_byte_extended = CType(seconds >> &H1A, Integer)
-            month_hour_byte_extended = CType(seconds >> &H16, Integer)
-            month_hour_byte_extended = month_hour_byte_extended And 15
-            minuti_day_array_byte_extended = CType(seconds >> &H11, Integer)
-            minuti_day_array_byte_extended = minuti_day_array_byte_extended And 31
-            hours = CType(seconds >> &HC, Integer)
+            yearSince2000 = CType(packedDateTime >> &H1A, Integer)
+            monthOfYear = CType(packedDateTime >> &H16, Integer)
+            monthOfYear = monthOfYear And 15
+            dayOfMonth = CType(packedDateTime >> &H11, Integer)
+            dayOfMonth = dayOfMonth And 31
+            hours = CType(packedDateTime >> &HC, Integer)
             hours = hours And 31
-            minutes_day_array = CType(seconds >> 6, Integer)
-            minutes_day_array = minutes_day_array And 63
-            secondsMonth = CType(seconds And &H3F, Int32)
-            Return New Date(2000 + year_byte_extended, month_hour_byte_extended, minuti_day_array_byte_extended, hours, minutes_day_array, secondsMonth)
+            minutes = CType(packedDateTime >> 6, Integer)
+            minutes = minutes And 63
+            seconds = CType(packedDateTime And &H3F, Int32)
+            Return New Date(2000 + yearSince2000, monthOfYear, dayOfMonth, hours, minutes, seconds)
 
         End If
 
-        If (result(1) = &H4 And result(2) = &H6D) Then
+        If (dateBytes(1) = &H4 And dateBytes(2) = &H6D) Then
 
             Dim date0 As Date = Date.MinValue
             'd, 1 byte (Type G), calibration date: Day
-            Dim calibrationDay As Integer = result(5) And 31
+            Dim calibrationDay As Integer = dateBytes(5) And 31
             'm, 1 byte (Type G), calibration date: Month
-            Dim calibrationMonth As Integer = result(6) And 15
+            Dim calibrationMonth As Integer = dateBytes(6) And 15
             'y, 1 byte (Type G), calibration date: Year
-            Dim year1 As Integer = CType((result(4) And 96) / 32, Integer)
-            Dim year2 As Integer = CType((result(5) And 224) / 31, Integer)
-            Dim year3 As Integer = CType((result(6) And 240) / 16, Integer)
+            Dim year1 As Integer = CType((dateBytes(4) And 96) / 32, Integer)
+            Dim year2 As Integer = CType((dateBytes(5) And 224) / 31, Integer)
+            Dim year3 As Integer = CType((dateBytes(6) And 240) / 16, Integer)
             Dim year0 As Integer = 1900 + year1 * 100 + year3 * 8 + year2
 
             Return New Date(year0, calibrationMonth, calibrationDay)
@@ -1216,7 +1209,7 @@ Public Class CMBusPacket
             Dim valueOfMeasureAsString As String
             Dim unitMeasure As MBUS_VIF_EUM
 
-            Dim periodLabel As Date, MaddalenaSS2Measures As CMaddalenaSS2Measures, value As Double
+            Dim periodLabel As Date, currentMeasures As CMaddalenaSS2Measures, value As Double
 
             If ((m_Status And &H3) = 1) Then
                 periodLabel = Now
@@ -1254,13 +1247,13 @@ Public Class CMBusPacket
 
                 value = MeasureAsStringToDouble(valueOfMeasureAsString, unitMeasure)
 
-                MaddalenaSS2Measures = New CMaddalenaSS2Measures
+                currentMeasures = New CMaddalenaSS2Measures
                 If (m_Status And &H3) = 0 Then
-                    MaddalenaSS2Measures.HeatEnergy = value
+                    currentMeasures.HeatEnergy = value
                 ElseIf (m_Status And &H3) = 1 Then
-                    MaddalenaSS2Measures.ColdEnergy = value
+                    currentMeasures.ColdEnergy = value
                 End If
-                LastPeriodConsumptions.Add(periodLabel, MaddalenaSS2Measures)
+                LastPeriodConsumptions.Add(periodLabel, currentMeasures)
 
                 idx += 5
 
@@ -1273,7 +1266,7 @@ Public Class CMBusPacket
                         idx += 1
                         If result(idx) = &HFD And result(idx + 1) = &H17 Then
                             idx += 2
-                            m_Error_Field.ErrorCode = CByte(result(idx))
+                            m_Error_Field.ErrorCode = result(idx)
                             If (m_Error_Field.ErrorCode <> 0) Then
                                 m_Error_Field.stTime.Year = CByte(periodLabel.Year - 2000)
                                 m_Error_Field.stTime.Month = periodLabel.Month
@@ -1424,7 +1417,7 @@ Public Class CMBusPacket
                             idx += 1
                             If result(idx) = &HFD And result(idx + 1) = &H17 Then
                                 idx += 2
-                                m_Error_Field.ErrorCode = CByte(result(idx))
+                                m_Error_Field.ErrorCode = result(idx)
                                 If (m_Error_Field.ErrorCode <> 0) Then
                                     m_Error_Field.stTime.Year = CByte(periodLabel.Year - 2000)
                                     m_Error_Field.stTime.Month = periodLabel.Month
@@ -1514,58 +1507,41 @@ Public Class CMBusPacket
 
     Private Function GetEndMonth(ByVal DIF1 As Byte, ByVal DIF2 As Byte) As Integer
 
-        Dim endMonth As Integer
-
         If (DIF1 = &H44) Then ' primo dif del mese corrente
-            endMonth = 1
-            Return endMonth
+            Return 1
         ElseIf (DIF1 = &H84) Then
             Select Case DIF2
                 Case &H1
-                    endMonth = 2
-                    Return endMonth
+                    Return 2
                 Case &H2
-                    endMonth = 4
-                    Return endMonth
+                    Return 4
                 Case &H3
-                    endMonth = 6
-                    Return endMonth
+                    Return 6
                 Case &H4
-                    endMonth = 8
-                    Return endMonth
+                    Return 8
                 Case &H5
-                    endMonth = 10
-                    Return endMonth
+                    Return 10
                 Case &H6
-                    endMonth = 12
-                    Return endMonth
+                    Return 12
                 Case &H7
-                    endMonth = 14
-                    Return endMonth
+                    Return 14
             End Select
         ElseIf (DIF1 = &HC4) Then
             Select Case DIF2
                 Case &H1
-                    endMonth = 3
-                    Return endMonth
+                    Return 3
                 Case &H2
-                    endMonth = 5
-                    Return endMonth
+                    Return 5
                 Case &H3
-                    endMonth = 7
-                    Return endMonth
+                    Return 7
                 Case &H4
-                    endMonth = 9
-                    Return endMonth
+                    Return 9
                 Case &H5
-                    endMonth = 11
-                    Return endMonth
+                    Return 11
                 Case &H6
-                    endMonth = 13
-                    Return endMonth
+                    Return 13
                 Case &H7
-                    endMonth = NUMBER_of_END_MONTHS ' 15
-                    Return endMonth
+                    Return NUMBER_of_END_MONTHS ' 15
             End Select
         End If
 
