@@ -119,7 +119,7 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
         ElseIf Me.Signature = ENCRIPTION_TYPE.AES_128 Then
             m_AES_BlockToDecrypt = GetAESBlockToDecrypt()
             If m_AES_BlockToDecrypt Is Nothing Then Return READ_MEASURE_RESULT.ERROR_FORMAT_TELEGRAM
-            Dim array_decrypted() As Byte = New Byte() {}
+            Dim decryptedData() As Byte = New Byte() {}
             Try
                 'INSERT FAKE M FIELD IF IT IS HCAONETIME
 
@@ -135,14 +135,14 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
                 ' The key is a hex string. Text that is not valid hex throws here and is returned
                 ' as EXCEPTION.
                 MbusKeyList.Add(System.Runtime.Remoting.Metadata.W3cXsd2001.SoapHexBinary.Parse(Me.m_AESKeyMBUS).Value)
-                array_decrypted = MaddalenaAmr.WMBUSDecrypt.decryptBlock(Me.A_Field, Me.M_Field, _
+                decryptedData = MaddalenaAmr.WMBUSDecrypt.decryptBlock(Me.A_Field, Me.M_Field, _
                                                                               Me.GenerationField, Me.MediumField, Me.Count, m_AES_BlockToDecrypt, MbusKeyList)
                 ' Nothing from decryptBlock means the key could not be applied. A result whose
                 ' first two bytes are not the check code means decryption ran but the key was
                 ' wrong.
-                If array_decrypted IsNot Nothing Then
-                    If array_decrypted(0) = MADDALENA_CORRECT_DECRYPTION_CODE AndAlso array_decrypted(1) = MADDALENA_CORRECT_DECRYPTION_CODE Then
-                        ListOfConsumptions = GetInfoAndHcaMeasureValuesFromFieldPacket(array_decrypted)
+                If decryptedData IsNot Nothing Then
+                    If decryptedData(0) = MADDALENA_CORRECT_DECRYPTION_CODE AndAlso decryptedData(1) = MADDALENA_CORRECT_DECRYPTION_CODE Then
+                        ListOfConsumptions = GetInfoAndHcaMeasureValuesFromFieldPacket(decryptedData)
                         If (ListOfConsumptions.Count = 0) Then Return READ_MEASURE_RESULT.ERROR_FORMAT_TELEGRAM
                         Return READ_MEASURE_RESULT.OK
                     Else
@@ -169,30 +169,29 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
         Dim MeasureForInsertIntoList As CHCAMeasures
         Dim valueAsString As String = ""
         Dim indexField As Integer = 0
-        Dim MeasureAsString As UInt16 = 0
-        Dim auxUshort As UInt16
+        Dim readValue As UInt16
 
-        ' 47 is 0x2F, so the payload must start 2F 2F and then a byte 2. Otherwise an empty list
-        ' is returned and the caller reports ERROR_FORMAT_TELEGRAM.
-        If result(0) = 47 AndAlso result(1) = 47 Then
+        ' The payload must start 2F 2F and then a byte 2. Otherwise an empty list is returned and
+        ' the caller reports ERROR_FORMAT_TELEGRAM.
+        If result(0) = MADDALENA_CORRECT_DECRYPTION_CODE AndAlso result(1) = MADDALENA_CORRECT_DECRYPTION_CODE Then
             indexField = indexField + 2
             If result(indexField) = 2 Then
                 indexField = indexField + 1
                 ' This one byte selects the unit conversion for every value in the telegram, error
                 ' code included.
-                Dim estMeasure As MBUS_VIF_EUM = result(indexField)
+                Dim unitMeasure As MBUS_VIF_EUM = result(indexField)
                 indexField = indexField + 1
                 ' Values are stored low byte first, so the bytes are swapped before hex
                 ' conversion: bytes 34 12 become "1234". "FFFF" marks an empty slot.
                 valueAsString = SEUTILS.CUtils.ByteArrayToHexString(New Byte() {result(indexField + 1), result(indexField)})
                 ' Keyed on the PC's current date, not on a date from the telegram.
-                If valueAsString <> "FFFF" Then ListOfConsumptions.Add(Now().Date, New CHCAMeasures(MeasureAsStringToUShort(valueAsString, estMeasure), READING_TYPE.CURRENT_DAY_VALUE))
+                If valueAsString <> "FFFF" Then ListOfConsumptions.Add(Now().Date, New CHCAMeasures(MeasureAsStringToUShort(valueAsString, unitMeasure), READING_TYPE.CURRENT_DAY_VALUE))
                 indexField = indexField + 4
                 Dim CurrentDatePacket As Date = GetCurrentDateTime(New Byte() {result(indexField), result(indexField + 1)})
                 indexField = indexField + 4
                 valueAsString = SEUTILS.CUtils.ByteArrayToHexString(New Byte() {result(indexField + 1), result(indexField)})
                 ' If CurrentDatePacket equals today's date, today's reading above is kept.
-                If valueAsString <> "FFFF" AndAlso ListOfConsumptions.ContainsKey(CurrentDatePacket) = False Then ListOfConsumptions.Add(CurrentDatePacket, New CHCAMeasures(MeasureAsStringToUShort(valueAsString, estMeasure), READING_TYPE.LAST_MONTH_VALUE))
+                If valueAsString <> "FFFF" AndAlso ListOfConsumptions.ContainsKey(CurrentDatePacket) = False Then ListOfConsumptions.Add(CurrentDatePacket, New CHCAMeasures(MeasureAsStringToUShort(valueAsString, unitMeasure), READING_TYPE.LAST_MONTH_VALUE))
                 indexField = indexField + 2
                 Dim NumberOfMeasuresSaved As Byte = result(indexField)
                 indexField = indexField + 1
@@ -200,13 +199,13 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
                 Dim CurrentDateTime As Date = GetCurrentDateTime(New Byte() {result(indexField), result(indexField + 1), result(indexField + 2), result(indexField + 3)})
                 indexField = indexField + 4
                 valueAsString = SEUTILS.CUtils.ByteArrayToHexString(New Byte() {result(indexField + 1), result(indexField)})
-                Dim actualMeasure As UInt16 = MeasureAsStringToUShort(valueAsString, estMeasure)
+                Dim actualMeasure As UInt16 = MeasureAsStringToUShort(valueAsString, unitMeasure)
                 ' The value read next is filed one day before the reference timestamp.
-                Dim auxDate As Date = CurrentDateTime.AddDays(-1)
-                If actualMeasure <> UInt16.MaxValue AndAlso ListOfConsumptions.ContainsKey(auxDate) = False Then
+                Dim prevDayDate As Date = CurrentDateTime.AddDays(-1)
+                If actualMeasure <> UInt16.MaxValue AndAlso ListOfConsumptions.ContainsKey(prevDayDate) = False Then
                     MeasureForInsertIntoList = New CHCAMeasures(actualMeasure, READING_TYPE.PREV_DAY_VALUE)
                     MeasureForInsertIntoList.UR = actualMeasure
-                    ListOfConsumptions.Add(auxDate, MeasureForInsertIntoList)
+                    ListOfConsumptions.Add(prevDayDate, MeasureForInsertIntoList)
                 End If
 
                 indexField = indexField + 2
@@ -215,19 +214,19 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
                 ' the reference date gets 480. 0xFF means no data. A delta larger than
                 ' actualMeasure is skipped because the UInt16 subtraction would overflow.
                 For i As Integer = 1 To 6
-                    auxUshort = result(indexField + i - 1)
-                    If auxUshort <> Byte.MaxValue AndAlso actualMeasure >= auxUshort Then
-                        Dim aux As Date = auxDate.AddDays(-i)
-                        If ListOfConsumptions.ContainsKey(aux) = False Then
-                            ListOfConsumptions.Add(auxDate.AddDays(-i), New CHCAMeasures(actualMeasure - auxUshort, READING_TYPE.LAST_SIX_DAY_VALUE))
+                    readValue = result(indexField + i - 1)
+                    If readValue <> Byte.MaxValue AndAlso actualMeasure >= readValue Then
+                        Dim dayDate As Date = prevDayDate.AddDays(-i)
+                        If ListOfConsumptions.ContainsKey(dayDate) = False Then
+                            ListOfConsumptions.Add(dayDate, New CHCAMeasures(actualMeasure - readValue, READING_TYPE.LAST_SIX_DAY_VALUE))
                         End If
                     End If
                 Next
                 indexField = indexField + 6
                 valueAsString = SEUTILS.CUtils.ByteArrayToHexString(New Byte() {result(indexField + 1), result(indexField)})
-                auxUshort = MeasureAsStringToUShort(valueAsString, estMeasure)
-                If auxUshort <> UInt16.MaxValue Then
-                    MeasureForInsertIntoList = New CHCAMeasures(auxUshort, READING_TYPE.PREV_YEAR_VALUE)
+                readValue = MeasureAsStringToUShort(valueAsString, unitMeasure)
+                If readValue <> UInt16.MaxValue Then
+                    MeasureForInsertIntoList = New CHCAMeasures(readValue, READING_TYPE.PREV_YEAR_VALUE)
                     ' Keyed on Now() one year back, including the time of day, so this key never
                     ' collides with the date-only keys.
                     ListOfConsumptions.Add(Now().AddYears(-1), MeasureForInsertIntoList)
@@ -236,7 +235,7 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
                 indexField = indexField + 2
                 'R(0)
                 valueAsString = SEUTILS.CUtils.ByteArrayToHexString(New Byte() {result(indexField + 1), result(indexField)})
-                auxUshort = MeasureAsStringToUShort(valueAsString, estMeasure)
+                readValue = MeasureAsStringToUShort(valueAsString, unitMeasure)
                 indexField = indexField + 2
                 ' Eleven monthly values, each filed on the last day of its month. With
                 ' CurrentDatePacket 15 March, i=1 gives the end of February and i=11 gives 30
@@ -244,7 +243,7 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
                 For i As Integer = 1 To 11
                     valueAsString = SEUTILS.CUtils.ByteArrayToHexString(New Byte() {result(indexField + 1), result(indexField)})
                     If valueAsString <> "FFFF" Then
-                        MeasureForInsertIntoList = New CHCAMeasures(MeasureAsStringToUShort(valueAsString, estMeasure), READING_TYPE.PREV_TWELVE_MONTH_VALUE)
+                        MeasureForInsertIntoList = New CHCAMeasures(MeasureAsStringToUShort(valueAsString, unitMeasure), READING_TYPE.PREV_TWELVE_MONTH_VALUE)
                         Dim monthEndDate As Date = New Date(CurrentDatePacket.AddMonths(1 - i).Year, CurrentDatePacket.AddMonths(1 - i).Month, 1).AddDays(-1)
 
                         If ListOfConsumptions.ContainsKey(monthEndDate) = False Then
@@ -272,7 +271,7 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
                 indexField = indexField + 1
                 ' Decoded with the same unit conversion as the readings.
                 Dim StrErrorCode As String = SEUTILS.CUtils.ByteArrayToHexString(New Byte() {result(indexField + 1), result(indexField)})
-                Dim ErrorCode As UInt16 = MeasureAsStringToUShort(StrErrorCode, estMeasure)
+                Dim ErrorCode As UInt16 = MeasureAsStringToUShort(StrErrorCode, unitMeasure)
                 Dim MeasureFailure As New CDevice.t_FAILURE
                 MeasureFailure.ErrorCode = ErrorCode
                 ' CByte throws for years outside 2000 to 2255, which fails the whole read.
@@ -286,8 +285,7 @@ Partial Public Class CHcaOmsWMbus : Inherits CMBusPacket
                 ' today's reading. Last throws if no reading was added.
                 ListOfConsumptions.Last.Value.Failure = MeasureFailure
                 indexField = indexField + 2
-                Dim bat As Byte = result(indexField)
-                ListOfConsumptions.Last.Value.Battery = bat
+                ListOfConsumptions.Last.Value.Battery = result(indexField)
                 indexField = indexField + 1
                 Dim ct As Byte = result(indexField)
                 indexField = indexField + 1
