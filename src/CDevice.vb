@@ -50,8 +50,7 @@ Public Class CDevice
     Public Shared CONTO100NOMSWMBUS_DEVICE_STRING As String = "CONTO-100N2"
     Public Shared CONTO100NEOMSWMBUS_DEVICE_STRING As String = "CONTO-100N2E"
     ''' <summary>
-    ''' GetModelNameFromDTF compares against these four fields, but GetDTFFromModelName hard-codes
-    ''' 1.1.11 and 1.1.12. A new value here must be repeated there to keep both directions in step.
+    ''' GetModelNameFromDTF compares against these four fields and GetDTFFromModelName returns them.
     ''' </summary>
     Public Shared GIUSTO100NOMSWMBUS_FAMILY As Byte = 1
     Public Shared GIUSTO100NOMSWMBUS_TYPE As Byte = 1
@@ -527,13 +526,13 @@ Public Class CDevice
                 ret(1) = 2
                 ret(2) = 9
             Case GIUSTO100NOMSWMBUS_DEVICE_STRING, CONTO100NOMSWMBUS_DEVICE_STRING
-                ret(0) = 1
-                ret(1) = 1
-                ret(2) = 11
+                ret(0) = GIUSTO100NOMSWMBUS_FAMILY
+                ret(1) = GIUSTO100NOMSWMBUS_TYPE
+                ret(2) = GIUSTO100NOMSWMBUS_MODEL
             Case GIUSTO100NEOMSWMBUS_DEVICE_STRING, CONTO100NEOMSWMBUS_DEVICE_STRING
-                ret(0) = 1
-                ret(1) = 1
-                ret(2) = 12
+                ret(0) = GIUSTO100NOMSWMBUS_FAMILY
+                ret(1) = GIUSTO100NOMSWMBUS_TYPE
+                ret(2) = GIUSTO100NEOMSWMBUS_MODEL
             ' Unknown names, including the "UNKNOWN (...)" text, give 255 in all three bytes.
             Case Else
                 ret(0) = &HFF
@@ -622,8 +621,8 @@ Public Class CDevice
 
         Dim u16Checksum As UInt16
         Dim addr64 As UInt64
-        Dim verArray() As Byte
-        Dim verStringArray() As String
+        Dim au8Version() As Byte
+        Dim astrVersionParts() As String
         Dim u8Value As Byte
 
         Try
@@ -645,17 +644,17 @@ Public Class CDevice
             stDeviceDescriptor.FirmwareCode = txtFirmwareCode
 
             'FIRMWARE VERSION
-            ReDim verArray(2)
+            ReDim au8Version(2)
             ' Fewer than three dot-separated parts, including an empty text, raise an index error.
             ' The Catch turns that into a reset descriptor and False. Parts after the third are
             ' ignored, and the parts are not trimmed.
-            verStringArray = Split(txtFirmwareVersion, ".")
-            CUtils.ConvertStringToByteValue(verStringArray(0), verArray(0))
-            CUtils.ConvertStringToByteValue(verStringArray(1), verArray(1))
-            CUtils.ConvertStringToByteValue(verStringArray(2), verArray(2))
-            stDeviceDescriptor.FW_Pacth = verArray(2)
-            stDeviceDescriptor.FW_Rev = verArray(1)
-            stDeviceDescriptor.FW_Ver = verArray(0)
+            astrVersionParts = Split(txtFirmwareVersion, ".")
+            CUtils.ConvertStringToByteValue(astrVersionParts(0), au8Version(0))
+            CUtils.ConvertStringToByteValue(astrVersionParts(1), au8Version(1))
+            CUtils.ConvertStringToByteValue(astrVersionParts(2), au8Version(2))
+            stDeviceDescriptor.FW_Pacth = au8Version(2)
+            stDeviceDescriptor.FW_Rev = au8Version(1)
+            stDeviceDescriptor.FW_Ver = au8Version(0)
 
             'CHECK SUM
             If CUtils.ConvertString2Uint16("0x" + Trim(txtFirmwareChecksum), u16Checksum) Then
