@@ -11,6 +11,9 @@ Public Class DeviceFixture
     Implements IDisposable
 
     Public Const SilentPort As String = "/dev/ttyS3"
+    ''' <summary>The channel the tests send TCs on: RS232, from node 65533 to 65534, 2 s timeout, one retry.</summary>
+    Public Shared ReadOnly Rs232Channel As New CInterfaces.t_CHANNEL With {.Port = CInterfaces.t_INTERFACE_PORT.RS232,
+        .Mode = CInterfaces.t_INTERFACE_MODE.MODE_TX, .SrcNodeId = 65533, .DestNodeId = 65534, .NextHopNodeId = 65534, .TimeoutMillisec = 2000, .NumOfRetry = 1}
     Public Shared ReadOnly Root As String = FindRoot()
 
     Public Sub New()

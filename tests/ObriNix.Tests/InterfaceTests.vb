@@ -8,8 +8,6 @@ Public Class InterfaceTests
     Implements IDisposable
 
     Private Const OwnPort As String = "/dev/ttyS4"
-    Private Shared ReadOnly Rs232Channel As New CInterfaces.t_CHANNEL With {.Port = CInterfaces.t_INTERFACE_PORT.RS232,
-        .Mode = CInterfaces.t_INTERFACE_MODE.MODE_TX, .SrcNodeId = 65533, .DestNodeId = 65534, .NextHopNodeId = 65534, .TimeoutMillisec = 2000, .NumOfRetry = 1}
     Private ReadOnly m_CI As New CInterfaces(False, False, "SAVE_ENERGY", False)
     Private ReadOnly m_Boxes As New List(Of String)
 
@@ -64,7 +62,7 @@ Public Class InterfaceTests
         m_CI.CurrentInterface = CInterfaces.t_INTERFACE_PORT.RS232
         Assert.False(opened)
         Assert.Equal(CInterfaces.t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED, m_CI.ConnectionStatus)
-        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, m_CI.SendTCWaitTM(Rs232Channel, &H13, New Byte() {&H41}, tm))
+        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, m_CI.SendTCWaitTM(DeviceFixture.Rs232Channel, &H13, New Byte() {&H41}, tm))
     End Sub
 
     <Fact>
@@ -72,7 +70,7 @@ Public Class InterfaceTests
         Dim tm() As Byte = Nothing
         Answer(TmFrame(17), True)
         Assert.True(DeviceFixture.OpenConnection(m_CI, CInterfaces.t_INTERFACE_PORT.RS232, OwnPort, 9600, IO.Ports.Handshake.None, m_Boxes))
-        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.TMTC_TM_NOT_RECEIVED, m_CI.SendTCWaitTM(Rs232Channel, &H13, New Byte() {&H41}, tm))
+        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.TMTC_TM_NOT_RECEIVED, m_CI.SendTCWaitTM(DeviceFixture.Rs232Channel, &H13, New Byte() {&H41}, tm))
     End Sub
 
     <Fact>
@@ -95,7 +93,7 @@ Public Class InterfaceTests
         m_CI.ProtocolType = CInterfaces.e_PROTOCOL_TYPE.HDLC
         ' The stand-in answers with its serial number 800 alone as info.
         Assert.True(DeviceFixture.OpenConnection(m_CI, CInterfaces.t_INTERFACE_PORT.RS232, "/dev/ttyS2", 230400, IO.Ports.Handshake.None, m_Boxes))
-        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, m_CI.SendTCWaitTMHDLC(Rs232Channel, &H200US, New Byte() {}, reply, "", 0, True))
+        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, m_CI.SendTCWaitTMHDLC(DeviceFixture.Rs232Channel, &H200US, New Byte() {}, reply, "", 0, True))
         Assert.Equal(4, reply(0).ushortLenInfo)
         m_CI.CloseConnection()
 
@@ -104,7 +102,7 @@ Public Class InterfaceTests
         m_CI.HDLCSendPacket1(&H10US, frame, &H200US, BitConverter.GetBytes(1000UI))
         Answer(frame, True)
         Assert.True(DeviceFixture.OpenConnection(m_CI, CInterfaces.t_INTERFACE_PORT.RS232, OwnPort, 230400, IO.Ports.Handshake.None, m_Boxes))
-        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.GENERIC_ERROR, m_CI.SendTCWaitTMHDLC(Rs232Channel, &H200US, New Byte() {1}, reply, "", 0, True))
+        Assert.Equal(CTMTC.e_TMTC_ERRORCODES.GENERIC_ERROR, m_CI.SendTCWaitTMHDLC(DeviceFixture.Rs232Channel, &H200US, New Byte() {1}, reply, "", 0, True))
     End Sub
 
     <Fact>

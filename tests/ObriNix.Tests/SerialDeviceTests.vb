@@ -7,18 +7,6 @@
 <Collection("Devices")>
 Public Class SerialDeviceTests
 
-    Private Shared Function Rs232Channel() As CInterfaces.t_CHANNEL
-        Dim ch As New CInterfaces.t_CHANNEL
-        ch.Port = CInterfaces.t_INTERFACE_PORT.RS232
-        ch.Mode = CInterfaces.t_INTERFACE_MODE.MODE_TX
-        ch.SrcNodeId = 65533
-        ch.DestNodeId = 65534
-        ch.NextHopNodeId = 65534
-        ch.TimeoutMillisec = 2000
-        ch.NumOfRetry = 1
-        Return ch
-    End Function
-
     ''' <summary>Bytes a device sends, written into the device end of its cable (stubs/cable.sh).</summary>
     Private Shared Sub DeviceSends(deviceEnd As String, ParamArray data() As Byte)
         Using cable As New IO.FileStream(deviceEnd, IO.FileMode.Open, IO.FileAccess.Write, IO.FileShare.ReadWrite, 1)
@@ -106,7 +94,7 @@ Public Class SerialDeviceTests
     Public Sub Gsm_OpenDialsTheModem_TCGetsItsTM_ThenHangsUp()
         Dim ci As New CInterfaces(False, False, "SAVE_ENERGY", False)
         Dim boxes As New List(Of String)
-        Dim channel = Rs232Channel()
+        Dim channel = DeviceFixture.Rs232Channel
         Dim tm() As Byte = Nothing
         channel.Port = CInterfaces.t_INTERFACE_PORT.GSM
         Try
@@ -132,7 +120,7 @@ Public Class SerialDeviceTests
         Dim tm() As Byte = Nothing
         Try
             Assert.True(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.RS232, "/dev/ttyS1", 9600, IO.Ports.Handshake.None, boxes))
-            Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, ci.SendTCWaitTM(Rs232Channel(), &H13, New Byte() {&H41, &H42}, tm))
+            Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, ci.SendTCWaitTM(DeviceFixture.Rs232Channel, &H13, New Byte() {&H41, &H42}, tm))
             ' The stand-in sends the TC's data back in its TM.
             Assert.Equal(New Byte() {&H41, &H42}, tm.Skip(tm.Length - 3).Take(2).ToArray())
         Finally
@@ -148,7 +136,7 @@ Public Class SerialDeviceTests
         ci.ProtocolType = CInterfaces.e_PROTOCOL_TYPE.HDLC
         Try
             Assert.True(DeviceFixture.OpenConnection(ci, CInterfaces.t_INTERFACE_PORT.RS232, "/dev/ttyS2", 230400, IO.Ports.Handshake.None, boxes))
-            Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, ci.SendTCWaitTMHDLC(Rs232Channel(), &H103US, New Byte() {&H7E, 1}, reply))
+            Assert.Equal(CTMTC.e_TMTC_ERRORCODES.OK, ci.SendTCWaitTMHDLC(DeviceFixture.Rs232Channel, &H103US, New Byte() {&H7E, 1}, reply))
             ' Reply: the device's serial number 800 (LE32), then the request's info, escapes undone.
             Assert.Equal(6, reply(0).ushortLenInfo)
             Assert.Equal(New Byte() {&H20, 3, 0, 0, &H7E, 1}, reply(0).raw.Skip(4).Take(6).ToArray())
