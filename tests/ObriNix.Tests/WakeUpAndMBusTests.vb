@@ -1,7 +1,7 @@
 Imports System.Security.Cryptography
 Imports ObriNix
 
-Public Class WakeUpAndMBusTests
+Public Class MBusTelegramTests
 
     ' MAD water meter, CI 7A short telegram (status 20h), plain: unit 13h (litres), value 1000 L.
     Private Shared ReadOnly MadHeader() As Byte = {&H20, &H44, &HC5, &H14, &H78, &H56, &H34, &H12, &H1, &H7, &H7A, &H2A, &H20, &H0, &H0}
@@ -91,7 +91,8 @@ End Class
 
 ''' <summary>
 ''' Wake-up telecommands through the WSL868 stand-in on /dev/ttyUSB0 (DeviceFixture), answered by the
-''' radio device RD000001, node 1005h, that sleeps behind it (stubs/devices/Wsl868RadioDevice.vb).
+''' radio device RD000001, node 1005h, that sleeps behind it (stubs/devices/Wsl868RadioDevice.vb), and
+''' a meter telegram received from the stand-in in M-Bus mode on /dev/ttyUSB4.
 ''' </summary>
 <Collection("Devices")>
 Public Class WakeUpTests
@@ -106,7 +107,7 @@ Public Class WakeUpTests
 
     <Fact>
     Public Sub MadTelegram_ReceivedInMBusMode_IsDecodedToItsVolume()
-        ' /dev/ttyUSB4: the stand-in in M-Bus mode sends the MAD telegram of WakeUpAndMBusTests.
+        ' /dev/ttyUSB4: the stand-in in M-Bus mode sends the MAD telegram of MBusTelegramTests.
         Dim ci = OpenDongle("/dev/ttyUSB4")
         Dim telegram() As Byte = Nothing
         AddHandler ci.onRxDataPacket, Sub(ch, rx, msg) telegram = rx.stPackage.RFdata

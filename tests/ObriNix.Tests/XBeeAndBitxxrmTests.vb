@@ -5,7 +5,7 @@
 ''' LD_PRELOAD=stubs/ptyserial.so (README).
 ''' </summary>
 <Collection("Devices")>
-Public Class XBeeTests
+Public Class XBeeAndBitxxrmTests
     Implements IDisposable
 
     Private Const PortName As String = "/dev/ttyUSB5"
