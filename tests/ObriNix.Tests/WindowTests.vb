@@ -100,7 +100,7 @@ Public Class WindowTests
             Find(Of TextBox)(f, "txtCOMBaudRate").Text = "9600"
             Find(Of ComboBox)(f, "cbbCOMPortsHandshake").Text = "None"
             Dim toolStrip = Find(Of ToolStrip)(f, "ToolStrip1")
-            CType(toolStrip.Items("cboInterfaceList"), ToolStripComboBox).Text = "RS232 - /dev/ttyUSB0"
+            toolStrip.Items("cboInterfaceList").Text = "RS232 - /dev/ttyUSB0"
             m_Messages.Clear()
             toolStrip.Items("tsbuttOpenConnection").PerformClick()
             Pump(200)
@@ -143,7 +143,7 @@ Public Class WindowTests
             Find(Of TextBox)(f, "txtCOMBaudRate").Text = "9600"
             Find(Of ComboBox)(f, "cbbCOMPortsHandshake").Text = "None"
             Dim toolStrip = Find(Of ToolStrip)(f, "ToolStrip1")
-            CType(toolStrip.Items("cboInterfaceList"), ToolStripComboBox).Text = "RS232 - /dev/ttyUSB0"
+            toolStrip.Items("cboInterfaceList").Text = "RS232 - /dev/ttyUSB0"
             Dim open = toolStrip.Items("tsbuttOpenConnection")
             open.PerformClick()
             Pump(200)
