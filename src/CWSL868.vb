@@ -88,7 +88,7 @@ Public Class CWSL868
                     For i = 0 To RxPacket.stPackage.RFdata.Length - 1
                         m_meanCnt += 1
                         ' Raw values are negated, so stored samples are negative numbers.
-                        m_meanRSSI += Convert.ToDouble(-1 * RxPacket.stPackage.RFdata(i))
+                        m_meanRSSI += -1 * RxPacket.stPackage.RFdata(i)
                         ' Counters persist across packets, so a window can span several buffers. With
                         ' a window of 150 and packets of 64 values, the first sample is emitted at the
                         ' 22nd value of the third packet.
@@ -100,7 +100,7 @@ Public Class CWSL868
                 ElseIf m_AcquisitionMode = e_ACQUISITION_MODE.MEAN_WITH_THRESHOLD Then
 
                     For i = 0 To RxPacket.stPackage.RFdata.Length - 1
-                        Dim value As Double = Convert.ToDouble(-1 * RxPacket.stPackage.RFdata(i))
+                        Dim value As Double = -1 * RxPacket.stPackage.RFdata(i)
                         ' On the first value after a reset, m_meanCnt is 0 and 0/0 gives NaN in Double
                         ' division. The comparison is then False, so a new window always starts in the
                         ' accumulating branch.
@@ -261,8 +261,7 @@ Public Class CWSL868
 
     Public Function GetConnectionInfo(ByVal CommPort As t_PORT_LIST_ENTRY, ByVal boHideMsg As Boolean) As Boolean
         Dim serial As String = ""
-        Dim major, minor, device_type_family, dev_type, model, serie, revision As Byte
-        Dim dbgp As String = ""
+        Dim fwMajor, fwMinor, fwReview, boardVersion, dtfFamily, dtfType, dtfModel As Byte
 
         Try
             ' A fresh interface replaces the current one, so the handlers that OpenConnetion
@@ -283,16 +282,16 @@ Public Class CWSL868
             Thread.Sleep(100)
 
             ' Or, unlike OrElse, always runs both queries, each with a 4000 ms timeout.
-            If m_CInterface.WSL868Interface.WSL868_GetDeviceSerialNumber(serial, 4000) = False Or _
-              m_CInterface.WSL868Interface.WSL868_GetDeviceVersion(major, minor, device_type_family, dev_type, model, serie, revision, 4000) = False Then
+            If m_CInterface.WSL868Interface.WSL868_GetDeviceSerialNumber(serial, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = False Or _
+              m_CInterface.WSL868Interface.WSL868_GetDeviceVersion(fwMajor, fwMinor, fwReview, boardVersion, dtfFamily, dtfType, dtfModel, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = False Then
                 CloseConnection()
                 m_Status = e_ConnectionStatus.BUSY
                 Return False
             End If
             m_AllowConnection = True
             ' For example, bytes 1, 2, 3 and 4 give "1.2.3 (4)".
-            m_Version = major.ToString & "." & minor.ToString & "." & device_type_family.ToString & " (" & dev_type.ToString & ")"
-            m_Model = CDevice.GetModelNameFromDTF(model, serie, revision, CDevice.brand.SAVE_ENERGY)
+            m_Version = fwMajor.ToString & "." & fwMinor.ToString & "." & fwReview.ToString & " (" & boardVersion.ToString & ")"
+            m_Model = CDevice.GetModelNameFromDTF(dtfFamily, dtfType, dtfModel, CDevice.brand.SAVE_ENERGY)
             m_SerialNumber = serial
             m_Status = e_ConnectionStatus.CLOSED
             ' The port is left closed after the information is read, and the status reads CLOSED.
@@ -303,7 +302,6 @@ Public Class CWSL868
             m_AllowConnection = False
             Return False
 
-        Finally
         End Try
     End Function
     Public Function OpenConnetion(ByVal ComEntry As CInterfaces.t_PORT_LIST_ENTRY) As Boolean
