@@ -26,7 +26,7 @@ Partial Public Class CInterfaces
     ''' as 7D followed by 5E, 5F or 5D, so inside a frame those values occur only as flags or as
     ''' the escape prefix. Nothing in leaves tcPacket unchanged.
     ''' </summary>
-    Private Sub HDLCSend1(ByVal p_byteInformation() As Byte, ByVal p_ushortLength As UInt16, ByRef tcPacket() As Byte)
+    Private Sub HDLCAppendEscaped(ByVal p_byteInformation() As Byte, ByVal p_ushortLength As UInt16, ByRef tcPacket() As Byte)
 
         Dim n As Integer
 
@@ -34,20 +34,20 @@ Partial Public Class CInterfaces
             Exit Sub
         End If
         For n = 0 To p_ushortLength - 1
-            If (p_byteInformation(n) = &H7E) Then
+            If (p_byteInformation(n) = HDLC_START_FLAG) Then
                 ' ReDim with upper bound Length+1 adds two slots for the escape pair, while
                 ' the plain byte below uses upper bound Length and adds one. tcPacket must
                 ' already hold at least the start flag.
                 ReDim Preserve tcPacket(tcPacket.Length + 1)
-                tcPacket(tcPacket.Length - 2) = &H7D 'Absolute Char
+                tcPacket(tcPacket.Length - 2) = HDLC_CEO 'Absolute Char
                 tcPacket(tcPacket.Length - 1) = &H5E
-            ElseIf p_byteInformation(n) = &H7F Then
+            ElseIf p_byteInformation(n) = HDLC_STOP_FLAG Then
                 ReDim Preserve tcPacket(tcPacket.Length + 1)
-                tcPacket(tcPacket.Length - 2) = &H7D 'Absolute Char
+                tcPacket(tcPacket.Length - 2) = HDLC_CEO 'Absolute Char
                 tcPacket(tcPacket.Length - 1) = &H5F
-            ElseIf p_byteInformation(n) = &H7D Then
+            ElseIf p_byteInformation(n) = HDLC_CEO Then
                 ReDim Preserve tcPacket(tcPacket.Length + 1)
-                tcPacket(tcPacket.Length - 2) = &H7D 'Absolute Char
+                tcPacket(tcPacket.Length - 2) = HDLC_CEO 'Absolute Char
                 tcPacket(tcPacket.Length - 1) = &H5D
             Else
                 ReDim Preserve tcPacket(tcPacket.Length)
@@ -63,7 +63,7 @@ Partial Public Class CInterfaces
     ''' address FFFF, control 1000, no info and a CRC with no 7D/7E/7F byte gives 8 bytes: 7E FF
     ''' FF 00 10 c0 c1 7F.
     ''' </summary>
-    Public Sub HDLCSendPacket1(ByVal p_ushortAddress As UInt16, ByRef tcPacket() As Byte, ByVal p_ushortControl As UInt16, ByVal p_byteInformation() As Byte)
+    Public Sub HDLCBuildFrame(ByVal p_ushortAddress As UInt16, ByRef tcPacket() As Byte, ByVal p_ushortControl As UInt16, ByVal p_byteInformation() As Byte)
         Dim ushortCRC As UInt16 = 0
         Dim uintCRC32 As UInt32 = &HFFFF
 
@@ -72,15 +72,15 @@ Partial Public Class CInterfaces
         ReDim Preserve tcPacket(0)
         ' The ReDim above cuts any array passed in down to one element, so each call starts a
         ' fresh frame.
-        tcPacket(0) = &H7E
+        tcPacket(0) = HDLC_START_FLAG
 
         ' Address
         ushortCRC = CRC16.crc16(BitConverter.GetBytes(p_ushortAddress), 2, uintCRC32)
-        HDLCSend1(BitConverter.GetBytes(p_ushortAddress), 2, tcPacket)
+        HDLCAppendEscaped(BitConverter.GetBytes(p_ushortAddress), 2, tcPacket)
 
         ' Control
         ushortCRC = CRC16.crc16(BitConverter.GetBytes(p_ushortControl), 2, uintCRC32)
-        HDLCSend1(BitConverter.GetBytes(p_ushortControl), 2, tcPacket)
+        HDLCAppendEscaped(BitConverter.GetBytes(p_ushortControl), 2, tcPacket)
 
         ' Info Field
         Dim Length As UInt32
@@ -92,19 +92,17 @@ Partial Public Class CInterfaces
         ushortCRC = CRC16.crc16(p_byteInformation, Length, uintCRC32)
         ' CUShort throws OverflowException for an info field longer than 65535 bytes, so that
         ' is the most one frame can carry.
-        HDLCSend1(p_byteInformation, CUShort(Length), tcPacket)
+        HDLCAppendEscaped(p_byteInformation, CUShort(Length), tcPacket)
 
         ' CRC fields
-        HDLCSend1(System.BitConverter.GetBytes(ushortCRC), 2, tcPacket)
+        HDLCAppendEscaped(System.BitConverter.GetBytes(ushortCRC), 2, tcPacket)
         ' FLAG
         ReDim Preserve tcPacket(tcPacket.Length)
         ' The end flag is 7F, not 7E, which is why 7F is escaped inside the frame as well.
-        tcPacket(tcPacket.Length - 1) = &H7F
+        tcPacket(tcPacket.Length - 1) = HDLC_STOP_FLAG
     End Sub
 
     Public Function SendTmTcPacketToSwitch_WithRetryHDLC(ByVal TMTC_Channel As t_CHANNEL, ByVal TypeSubtype As UInt16, ByVal TxData() As Byte, ByRef HDLCRX() As HDLC, Optional ByVal ErrMsgCaption As String = "", Optional ByRef LastRSSI As Integer = 0, Optional ByVal bMulti As Boolean = False) As CTMTC.e_TMTC_ERRORCODES
-        Dim TmTcPacketToSend As New ObriNix.CTMTC
-        Dim utils As New SEUTILS.CUtils
         Dim TCPacket() As Byte = Nothing
 
         Dim MyTimeoutValue As Integer = TMTC_Channel.TimeoutMillisec
@@ -117,7 +115,6 @@ Partial Public Class CInterfaces
         Dim MyWaitEvent As e_INTERFACE_REQUEST
 
         TMTCChannelTX = New t_CHANNEL
-        Dim SequenceCntr As UInt16 = 0
         Dim SerialNumber As UInt32 = 0
 
         Try
@@ -156,10 +153,10 @@ Partial Public Class CInterfaces
 
             ResponsePacket = True
             ' Every frame is addressed to broadcast FFFF, whatever DestNodeId the caller set.
-            TMTC_Channel.DestNodeId = &HFFFF
+            TMTC_Channel.DestNodeId = HDLC_BROADCAST_ADDRESS
 
             'Devo usare il DstNodeId in myTMTC_Channel
-            HDLCSendPacket1(TMTC_Channel.DestNodeId, TCPacket, TypeSubtype, TxData)
+            HDLCBuildFrame(TMTC_Channel.DestNodeId, TCPacket, TypeSubtype, TxData)
             ' Cleared before sending so that a response left from an earlier exchange is not
             ' read as the reply to this one. If it is still Nothing after the wait,
             ' TMTC_RECEIVED_BAD_TM_RESPONSE is returned.
@@ -294,15 +291,15 @@ Partial Public Class CInterfaces
                 Return False
             End If
 
-            If TMTCPacket(0) = &H8 Then
+            If TMTCPacket(0) = CTMTC.e_TMTC_COMMAND_ID.TC Then
                 TMTCTypeString = "TC"
-            ElseIf TMTCPacket(0) = &HC Then
+            ElseIf TMTCPacket(0) = CTMTC.e_TMTC_COMMAND_ID.TM Then
                 TMTCTypeString = "TM"
-            ElseIf TMTCPacket(0) = &HD Then
+            ElseIf TMTCPacket(0) = CTMTC.e_TMTC_COMMAND_ID.TM_INIT Then
                 TMTCTypeString = "TM-INIT"
-            ElseIf TMTCPacket(0) = &HF Then
+            ElseIf TMTCPacket(0) = CTMTC.e_TMTC_COMMAND_ID.TM_MIDDLE Then
                 TMTCTypeString = "TM-MIDDLE"
-            ElseIf TMTCPacket(0) = &HE Then
+            ElseIf TMTCPacket(0) = CTMTC.e_TMTC_COMMAND_ID.TM_END Then
                 TMTCTypeString = "TM-END"
             Else
                 TMTCTypeString = "RAW: "
@@ -333,7 +330,7 @@ Partial Public Class CInterfaces
             TC = "0x" & TMTCPacket(8).ToString("X2")
 
 
-            If TMTCPacket(0) = &H8 Then
+            If TMTCPacket(0) = CTMTC.e_TMTC_COMMAND_ID.TC Then
 
                 If TMTC_Channel.Port = t_INTERFACE_PORT.GSM Then
                     If TMTC_Channel.Mode = t_INTERFACE_MODE.MODE_TX Then
@@ -496,7 +493,6 @@ Partial Public Class CInterfaces
     ''' </summary>
     Public Function Execute_WakeUpFromSerialNumbers(SerialNumbers As List(Of String), ByVal RadioPowerLevel As Byte, ByVal ResponsePowerLevel As Byte, Optional ByVal wls868NIDseed As Integer = 0) As Boolean
         Dim rv As Boolean = False
-        Dim DeltaTime As Date = Nothing
 
         Dim retCode As CTMTC.e_TMTC_ERRORCODES
         Dim CurrentDevice868 As New CDevice868
@@ -516,11 +512,11 @@ Partial Public Class CInterfaces
         TCArg.Options.boWriteBuildingPassword = False
         TCArg.Options.au8BuildingPassword = ""
         TCArg.TmType = ObriNix.CTMTC.e_TMTC_COMMAND_ID.TM_LOST_ACTIONS
-        TCArg.TcDelayBetweenDevices = 100
+        TCArg.TcDelayBetweenDevices = CWSL868CommPort.QUICK_TC_DELAY_BETWEEN_DEVICES
 
         Dim tmpms As UInt16
         ConsoleMessage("Read Wakeup Time From WSL868 Dongle...", False, Nothing)
-        If WSL868Interface.WSL868_GetWakeupFromWor(tmpms, 4000) = False Then
+        If WSL868Interface.WSL868_GetWakeupFromWor(tmpms, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = False Then
             MessageBox.Show("CannotRead the Wakeup Time")
             Return False
         End If
@@ -532,8 +528,8 @@ Partial Public Class CInterfaces
         m_stChannel.Port = CurrentInterface
         m_stChannel.Mode = CurrentMode
         m_stChannel.SrcNodeId = SourceAddr
-        m_stChannel.DestNodeId = &HFFFF
-        m_stChannel.NextHopNodeId = &HFFFF
+        m_stChannel.DestNodeId = CWSL868CommPort.BROADCAST_NODEID
+        m_stChannel.NextHopNodeId = CWSL868CommPort.BROADCAST_NODEID
         ' The wait is the dongle wakeup time plus two broadcast margins. A read of 1500 ms
         ' gives 1500 + 1000 + 1000 = 3500 ms.
         m_stChannel.TimeoutMillisec = tmpms + CONST_TM_WAIT_BROADCAST_TIMEOUT_MS + CONST_TM_WAIT_BROADCAST_TIMEOUT_MS

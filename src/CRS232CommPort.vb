@@ -472,7 +472,7 @@ Partial Public Class CRS232CommPort
 
     End Sub
     ''' <summary>
-    ''' Receive side of CInterfaces.HDLCSendPacket1, one byte at a time: 7E starts a frame, 7D
+    ''' Receive side of CInterfaces.HDLCBuildFrame, one byte at a time: 7E starts a frame, 7D
     ''' makes the next byte its XOR with 20, and 7F ends it. raw then holds address, control,
     ''' information and CRC, and ushortCRC16Calc is the CRC16 (init FFFF) of all but the CRC.
     ''' </summary>

@@ -101,7 +101,7 @@ Public Class InterfaceTests
 
         ' Serial numbers run from 771 to 921; 1000 is not one of them.
         Dim frame() As Byte = Nothing
-        m_CI.HDLCSendPacket1(&H10US, frame, &H200US, BitConverter.GetBytes(1000UI))
+        m_CI.HDLCBuildFrame(&H10US, frame, &H200US, BitConverter.GetBytes(1000UI))
         Answer(frame, True)
         Assert.True(DeviceFixture.OpenConnection(m_CI, CInterfaces.t_INTERFACE_PORT.RS232, OwnPort, 230400, IO.Ports.Handshake.None, m_Boxes))
         Assert.Equal(CTMTC.e_TMTC_ERRORCODES.GENERIC_ERROR, m_CI.SendTCWaitTMHDLC(Rs232Channel, &H200US, New Byte() {1}, reply, "", 0, True))
