@@ -146,7 +146,6 @@ Partial Public Class CInterfaces
     Public Function TraceMRFIframe(ByVal MRFIframe() As Byte) As Boolean
         Dim msgstring As String = ""
         Dim i As Integer
-        Dim CUtils As New SEUTILS.CUtils
         Dim Destaddr As String
         Dim strlvl3 As String
         Dim SrcAddr As String

@@ -38,7 +38,6 @@ Partial Public Class CInterfaces
     ''' </summary>
     Private Function WSL868ConnectionOpen() As Boolean
 
-        Dim CMD_NAME As String = " Open WSL868 USB"
         Dim boRET As Boolean
         Dim CurrentPanID As Byte
         Dim CurrentChannel As Byte
@@ -72,7 +71,7 @@ Partial Public Class CInterfaces
 
 
             ' Read WSL868 protocol Version
-            If (WSL868Interface.WSL868_GetDeviceVersion(CurrentFWMajor, CurrentFWMinor, CurrentFWReview, CurrentDeviceBoardVersion, CurrentDeviceDTF_Family, CurrentDeviceDTF_Type, CurrentDeviceDTF_Model, 4000) = True) Then
+            If (WSL868Interface.WSL868_GetDeviceVersion(CurrentFWMajor, CurrentFWMinor, CurrentFWReview, CurrentDeviceBoardVersion, CurrentDeviceDTF_Family, CurrentDeviceDTF_Type, CurrentDeviceDTF_Model, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = True) Then
                 ' Device fields are written as soon as each read succeeds. If a later step
                 ' fails, they keep the values from this attempt rather than the previous
                 ' connection.
@@ -95,7 +94,7 @@ Partial Public Class CInterfaces
             SnifferStatus = 0
             ' A sniffer status of 1 is only reported and does not stop the connection. Only a
             ' failed read aborts.
-            If (WSL868Interface.WSL868_GetSnifferStatus(SnifferStatus, 4000) = True) Then
+            If (WSL868Interface.WSL868_GetSnifferStatus(SnifferStatus, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = True) Then
                 If (SnifferStatus = 1) Then
                     ConsoleMessage("The device is configured to work as sniffer ", False)
                 End If
@@ -106,7 +105,7 @@ Partial Public Class CInterfaces
             End If
 
             ' Get Network Info
-            If (WSL868Interface.WSL868_GetNetworkInfo(CurrentPanID, CurrentChannel, SourceAddr, 4000) = True) Then
+            If (WSL868Interface.WSL868_GetNetworkInfo(CurrentPanID, CurrentChannel, SourceAddr, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = True) Then
                 ' The locals shadow the members of the same name, so Me. is needed to store
                 ' the read values into the instance.
                 Me.CurrentPanID = CurrentPanID
@@ -120,7 +119,7 @@ Partial Public Class CInterfaces
 
             ' Get Serial Number
             Dim DeviceSerialNumber As String = ""
-            If (WSL868Interface.WSL868_GetDeviceSerialNumber(DeviceSerialNumber, 4000) = True) Then
+            If (WSL868Interface.WSL868_GetDeviceSerialNumber(DeviceSerialNumber, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = True) Then
                 m_DeviceSerialNumber = DeviceSerialNumber
             Else
                 ConsoleMessage("Errors during Reading of WSL868 Device Serial Number Info ", False)
@@ -184,7 +183,6 @@ Partial Public Class CInterfaces
 
     Private Function BITxxRMConnectionOpen() As Boolean
 
-        Dim ResponseString As String = ""
         Dim CMD_NAME As String
 
         CMD_NAME = "BITxxRM Connection Open"
@@ -339,7 +337,6 @@ Partial Public Class CInterfaces
 
     Public Function OpenBITxxRMRS232Interface(ByRef BITxxRMInterface As CBITxxRMCommPort) As Boolean
 
-        Const CMD_NAME As String = "Open BITxxRM RS232Interface"
         Dim boRet As Boolean
         Try
 
@@ -365,7 +362,6 @@ Partial Public Class CInterfaces
 
     Public Function OpenGSMRS232Interface(ByRef GSMPort As CGSMCommPort) As Boolean
 
-        Const CMD_NAME As String = "OpenRS232Interface"
         Dim boRet As Boolean
         Try
 
@@ -391,7 +387,6 @@ Partial Public Class CInterfaces
 
     Public Function OpenRS232Interface(ByRef RS232Port As CRS232CommPort) As Boolean
 
-        Const CMD_NAME As String = "OpenRS232Interface"
         Dim boRet As Boolean
         Try
 
@@ -586,28 +581,28 @@ Partial Public Class CInterfaces
             ' completare il controllo incrociandolo con le porte riconosciute dal
             ' sistema
 
-            Dim query2 As String = "Select * from Win32_SerialPort"
-            Dim search2 As New Management.ManagementObjectSearcher(query2)
+            Dim query As String = "Select * from Win32_SerialPort"
+            Dim search As New Management.ManagementObjectSearcher(query)
             '
-            Dim info2 As Management.ManagementObject
-            Dim col2 As Management.ManagementObjectCollection = Nothing
-            col2 = search2.Get
+            Dim info As Management.ManagementObject
+            Dim col As Management.ManagementObjectCollection = Nothing
+            col = search.Get
 
             ' ridimensiono gli array per contenere tutte le porte
-            ReDim ComPortList(col2.Count - 1)
-            ReDim ComPortDescr(col2.Count - 1)
+            ReDim ComPortList(col.Count - 1)
+            ReDim ComPortDescr(col.Count - 1)
 
             ' assegno l'id della porta alla lista e la descrizione alla seconda lista (parallela)
             Dim i As Integer = 0
-            For Each info2 In col2
+            For Each info In col
 
-                ComPortList(i) = CStr(info2.Properties("DeviceID").Value)
-                ComPortDescr(i) = CStr(info2.Properties("Name").Value)
+                ComPortList(i) = CStr(info.Properties("DeviceID").Value)
+                ComPortDescr(i) = CStr(info.Properties("Name").Value)
 
                 i = i + 1
-            Next info2
-            col2.Dispose()
-            search2.Dispose()
+            Next info
+            col.Dispose()
+            search.Dispose()
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)

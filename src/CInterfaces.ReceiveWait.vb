@@ -10,10 +10,8 @@ Partial Public Class CInterfaces
 
 
   Public Sub onXbeeDeviceEvents_rx64(action As CXBEECommPort.t_XbeeEvents, rxmsg As t_INTERFACE_PACKET)
-    Dim TMTC As New ObriNix.CTMTC
     Dim RX_CHANNEL As t_CHANNEL = Nothing
     Dim strmessage As String = ""
-    Dim bOk As Boolean = False
     Try
       ' A queued RX64 request is completed here, and the waiting loop reads stPackage. In that
       ' case no onRxDataPacket is raised; only unsolicited packets raise it.
@@ -423,8 +421,6 @@ Partial Public Class CInterfaces
 
   Public Function OpenXbeeRS232Interface(ByVal xbee_mode As t_XBEE_MODE) As Boolean
 
-    Dim FunctName As String = "OpenXbeeRS232Interface"
-
     Try
 
       Dim bOP As Boolean = OpenXBEEConnection(Me.XBEEInterface, CommPortName, CommBaudRate, CommParityBit, CommDataBits, CommStopBit, CommHandshake)
@@ -473,7 +469,7 @@ Partial Public Class CInterfaces
                                Optional ByVal ErrMsgCaption As String = "", Optional ByRef LastRSSI As Integer = 0,
                                Optional ByVal boCheckCounter As Boolean = True, Optional verbose As Byte = 0, Optional DiscoveryRTU_TimeoutMilliseconds As Integer = 0) As CTMTC.e_TMTC_ERRORCODES
 
-    Dim bOk As CTMTC.e_TMTC_ERRORCODES = CTMTC.e_TMTC_ERRORCODES.OK
+    Dim retCode As CTMTC.e_TMTC_ERRORCODES = CTMTC.e_TMTC_ERRORCODES.OK
     Dim NumRetry As Byte = 1
     '
     If IsConnetted = False Then
@@ -481,10 +477,10 @@ Partial Public Class CInterfaces
     End If
 
     Do
-      bOk = SendTmTcPacketToSwitch_WithRetry(stChannel, TypeSubtype, TxData, RxData, ErrMsgCaption, LastRSSI, boCheckCounter, verbose, DiscoveryRTU_TimeoutMilliseconds)
+      retCode = SendTmTcPacketToSwitch_WithRetry(stChannel, TypeSubtype, TxData, RxData, ErrMsgCaption, LastRSSI, boCheckCounter, verbose, DiscoveryRTU_TimeoutMilliseconds)
       ' Only these four codes are retried. OK and every other code return at once with that code.
-      If bOk = CTMTC.e_TMTC_ERRORCODES.TMTC_TM_NOT_RECEIVED Or bOk = CTMTC.e_TMTC_ERRORCODES.TMTC_CANNOT_SEND_TC _
-      Or bOk = CTMTC.e_TMTC_ERRORCODES.TMTC_SEND_TC_FAILED Or bOk = CTMTC.e_TMTC_ERRORCODES.GENERIC_ERROR Then
+      If retCode = CTMTC.e_TMTC_ERRORCODES.TMTC_TM_NOT_RECEIVED Or retCode = CTMTC.e_TMTC_ERRORCODES.TMTC_CANNOT_SEND_TC _
+      Or retCode = CTMTC.e_TMTC_ERRORCODES.TMTC_SEND_TC_FAILED Or retCode = CTMTC.e_TMTC_ERRORCODES.GENERIC_ERROR Then
         '
         TraceLogger.TraceLogMessage(Now, "APPL ", "...Retry #" + NumRetry.ToString + " of " + stChannel.NumOfRetry.ToString,
                                     Color.Black, True, Color.RosyBrown, 1, False, Nothing)
@@ -503,8 +499,8 @@ Partial Public Class CInterfaces
 
     ' Raised after every attempt sequence, success or failure. It is not raised when there is no
     ' active connection.
-    RaiseEvent ExecutedNewTC(1)
-    Return (bOk)
+    RaiseEvent ExecutedNewTC(E_TCAPPRESPONSE.TC_RX_TM_SUCCESS)
+    Return (retCode)
     '
   End Function
 

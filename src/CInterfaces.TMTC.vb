@@ -48,7 +48,6 @@ Partial Public Class CInterfaces
         Dim sError As String = ""
         Dim Err As e_TMTC_ERRORCODES = e_TMTC_ERRORCODES.OK
         Dim RxChannel As t_CHANNEL = New t_CHANNEL
-        Dim srcAddress As UInt16 = 0
         Dim TC_SeqCntr As UInt16
         Dim seqCntr As UInt16
         Dim verTypeSubtype As Byte
@@ -92,7 +91,7 @@ Partial Public Class CInterfaces
             TCTM_WAIT_REQ = e_INTERFACE_REQUEST.RX_DONE
             bRunning = True
         ElseIf (TMTC_Channel.Port = t_INTERFACE_PORT.WSL868) Then
-            ' BITxxRM
+            ' WSL868
             stInterfaceInfo.Request = e_INTERFACE_REQUEST.TX16_QUEUED
             stInterfaceInfo.Response = e_INTERFACE_REQUEST.RX_QUEUED
             TCTM_WAIT_REQ = e_INTERFACE_REQUEST.RX_DONE
@@ -183,11 +182,10 @@ Partial Public Class CInterfaces
                 bRunning = False
                 TraceLogger.TraceLogMessage(Now, "APPL ", "Received TM too Short", Color.LemonChiffon, True, Color.Cornsilk, 1, False, Nothing)
             Else
-                srcAddress = ConvertBytesToUint16(stInterfaceInfo.stPackage.RFdata(5), stInterfaceInfo.stPackage.RFdata(4))
                 ' The type-subtype and counter are read only when byte 0 is 12. Otherwise both are
                 ' taken as 0, which matches only a TC whose type-subtype byte and counter are both
                 ' 0.
-                If stInterfaceInfo.stPackage.RFdata(0) = 12 Then
+                If stInterfaceInfo.stPackage.RFdata(0) = e_TMTC_COMMAND_ID.TM Then
                     verTypeSubtype = stInterfaceInfo.stPackage.RFdata(15)
                     seqCntr = ConvertBytesToUint16(stInterfaceInfo.stPackage.RFdata(17), stInterfaceInfo.stPackage.RFdata(16))
                 Else
@@ -260,12 +258,10 @@ Partial Public Class CInterfaces
     Private Function WaitChannelIsFree(ByVal TMTC_Channel As t_CHANNEL, ByVal MaxWaitTimeoutMillisec As Integer, _
                                        ByVal boCalledBeforeTC As Boolean, Optional ByVal bMulti As Boolean = False) As Boolean
 
-        Dim packet() As Byte = Nothing
         Dim RxPacketOK As Boolean = False
         Dim bRunning As Boolean = True
         Dim Err As e_TMTC_ERRORCODES = e_TMTC_ERRORCODES.OK
         Dim RxChannel As t_CHANNEL = New t_CHANNEL
-        Dim srcAddress As UInt16 = 0
         Dim strErr = ""
 
         ' Seeded from m_boUserForceStop, so a forced stop makes this return False even when
@@ -434,9 +430,6 @@ Partial Public Class CInterfaces
         Me.m_stChannel.TimeoutMillisec = 5000
         Me.m_stChannel.DisableTimeout = False
 
-        Dim LogPath As String = System.Windows.Forms.Application.ExecutablePath()
-        LogPath = System.IO.Path.GetDirectoryName(LogPath)
-
     End Sub
     ' Added Configure Function for RF4463F30
     Public Function SET_NetworkInfo(PanId As UInt16, ch As Byte, MyAddr As UInt16, ByVal TimeoutMS As Integer) As Boolean
@@ -457,7 +450,7 @@ Partial Public Class CInterfaces
                 If (WSL868Interface.WSL868_GetNetworkInfo(TempPAN, ch, MyAddr, TimeoutMS) = False) Then
                     Return False
                 End If
-                PanId = Convert.ToUInt16(TempPAN)
+                PanId = TempPAN
                 Me.CurrentPanID = PanId : Me.CurrentChannel = ch : Me.SourceAddr = MyAddr
             End If
         Else
@@ -492,7 +485,7 @@ Partial Public Class CInterfaces
                 System.Windows.Forms.MessageBox.Show("Errors Reading WSL868 Network Info", FName)
                 Return False
             Else
-                PanId = Convert.ToUInt16(TempPAN)
+                PanId = TempPAN
                 Me.CurrentPanID = PanId : Me.CurrentChannel = ch : Me.SourceAddr = MyAddr
             End If
         Else

@@ -124,13 +124,13 @@ Partial Public Class CInterfaces
 
     Enum t_TM_WAIT_TIMEOUT_MS
         WAIT_5000_MS = 5000
+        WAIT_10000_MS = 10000
+        WAIT_30000_MS = 30000
+        WAIT_60000_MS = 60000
         ''' <summary>
         ''' WAIT_INF is still finite: 99,999,999 ms is about 27.8 hours, and it still fits in an
         ''' Integer.
         ''' </summary>
-        WAIT_10000_MS = 10000
-        WAIT_30000_MS = 30000
-        WAIT_60000_MS = 60000
         WAIT_INF = 99999999
     End Enum
 
@@ -206,7 +206,7 @@ Partial Public Class CInterfaces
 #Region "XBEE_DELEGATES"
     Private Delegate Sub OnXbeeEventMarshalDelegate(ByVal action As CXBEECommPort.t_XbeeEvents, ByVal command As CXBEECommPort.t_XbeeCommands, ByVal msg As String)
     Private Delegate Sub OnXbeeEventMarshalDelegate_Rx64(ByVal action As CXBEECommPort.t_XbeeEvents, ByVal rxmsg As CInterfaces.t_INTERFACE_PACKET)
-    Private Delegate Sub OnWSL868IFEvent_MarshalDelegate(ByVal action As CWSL868CommPort.e_WSL868_EVENTS, ByVal command As CWSL868CommPort.e_WS868_COMMANDS, ByRef rxPkt As CWSL868CommPort.t_RxPacket, ByRef rxStr As CWSL868CommPort.e_WSL868_ACTION_STATUS)
+    Private Delegate Sub OnWSL868IFEvent_MarshalDelegate(ByVal action As CWSL868CommPort.e_WSL868_EVENTS, ByVal command As CWSL868CommPort.e_WS868_COMMANDS, ByRef rxPkt As CWSL868CommPort.t_RxPacket, ByRef rcvStatus As CWSL868CommPort.e_WSL868_ACTION_STATUS)
     ''' <summary>
     ''' ByRef lets the handler replace the buffer and string seen by the raiser.
     ''' </summary>

@@ -31,11 +31,11 @@ Partial Public Class CInterfaces
                         ' 9600.
                         Me.CommBaudRate = 230400
                     Else
-                        Me.CommBaudRate = 9600
+                        Me.CommBaudRate = CRS232CommPort.DEFAULT_BAUDRATE
                     End If
 
                     Me.CommParityBit = Parity.None
-                    Me.CommDataBit = 8
+                    Me.CommDataBit = CRS232CommPort.DEFAULT_DATABIT
                     Me.CommStopBit = StopBits.One
                     Me.CommHandshake = Handshake.None
                     ' The GSM flag overrides the RS232 settings chosen above: 115200 baud with RTS
@@ -43,9 +43,9 @@ Partial Public Class CInterfaces
                     If Me.m_use_GSM_connection Then
                         Me.CurrentMode = t_INTERFACE_MODE.MODE_TX
 
-                        Me.CommBaudRate = 115200
+                        Me.CommBaudRate = CGSMCommPort.DEFAULT_BAUDRATE
                         Me.CommParityBit = Parity.None
-                        Me.CommDataBit = 8
+                        Me.CommDataBit = CGSMCommPort.DEFAULT_DATABIT
                         Me.CommStopBit = StopBits.One
                         Me.CommHandshake = Handshake.RequestToSend
                     End If
@@ -53,17 +53,17 @@ Partial Public Class CInterfaces
                     Me.CurrentInterface = t_INTERFACE_PORT.GSM
                     Me.CurrentMode = t_INTERFACE_MODE.MODE_TX
 
-                    Me.CommBaudRate = 115200
+                    Me.CommBaudRate = CGSMCommPort.DEFAULT_BAUDRATE
                     Me.CommParityBit = Parity.None
-                    Me.CommDataBit = 8
+                    Me.CommDataBit = CGSMCommPort.DEFAULT_DATABIT
                     Me.CommStopBit = StopBits.One
                     Me.CommHandshake = Handshake.RequestToSend
                 Case t_INTERFACE_PORT.WSL868
                     Me.CurrentInterface = t_INTERFACE_PORT.WSL868
                     Me.CurrentMode = t_INTERFACE_MODE.MODE_TX
-                    Me.CommBaudRate = 9600
+                    Me.CommBaudRate = CWSL868CommPort.DEFAULT_BAUDRATE
                     Me.CommParityBit = Parity.None
-                    Me.CommDataBit = 8
+                    Me.CommDataBit = CWSL868CommPort.DEFAULT_DATABIT
                     Me.CommStopBit = StopBits.One
                     Me.CommHandshake = Handshake.None
                 Case Else
@@ -116,9 +116,9 @@ Partial Public Class CInterfaces
                 Me.m_stChannel.Mode = Me.CurrentMode
                 ' The PC side uses node 65533. Both destination and next hop start at 65534, the
                 ' modem.
-                Me.m_stChannel.SrcNodeId = 65533
-                Me.m_stChannel.DestNodeId = 65534 ' By Default the Interface is done toward the MODEM
-                Me.m_stChannel.NextHopNodeId = 65534
+                Me.m_stChannel.SrcNodeId = CRS232CommPort.MAINTENANCE_MasterAddress
+                Me.m_stChannel.DestNodeId = CRS232CommPort.MAINTENANCE_RTUAddr ' By Default the Interface is done toward the MODEM
+                Me.m_stChannel.NextHopNodeId = CRS232CommPort.MAINTENANCE_RTUAddr
                 Me.m_stChannel.TimeoutMillisec = 2000
                 Me.m_stChannel.DisableTimeout = False
                 Me.m_stChannel.broadCastWaitTime = 200
@@ -129,9 +129,9 @@ Partial Public Class CInterfaces
             ElseIf (Me.CurrentInterface = t_INTERFACE_PORT.WSL868) Then
                 Me.m_stChannel.Port = Me.CurrentInterface
                 Me.m_stChannel.Mode = Me.CurrentMode
-                Me.m_stChannel.SrcNodeId = 65533
-                Me.m_stChannel.DestNodeId = 65534 ' By Default the Interface is done toward the MODEM
-                Me.m_stChannel.NextHopNodeId = 65534
+                Me.m_stChannel.SrcNodeId = CRS232CommPort.MAINTENANCE_MasterAddress
+                Me.m_stChannel.DestNodeId = CRS232CommPort.MAINTENANCE_RTUAddr ' By Default the Interface is done toward the MODEM
+                Me.m_stChannel.NextHopNodeId = CRS232CommPort.MAINTENANCE_RTUAddr
                 Me.m_stChannel.TimeoutMillisec = 1500
                 Me.m_stChannel.DisableTimeout = False
                 Me.m_stChannel.broadCastWaitTime = 200
@@ -199,7 +199,6 @@ Partial Public Class CInterfaces
     ''' </summary>
     Public Function Send_WOR_Frame(ByVal TypeSubtype As Byte, ByVal TxData() As Byte, ByRef RxData() As Byte, ByRef ErrorCode As CTMTC.e_TMTC_ERRORCODES) As Boolean
         Dim tmtc As New CTMTC
-        Dim utils As New CUtils
         Dim buf() As Byte = Nothing
 
         ' Timeout settings are captured before the send. The wait for TX16_DONE uses these values
@@ -207,22 +206,12 @@ Partial Public Class CInterfaces
         Dim stSavedTimeoutMillisec As Integer = m_stChannel.TimeoutMillisec
         Dim stSavedDisableTimeoutFlag As Boolean = m_stChannel.DisableTimeout
 
-        Dim boDataReconstructed As Boolean
-        Dim SerialNumber As String
-
         '--------------------------------------------
         Dim u16IdPacket As UInt16
-        Dim rcvError As e_INTERFACE_REQUEST
         Dim u8Packet As Byte
-        Dim Res As UInt16
-        Dim TmtcError As CTMTC.e_TMTC_ERRORCODES
         '--------------------------------------------
 
-        boDataReconstructed = False
         Send_WOR_Frame = True
-        SerialNumber = ""
-        TmtcError = CTMTC.e_TMTC_ERRORCODES.OK
-        Res = 0
 
 
         TraceLogger.TraceLogMessage(Now, "WSL868 WAKEUP FRAME", "Action: Send the WAKEUP FRAME and WAIT ACK", Color.Gray, True, Color.White, 1, False, Nothing)
@@ -230,7 +219,6 @@ Partial Public Class CInterfaces
         RxData = Nothing
 
 
-        boDataReconstructed = False
         ' Cleared before sending so the wait does not end at once. Each failure path below sets it
         ' True to release any waiter.
         stInterfaceInfo.boStopWaiting = False
@@ -246,7 +234,6 @@ Partial Public Class CInterfaces
 
         u16IdPacket = Nothing
         u8Packet = Nothing
-        rcvError = e_INTERFACE_REQUEST.RX_DONE
 
 
         Send_WOR_Frame = True
@@ -259,7 +246,7 @@ Partial Public Class CInterfaces
                 '------------------------------------------
                 ' E CAMBIATO MODO DI PRELEVARE L'u16IdPacket e il u8Packet dal pacchetto TC
                 u8Packet = buf(8)
-                u16IdPacket = utils.ConvertBytesToUint16(buf(2), buf(1))
+                u16IdPacket = CUtils.ConvertBytesToUint16(buf(2), buf(1))
                 If (SendPacketToSwitch(Me.m_stChannel, buf, 0) = False) Then
                     m_stTMTCPacketCounter.NumTCNotSentToSwicthLayer += 1
                     RaiseEvent onPacketStatisticEvent(m_stTMTCPacketCounter)
@@ -282,8 +269,8 @@ Partial Public Class CInterfaces
             RaiseEvent onPacketStatisticEvent(m_stTMTCPacketCounter)
             ErrorCode = CTMTC.e_TMTC_ERRORCODES.TMTC_CANNOT_SEND_TC
             If (stInterfaceInfo.boStopWaiting = False) Then
-                Dim Failure As CWSL868CommPort.e_WSL868_ACTION_STATUS = CType(stInterfaceInfo.rcvStatus, CWSL868CommPort.e_WSL868_ACTION_STATUS)
-                TraceLogger.TraceLogMessage(Now, "APPL ", "WSL868 WAKEUP FRAME Failed due to:" + Failure.ToString, Color.Gray, True, Color.White, 1, False, Nothing)
+                Dim TxStatus As CWSL868CommPort.e_WSL868_ACTION_STATUS = CType(stInterfaceInfo.rcvStatus, CWSL868CommPort.e_WSL868_ACTION_STATUS)
+                TraceLogger.TraceLogMessage(Now, "APPL ", "WSL868 WAKEUP FRAME Failed due to:" + TxStatus.ToString, Color.Gray, True, Color.White, 1, False, Nothing)
             Else
                 TraceLogger.TraceLogMessage(Now, "APPL ", "WSL868 WAKEUP FRAME Failed due to Timeout Exipiried", Color.Gray, True, Color.White, 1, False, Nothing)
             End If
@@ -292,12 +279,12 @@ Partial Public Class CInterfaces
             ' ErrorCode is set here before the status check and is not reset on success. Callers
             ' must rely on the Boolean result.
             ErrorCode = CTMTC.e_TMTC_ERRORCODES.TMTC_SEND_TC_FAILED
-            Dim Failure As CWSL868CommPort.e_WSL868_ACTION_STATUS = CType(stInterfaceInfo.rcvStatus, CWSL868CommPort.e_WSL868_ACTION_STATUS)
+            Dim TxStatus As CWSL868CommPort.e_WSL868_ACTION_STATUS = CType(stInterfaceInfo.rcvStatus, CWSL868CommPort.e_WSL868_ACTION_STATUS)
 
-            If (Failure = CWSL868CommPort.e_WSL868_ACTION_STATUS.TX_STATUS_OK) Then
+            If (TxStatus = CWSL868CommPort.e_WSL868_ACTION_STATUS.TX_STATUS_OK) Then
                 TraceLogger.TraceLogMessage(Now, "APPL ", "WSL868 WAKEUP OK", Color.Gray, True, Color.White, 1, False, Nothing)
             Else
-                TraceLogger.TraceLogMessage(Now, "APPL ", "WSL868 WAKEUP FRAME Failed due to:" + Failure.ToString, Color.Gray, True, Color.White, 1, False, Nothing)
+                TraceLogger.TraceLogMessage(Now, "APPL ", "WSL868 WAKEUP FRAME Failed due to:" + TxStatus.ToString, Color.Gray, True, Color.White, 1, False, Nothing)
                 Return False
             End If
 
@@ -400,9 +387,7 @@ Partial Public Class CInterfaces
                                                     ByVal RadioPanId As Byte, ByVal RadioCH As Byte, ByVal RadioPowerLevel As Byte, ByVal ResponsePowerLevel As Byte, ByRef lblStatus As Windows.Forms.Label, _
                                                    Optional ByVal wls868NIDseed As Integer = 0) As Boolean
         Dim dev As New CDevice868
-        Dim IOboRes As Boolean = False
         Dim IOerror As CTMTC.e_TMTC_ERRORCODES
-        Dim WakeupDate As DateTime = Nothing
 
         Dim st_TC As CDevice868.st_TC_WAKEUP_FROM_WOR = Nothing
         Dim st_TM As CDevice868.st_TM_WAKEUP_FROM_WOR = Nothing
@@ -429,7 +414,7 @@ Partial Public Class CInterfaces
         Me.ConsoleMessage("Read Wakeup Time From WSL868 Dongle...", False, lblStatus)
         ' The wakeup time from the dongle sets the reply timeout below. Without it the wakeup is
         ' not attempted.
-        If Me.WSL868Interface.WSL868_GetWakeupFromWor(u16WaitTime, 4000) = False Then
+        If Me.WSL868Interface.WSL868_GetWakeupFromWor(u16WaitTime, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = False Then
             MessageBox.Show("CannotRead the Wakeup Time")
             Return False
         End If
@@ -445,14 +430,14 @@ Partial Public Class CInterfaces
         ' Random.Next excludes its upper bound, so with seed 0 the node id is 4096..4351. The seed
         ' narrows the range from both ends. Above 128 the minimum passes the maximum and
         ' Random.Next throws ArgumentOutOfRangeException.
-        Dim i As UInt16 = Convert.ToUInt16(rndnid.Next(&H1000 + wls868NIDseed, &H1100 - wls868NIDseed))
+        Dim RandomNodeId As UInt16 = Convert.ToUInt16(rndnid.Next(&H1000 + wls868NIDseed, &H1100 - wls868NIDseed))
         ''----------------------------------------
-        If (Me.WSL868Interface.WSL868_SetPowerLevel(RadioPowerLevel, 4000) = False) Then
+        If (Me.WSL868Interface.WSL868_SetPowerLevel(RadioPowerLevel, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = False) Then
             Me.ConsoleMessage("Cannot Write Radio Power Level, Operation Aborted", False, lblStatus)
             Return False
         End If
 
-        If Me.SET_NetworkInfo(RadioPanId, RadioCH, i, 4000) = False Then
+        If Me.SET_NetworkInfo(RadioPanId, RadioCH, RandomNodeId, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = False Then
             Me.ConsoleMessage("Cannot Write Radio Info, Operation Aborted", False, lblStatus)
             Return False
         End If
@@ -465,8 +450,8 @@ Partial Public Class CInterfaces
         Me.m_stChannel.SrcNodeId = Me.SourceAddr
         ' Destination and next hop &HFFFF address every device. Replies are awaited with the
         ' widened timeout below.
-        Me.m_stChannel.DestNodeId = &HFFFF
-        Me.m_stChannel.NextHopNodeId = &HFFFF
+        Me.m_stChannel.DestNodeId = CWSL868CommPort.BROADCAST_NODEID
+        Me.m_stChannel.NextHopNodeId = CWSL868CommPort.BROADCAST_NODEID
         ' The reply window is the dongle's wakeup time plus twice
         ' CONST_TM_WAIT_BROADCAST_TIMEOUT_MS. For example, a reported wakeup time of 2000 ms gives
         ' 2000 + 1000 + 1000 = 4000 ms.
@@ -499,8 +484,6 @@ Partial Public Class CInterfaces
                                                ByRef ErrorCode As CTMTC.e_TMTC_ERRORCODES, ByRef lblStatus As Windows.Forms.Label, Optional ByVal TmParam3 As Byte = &HFF) As Boolean
 
         Dim dev As New CDevice868
-        Dim IOboRes As Boolean = False
-        Dim WakeupDate As DateTime = Nothing
         Dim st_TC As CDevice868.st_TC_WAKEUP_FROM_WOR = Nothing
         Dim st_TM As CDevice868.st_TM_WAKEUP_FROM_WOR = Nothing
 
@@ -552,7 +535,7 @@ Partial Public Class CInterfaces
         ' At most two reads of the wakeup time. The timeout grows from 4000 + 500 = 4500 ms to
         ' 4000 + 1500 = 5500 ms on the second try.
         While LocalCount < 2
-            boReadOk = Me.WSL868Interface.WSL868_GetWakeupFromWor(u16WaitTime, 4000 + TempTo)
+            boReadOk = Me.WSL868Interface.WSL868_GetWakeupFromWor(u16WaitTime, CWSL868CommPort.COMMAND_TIMEOUT_MSEC + TempTo)
             If (boReadOk = True) Then
                 Exit While
             End If
@@ -582,8 +565,8 @@ Partial Public Class CInterfaces
 
         ' Random node id for the dongle, 4096..4351 inclusive, because the upper bound of
         ' Random.Next is exclusive.
-        Dim i As UInt16 = Convert.ToUInt16(rndnid.Next(&H1000, &H1100))
-        If Me.SET_NetworkInfo(RadioPanId, RadioCH, i, 4000) = False Then
+        Dim RandomNodeId As UInt16 = Convert.ToUInt16(rndnid.Next(&H1000, &H1100))
+        If Me.SET_NetworkInfo(RadioPanId, RadioCH, RandomNodeId, CWSL868CommPort.COMMAND_TIMEOUT_MSEC) = False Then
             Me.ConsoleMessage("Cannot Write Radio Info, Operation Aborted", False, lblStatus)
             Return False
         End If
@@ -592,8 +575,8 @@ Partial Public Class CInterfaces
         Me.m_stChannel.Port = Me.CurrentInterface
         Me.m_stChannel.Mode = Me.CurrentMode
         Me.m_stChannel.SrcNodeId = Me.SourceAddr
-        Me.m_stChannel.DestNodeId = &HFFFF
-        Me.m_stChannel.NextHopNodeId = &HFFFF
+        Me.m_stChannel.DestNodeId = CWSL868CommPort.BROADCAST_NODEID
+        Me.m_stChannel.NextHopNodeId = CWSL868CommPort.BROADCAST_NODEID
         ' Same rule as the serial and node wakeup: the dongle wakeup time plus 2 x 1000 ms. A
         ' reported 1500 ms waits 3500 ms for the reply.
         Me.m_stChannel.TimeoutMillisec = u16WaitTime + CONST_TM_WAIT_BROADCAST_TIMEOUT_MS + CONST_TM_WAIT_BROADCAST_TIMEOUT_MS

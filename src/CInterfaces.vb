@@ -33,7 +33,7 @@ Partial Public Class CInterfaces
 
 
 #Region "Evento XBEE "
-    Private OnXbeeEvent1 As OnXbeeEventMarshalDelegate
+    Private OnXbeeEvent As OnXbeeEventMarshalDelegate
     Private OnXbeeEvent_Rx64 As OnXbeeEventMarshalDelegate_Rx64
 #End Region
 #Disable Warning BC40014 ' bloccate le variabili che escono dallo scope
@@ -560,8 +560,8 @@ Partial Public Class CInterfaces
     Private Sub XbeeEventMarshal(ByVal action As CXBEECommPort.t_XbeeEvents, ByVal command As CXBEECommPort.t_XbeeCommands, ByVal formText As String)
         ' Delegate.Invoke runs synchronously on the thread that raised the event. It does not move
         ' the call to the UI thread.
-        OnXbeeEvent1 = New OnXbeeEventMarshalDelegate(AddressOf onXbeeDeviceEvents)
-        OnXbeeEvent1.Invoke(action, command, formText)
+        OnXbeeEvent = New OnXbeeEventMarshalDelegate(AddressOf onXbeeDeviceEvents)
+        OnXbeeEvent.Invoke(action, command, formText)
     End Sub
 
     Private Sub XbeeEventMarshal_Rx64(ByVal action As CXBEECommPort.t_XbeeEvents, ByVal rxmsg As t_INTERFACE_PACKET)
@@ -575,7 +575,6 @@ Partial Public Class CInterfaces
     ''' other interface it returns False before any field is written.
     ''' </summary>
     Public Function GetInterfaceChannelFromPannel(ByRef TMTC_Channel As t_CHANNEL, ByVal strXbee64DestAddr As String, ByVal strSrcNodeId As String, ByVal strDestNodeId As String, ByVal strNextHopNodeId As String, ByVal strNumOfRetry As String, ByVal strTMwaitTimeout As String, ByVal boDisableTimeout As Boolean, ByVal strBroadCastTimeout As String, ByVal strCaptionMsg As String) As Boolean
-        Dim cUtil As New SEUTILS.CUtils
         If CurrentInterface = t_INTERFACE_PORT.GSM Then
             TMTC_Channel.stAPIframe.u64Addr = 0UL
         Else
