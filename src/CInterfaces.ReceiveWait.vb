@@ -375,7 +375,7 @@ Partial Public Class CInterfaces
 
   End Function
 
-  Private Sub XBEE_Timer_TimeExpired(sender As Object, e As EventArgs) Handles stInterfaceInfo_timer.Tick
+  Private Sub stInterfaceInfo_timer_Tick(sender As Object, e As EventArgs) Handles stInterfaceInfo_timer.Tick
 
     ' The timer is one-shot: it disables itself, and the flag is cleared only by
     ' WaitTMTCPacketResponse_Start or by a wait with DisableTimeout.

@@ -119,7 +119,7 @@ Partial Public Class CInterfaces
                 Me.m_stChannel.SrcNodeId = CRS232CommPort.MAINTENANCE_MasterAddress
                 Me.m_stChannel.DestNodeId = CRS232CommPort.MAINTENANCE_RTUAddr ' By Default the Interface is done toward the MODEM
                 Me.m_stChannel.NextHopNodeId = CRS232CommPort.MAINTENANCE_RTUAddr
-                Me.m_stChannel.TimeoutMillisec = 2000
+                Me.m_stChannel.TimeoutMillisec = CRS232CommPort.COMMAND_TIMEOUT_MSEC
                 Me.m_stChannel.DisableTimeout = False
                 Me.m_stChannel.broadCastWaitTime = 200
                 If (Me.m_use_GSM_connection = True) Then
