@@ -621,7 +621,6 @@ Public Class CBITxxRMCommPort
     ''' </summary>
     Private Function commMessageQueue_SendMessage() As Boolean
 
-        Dim queue_Msg As t_BITxxRMCommand
         Dim i As Integer
 
         Try
@@ -919,7 +918,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+NA=???"
         Dim strRcmd As String = "AT+RCNA=???"
-        Dim util As New SEUTILS.CUtils
         Dim u8tmp As Byte = CByte(255)
 
         If boRemoteControl Then
@@ -944,7 +942,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+NA="
         Dim strRcmd As String = "AT+RCNA="
-        Dim util As New SEUTILS.CUtils
         Dim strValue As String
         Dim u8tmp As Byte = CByte(255)
 
@@ -971,7 +968,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+MA=?????"
         Dim strRcmd As String = "AT+RCMA=?????"
-        Dim util As New SEUTILS.CUtils
         Dim u16tmp As UInt16 = 65535
 
         If boRemoteControl Then
@@ -993,7 +989,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+MA="
         Dim strRcmd As String = "AT+RCMA="
-        Dim util As New SEUTILS.CUtils
         Dim strValue As String
         Dim u8tmp As Byte = CByte(255)
 
@@ -1022,7 +1017,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+DA=?????"
         Dim strRcmd As String = "AT+RCDA=?????"
-        Dim util As New SEUTILS.CUtils
         Dim u16tmp As UInt16 = 65535
 
         If boRemoteControl Then
@@ -1043,7 +1037,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+DA="
         Dim strRcmd As String = "AT+RCDA="
-        Dim util As New SEUTILS.CUtils
         Dim strValue As String
         Dim u8tmp As Byte = CByte(255)
 
@@ -1070,7 +1063,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+CH=???"
         Dim strRcmd As String = "AT+RCCH=???"
-        Dim util As New SEUTILS.CUtils
         Dim u8tmp As Byte = CByte(255)
 
         If boRemoteControl Then
@@ -1091,7 +1083,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+CH="
         Dim strRcmd As String = "AT+RCCH="
-        Dim util As New SEUTILS.CUtils
         Dim strValue As String
         Dim u8tmp As Byte = CByte(255)
 
@@ -1117,7 +1108,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+CS="
         Dim strRcmd As String = "AT+RCCS="
-        Dim util As New SEUTILS.CUtils
         Dim strValue As String
         Dim u8tmp As Byte = CByte(255)
 
@@ -1142,7 +1132,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+RF="
         Dim strRcmd As String = "AT+RCRF="
-        Dim util As New SEUTILS.CUtils
         Dim strValue As String
         Dim u8tmp As Byte = CByte(255)
 
@@ -1167,7 +1156,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+TO="
         Dim strRcmd As String = "AT+RCTO="
-        Dim util As New SEUTILS.CUtils
         Dim strValue As String
         Dim u8tmp As Byte = CByte(255)
 
@@ -1193,7 +1181,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+PA=???"
         Dim strRcmd As String = "AT+RCPA=???"
-        Dim util As New SEUTILS.CUtils
         Dim u8tmp As Byte = CByte(255)
 
         If boRemoteControl Then
@@ -1214,7 +1201,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+PA="
         Dim strRcmd As String = "AT+RCPA="
-        Dim util As New SEUTILS.CUtils
         Dim strValue As String
         Dim u8tmp As Byte = CByte(255)
 
@@ -1240,7 +1226,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+CS=???"
         Dim strRcmd As String = "AT+RCCS=???"
-        Dim util As New SEUTILS.CUtils
         Dim u8tmp As Byte = CByte(255)
 
         If boRemoteControl Then
@@ -1262,7 +1247,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+RF=???"
         Dim strRcmd As String = "AT+RCRF=???"
-        Dim util As New SEUTILS.CUtils
         Dim u8tmp As Byte = CByte(255)
 
         If boRemoteControl Then
@@ -1285,7 +1269,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+TO=???"
         Dim strRcmd As String = "AT+RCTO=???"
-        Dim util As New SEUTILS.CUtils
         Dim u8tmp As Byte = CByte(255)
 
         If boRemoteControl Then
@@ -1308,7 +1291,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+PL=???"
         Dim strRcmd As String = "AT+RCPL=???"
-        Dim util As New SEUTILS.CUtils
         Dim u8tmp As Byte = CByte(255)
 
         If boRemoteControl Then
@@ -1329,7 +1311,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+PL="
         Dim strRcmd As String = "AT+RCPL="
-        Dim util As New SEUTILS.CUtils
         Dim strValue As String
         Dim u8tmp As Byte = CByte(255)
 
@@ -1371,7 +1352,6 @@ Public Class CBITxxRMCommPort
         Dim strATResponse As String = ""
         Dim strCmd As String = "AT+CF="
         Dim strRcmd As String = "AT+RCCF="
-        Dim util As New SEUTILS.CUtils
         Dim u8tmp As Byte = CByte(255)
 
         If boRemoteControl Then

@@ -317,7 +317,6 @@ Public Class CGSMCommPort
 	Public Sub commMessageQueue_onDataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles serialPort.DataReceived
 
 		If CallingActionCommandMode = t_CommandMode.GSM_COMMAND_MODE_AT Then
-			Dim i As Integer, RxLsatResponse As String
 			Dim numchars As Integer = serialPort.BytesToRead
 			Dim stRxBuffer As String = ""
 			' The 500 ms collection window is timed by the clock: a WinForms timer would tick only on
@@ -525,8 +524,6 @@ Public Class CGSMCommPort
 
 	Private Function commMessageQueue_SendMessage() As Boolean
 
-		Dim m_GSMnextMsg As t_GSMCommand
-		Dim strCommandMode As String
 
 		Try
 			If m_GSMMsgList.Count = 0 Then

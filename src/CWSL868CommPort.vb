@@ -642,7 +642,6 @@ Public Class CWSL868CommPort
 
     Private Function commMessageQueue_SendMessage() As Boolean
         Dim RxPacket As New t_RxPacket
-        Dim rxCurrentATcommand As t_API_FRAME
         Try
             ' The DataReceived thread sends the next command after each response while the caller's
             ' thread queues and sends its own, so the queue, m_CurrentATcommand and m_PortStatus
@@ -1445,16 +1444,14 @@ Public Class CWSL868CommPort
     'Received an incoming API frame
     '*************************************************************************
     Public Function ReceiveAPI_Response(ByVal rxBuffer() As Byte, ByVal TotalNumOfByte As Integer, Optional ByVal IsMBUSPacket As Boolean = False) As Boolean
-        Dim i, listIndex, totDataByte As Integer
+        Dim i, totDataByte As Integer
         Dim APIid As e_WSL868_APID
-        Dim F_txstatus As Boolean
 
         Dim rxATresponse As t_API_rxATresponse
 
         Dim status As Byte
         Dim tXid As Byte
 
-        Dim CheckSum As Integer
         Dim rxDataPacket As New t_RxPacket
         Dim MBUS_Packet As New t_RxPacket
         ' Checksum is verified before the start byte. Both checks are skipped for M-Bus frames,
@@ -1653,7 +1650,6 @@ Public Class CWSL868CommPort
         Dim hiTblByte As Byte
         Dim loTblByte As Byte
         Dim u32Bytes() As Byte
-        Dim il As Integer
         Dim u64ByteArray() As Byte
 
         Try
@@ -1954,11 +1950,6 @@ Public Class CWSL868CommPort
     Private Function ParseAPI_ReceiveResponse(ByVal rxATresponse As t_API_rxATresponse) As Boolean
 
         Dim callEventType As e_WSL868_EVENTS
-        Dim u32FwVersion As UInt32
-        Dim u32SerialNumber As UInt32
-        Dim u32PanID As UInt32
-        Dim u32Channel As UInt32
-        Dim u32SourceAddress As UInt32
         Dim u32PowerLevel As UInt32
         Dim u32WakeUpMsec As UInt32
         Dim u32PacketLength As UInt32
