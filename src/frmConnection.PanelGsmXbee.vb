@@ -214,7 +214,6 @@ Partial Public Class frmConnection
 
     Private Sub butSendTMTC2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butSendTMTC2.Click
         Dim errMsg As String = ""
-        Dim curChannel As New CInterfaces.t_CHANNEL
         Dim myPacket As Byte() = Nothing
 
 

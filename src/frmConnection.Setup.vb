@@ -246,7 +246,6 @@ Partial Public Class frmConnection
                                             ByRef CommStopBit As System.IO.Ports.StopBits, _
                                             ByRef CommHandshake As System.IO.Ports.Handshake) As Boolean
 
-        Dim strError As String
         Dim strPortInfo() As String
         Dim strModuleInfo As String = "GetRS232InfoFromPannel"
 
