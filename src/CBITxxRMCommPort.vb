@@ -20,7 +20,6 @@ Public Class CBITxxRMCommPort
     ''' </summary>
     Public Event BITxxRMEvent(ByVal action As t_BITxxRMEvents, ByRef rxdata() As Byte, ByRef rxStr As String)
 
-    Private WithEvents timer1 As New System.Windows.Forms.Timer
     Public WithEvents serialPort As System.IO.Ports.SerialPort
     Private WithEvents timerStop As New System.Windows.Forms.Timer
 
@@ -148,7 +147,6 @@ Public Class CBITxxRMCommPort
         TraceLog(CLogManager.e_MESSAGE_LEVEL.ERR, CLogManager.e_MESSAGE_TYPE.EXCEPTION, msg)
     End Sub
 
-    Private m_gTimeoutIsExpired As Boolean
     ''' <summary>
     ''' Defaults to DATA, so bytes arriving before any command has been sent go through the packet
     ''' path.
@@ -321,39 +319,6 @@ Public Class CBITxxRMCommPort
 
 #End Region
 
-#Region "Local Timer Functions"
-
-    Private Sub timer1_TimeExpired(ByVal sender As Object, ByVal e As System.EventArgs) Handles timer1.Tick
-        m_gTimeoutIsExpired = True
-        timer1.Enabled = False
-    End Sub
-    Private Function timer1_EnabledTimeout(ByVal Interval As Integer) As Boolean
-
-        Try
-            m_gTimeoutIsExpired = False
-            timer1.Interval = Interval
-            timer1.Enabled = True
-            Return True
-        Catch ex As Exception
-            TraceException(m_MODULENAME, ex)
-            Return False
-        End Try
-
-    End Function
-    Private Function timer1_Stop() As Boolean
-
-        Try
-            timer1.Stop()
-            Return True
-        Catch ex As Exception
-            TraceException(m_MODULENAME, ex)
-            Return False
-        End Try
-
-    End Function
-
-#End Region
-
 #Region "Receiver Event Function"
 
     Sub onErrorReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialErrorReceivedEventArgs) Handles serialPort.ErrorReceived
@@ -388,7 +353,6 @@ Public Class CBITxxRMCommPort
             Do
                 If serialPort.BytesToRead > 0 Then strRcvAux &= serialPort.ReadExisting()
             Loop Until Now >= daCollectEnd
-            m_gTimeoutIsExpired = False
 
             LogDebugRX(strRcvAux)
             ParseReceivedString(strRcvAux)
@@ -468,7 +432,6 @@ Public Class CBITxxRMCommPort
                     strRcvAux &= serialPort.ReadExisting()
                 Loop Until (serialPort.BytesToRead = 0)
 
-                m_gTimeoutIsExpired = False
                 LogDebugUser(CLogManager.e_MESSAGE_TYPE.EXCEPTION, strRcvAux)
                 m_PortStatus = e_PORTSTATUS.IDLE
             End If
@@ -483,13 +446,7 @@ Public Class CBITxxRMCommPort
     Public Function ParseReceivedString(ByVal strRxBuffer As String) As Boolean
 
         Try
-            If m_gTimeoutIsExpired Then
-                LogDebugUser(CLogManager.e_MESSAGE_TYPE.RECV, "Parse Received String,  but timeout was received")
-                ParseReceivedString = False
-            Else
-                ParseReceivedString = ParseATCommandResponse(m_BITxxRMCurrentMsg, strRxBuffer)
-
-            End If
+            ParseReceivedString = ParseATCommandResponse(m_BITxxRMCurrentMsg, strRxBuffer)
             Return True
         Catch ex As Exception
 

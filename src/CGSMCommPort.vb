@@ -31,7 +31,6 @@ Public Class CGSMCommPort
 	Private m_strCommPortName As String
 	Private m_MessageLogListCallback As ArrayList
 	Private m_PortStatus As t_PORTSTATUS = t_PORTSTATUS.Idle
-	Private m_gTimeoutIsExpired As Boolean
 
 	Enum t_CommandMode
 		GSM_COMMAND_MODE_AT = 0
@@ -89,7 +88,6 @@ Public Class CGSMCommPort
 		GSM_Raise_UserMessage = 5
 	End Enum
 
-	Private WithEvents timer1 As New Timer() ' Timer di sicurezza per tutte le funzioni che hanno il timeout
 	Public WithEvents serialPort As IO.Ports.SerialPort
 
 	Private WithEvents timerStop As New Timer() ' timer creato per fare dei sleep
@@ -275,40 +273,6 @@ Public Class CGSMCommPort
 
 	End Function
 
-	Private Sub timer1_TimeExpired(ByVal sender As Object, ByVal e As EventArgs) Handles timer1.Tick
-		'handle the "tick" event of timer1 to enable
-		m_gTimeoutIsExpired = True ' if the time is expired, 'TimeoutIsExpired' is a flag
-		'disable automatic firing of timer1's Tick-event
-		timer1.Enabled = False
-	End Sub
-
-	Private Function timer1_EnabledTimeout(ByVal Interval As Integer) As Boolean
-		Try
-			' funzione che setta il parametro 'Interval' sul controllo Timer1
-			m_gTimeoutIsExpired = False
-			timer1.Interval = Interval
-			timer1.Enabled = True
-			Return True
-
-		Catch ex As Exception
-			TraceException(m_MODULENAME, ex)
-			Return False
-		End Try
-
-	End Function
-
-	Private Function timer1_Stop() As Boolean
-
-		Try
-			timer1.Stop()
-			Return True
-
-		Catch ex As Exception
-			TraceException(m_MODULENAME, ex)
-			Return False
-		End Try
-	End Function
-
 	Public Sub onErrorReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialErrorReceivedEventArgs) Handles serialPort.ErrorReceived
 		Dim msg As String = "Exception (Serial Error): " + e.EventType.ToString
 		TraceLog(e_MESSAGE_LEVEL.Fatal_Error, e_MESSAGE_TYPE.SystemException, msg)
@@ -326,7 +290,6 @@ Public Class CGSMCommPort
 			Do
 				If serialPort.BytesToRead > 0 Then stRxBuffer &= serialPort.ReadExisting()
 			Loop Until Now >= daCollectEnd
-			m_gTimeoutIsExpired = False
 
 			LogDebugRX(stRxBuffer)
 
@@ -408,15 +371,7 @@ Public Class CGSMCommPort
 
 		Try
 			Dim ATExpectedResponse As Boolean
-			' On the AT path the flag was cleared just before this call, and timer1 no longer times
-			' the reply window, so this branch does not run there.
-			If m_gTimeoutIsExpired = True Then
-				' ho ricevuto dei dati ma il tempo di parsing è scattato quindi li reinizializzo a zero
-				LogDebugUser(e_MESSAGE_TYPE.DebugInfoDetail, "Parse Received String,  but timeout was received")
-				ATExpectedResponse = False
-			Else
-				ATExpectedResponse = ParseATCommandResponse(m_GSMCurrentMsg, strRxBuffer)
-			End If
+			ATExpectedResponse = ParseATCommandResponse(m_GSMCurrentMsg, strRxBuffer)
 
 			Return True
 
@@ -523,7 +478,6 @@ Public Class CGSMCommPort
 	End Function
 
 	Private Function commMessageQueue_SendMessage() As Boolean
-
 
 		Try
 			If m_GSMMsgList.Count = 0 Then

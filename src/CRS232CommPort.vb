@@ -5,7 +5,6 @@ Imports SEUTILS.CLogManager
 Partial Public Class CRS232CommPort
 
 #Region "CLASS DECLARATION"
-    Public WithEvents timer1 As New System.Windows.Forms.Timer
     Public WithEvents serialPort As System.IO.Ports.SerialPort
     Public m_CTraceLog As New SEUTILS.CLogManager
 
@@ -78,9 +77,6 @@ Partial Public Class CRS232CommPort
         BUSY
     End Enum
     Private m_PortStatus As e_PORTSTATUS = e_PORTSTATUS.IDLE
-
-    'Receive data info
-    Dim m_gTimeoutIsExpired As Boolean
 
 
     'Received data queue
@@ -295,34 +291,6 @@ Partial Public Class CRS232CommPort
             Return False
         End Try
     End Function
-    Private Sub timer1_TimeExpired(ByVal sender As Object, ByVal e As System.EventArgs) Handles timer1.Tick
-
-        m_gTimeoutIsExpired = True
-        ' Disabling makes the timer tick only once per arm.
-        timer1.Enabled = False
-    End Sub
-    Private Function timer1_EnabledTimeout(ByVal Interval As Integer) As Boolean
-        Try
-            timer1.Interval = Interval
-            timer1.Enabled = True
-            ' The flag is cleared after enabling, so each wait starts from False.
-            m_gTimeoutIsExpired = False
-            Return True
-        Catch ex As System.Exception
-            TraceException(m_MODULENAME, ex)
-            Return False
-        End Try
-
-    End Function
-    Private Function timer1_Stop() As Boolean
-        Try
-            timer1.Stop()
-            Return True
-        Catch ex As System.Exception
-            TraceException(m_MODULENAME, ex)
-            Return False
-        End Try
-    End Function
     Public Sub onErrorReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialErrorReceivedEventArgs) Handles serialPort.ErrorReceived
         Dim strError As String = "Exception (Serial Error): " & e.EventType.ToString()
 
@@ -356,7 +324,6 @@ Partial Public Class CRS232CommPort
                     rxData += serialPort.ReadExisting ' Read data 
                     ' When AT command is first entered the RN4020 enters command mode. After a command is entered and the RN4020 returns a response, the RN4020 module remains in command mode until the “exit” command is entered
                 Loop Until Now >= daCollectEnd
-                m_gTimeoutIsExpired = False
 
                 LogDebugRX(rxData)
 
@@ -452,7 +419,6 @@ Partial Public Class CRS232CommPort
                             End If
                         Loop Until Now >= daCollectEnd
                     End If
-                    m_gTimeoutIsExpired = False
 
                     LogDebugRX(rxText)
 
