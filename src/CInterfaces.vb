@@ -666,11 +666,7 @@ Partial Public Class CInterfaces
     ''' functions, blocks a new open. A closed or failed status lets a new open proceed.
     ''' </summary>
     Private Function isOneConnectionAlreadyOpened() As Boolean
-        If m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED Or _
-           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTED Or _
-           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED Or _
-           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.BITxxRM_CONNECTED Or _
-           m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.WSL868_CONNECTED_IN_USE Or _
+        If IsConnetted Or _
            m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTING Or _
            m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTING Or _
            m_CurrentConnectionStatus = t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTING Or _

@@ -72,7 +72,7 @@ Partial Public Class frmConnection
 
         '== enable or disable connection buttons
         ' A link is up: a second Open would build a second port on the same device.
-        Dim boLinkUp As Boolean = (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.GSM_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.XBEE_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.RS232_CONNECTED) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.WSL868_CONNECTED_IN_USE) Or (m_CInterface.ConnectionStatus = CInterfaces.t_CINTERFACE_CONNECTION_STATUS.BITxxRM_CONNECTED)
+        Dim boLinkUp As Boolean = m_CInterface.IsConnetted
         If boLinkUp Then
             ' Close stays enabled in both branches; only Open changes.
             tsbuttOpenConnection.Enabled = False
