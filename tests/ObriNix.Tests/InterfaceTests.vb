@@ -35,11 +35,7 @@ Public Class InterfaceTests
         Dim frame(length - 1) As Byte
         frame(0) = &HC : frame(1) = 1 : frame(3) = CByte(length)
         frame(4) = &HFE : frame(5) = &HFF : frame(6) = &HFD : frame(7) = &HFF : frame(8) = &H13
-        Dim cs As Byte = &HFF
-        For i = 0 To length - 2
-            cs = cs Xor frame(i)
-        Next
-        frame(length - 1) = cs
+        frame(length - 1) = CTMTC.CalculateCRC(frame, length)
         Return frame
     End Function
 
